@@ -1,0 +1,446 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class SaldoInicialFinanciero
+    Inherits System.Windows.Forms.Form
+
+    'Form reemplaza a Dispose para limpiar la lista de componentes.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Requerido por el Diseñador de Windows Forms
+    Private components As System.ComponentModel.IContainer
+
+    'NOTA: el Diseñador de Windows Forms necesita el siguiente procedimiento
+    'Se puede modificar usando el Diseñador de Windows Forms.  
+    'No lo modifique con el editor de código.
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents BottomRightColor As LaMarvin.Windows.Forms.ColorPicker
+    Friend WithEvents TopLeftColor As LaMarvin.Windows.Forms.ColorPicker
+    Friend WithEvents cmdEliminar As System.Windows.Forms.Button
+    Friend WithEvents cmdCancelar As System.Windows.Forms.Button
+    Friend WithEvents cmdModificar As System.Windows.Forms.Button
+    Friend WithEvents cmdNuevo As System.Windows.Forms.Button
+    Friend WithEvents cmdGrabar As System.Windows.Forms.Button
+    Friend WithEvents cmdBuscar As System.Windows.Forms.Button
+    Friend WithEvents cmdUltimo As System.Windows.Forms.Button
+    Friend WithEvents cmdSiguiente As System.Windows.Forms.Button
+    Friend WithEvents Tool1 As System.Windows.Forms.ToolTip
+    Friend WithEvents cmdAnterior As System.Windows.Forms.Button
+    Friend WithEvents cmdPrimero As System.Windows.Forms.Button
+    Friend WithEvents TxtMoneda1 As TxtMoneda.TxtMoneda
+    Friend WithEvents cmdReporte As System.Windows.Forms.Button
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents TxtConta1 As TextConta.txtConta
+    Friend WithEvents MonthCalendar2 As System.Windows.Forms.MonthCalendar
+    Friend WithEvents MonthCalendar1 As System.Windows.Forms.MonthCalendar
+    Friend WithEvents PictureBox2 As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents Fecha2 As Fecha.Fecha
+    Friend WithEvents Fecha1 As Fecha.Fecha
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(SaldoInicialFinanciero))
+        Me.Label2 = New System.Windows.Forms.Label
+        Me.Label1 = New System.Windows.Forms.Label
+        Me.BottomRightColor = New LaMarvin.Windows.Forms.ColorPicker
+        Me.TopLeftColor = New LaMarvin.Windows.Forms.ColorPicker
+        Me.cmdEliminar = New System.Windows.Forms.Button
+        Me.cmdCancelar = New System.Windows.Forms.Button
+        Me.cmdModificar = New System.Windows.Forms.Button
+        Me.cmdNuevo = New System.Windows.Forms.Button
+        Me.cmdGrabar = New System.Windows.Forms.Button
+        Me.cmdBuscar = New System.Windows.Forms.Button
+        Me.cmdUltimo = New System.Windows.Forms.Button
+        Me.cmdSiguiente = New System.Windows.Forms.Button
+        Me.Tool1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.cmdAnterior = New System.Windows.Forms.Button
+        Me.cmdPrimero = New System.Windows.Forms.Button
+        Me.TxtMoneda1 = New TxtMoneda.TxtMoneda(Me.components)
+        Me.cmdReporte = New System.Windows.Forms.Button
+        Me.Label3 = New System.Windows.Forms.Label
+        Me.Label5 = New System.Windows.Forms.Label
+        Me.Label6 = New System.Windows.Forms.Label
+        Me.TxtConta1 = New TextConta.txtConta
+        Me.MonthCalendar2 = New System.Windows.Forms.MonthCalendar
+        Me.MonthCalendar1 = New System.Windows.Forms.MonthCalendar
+        Me.PictureBox2 = New System.Windows.Forms.PictureBox
+        Me.PictureBox1 = New System.Windows.Forms.PictureBox
+        Me.Fecha2 = New Fecha.Fecha
+        Me.Fecha1 = New Fecha.Fecha
+        Me.TextBox1 = New System.Windows.Forms.TextBox
+        Me.SuspendLayout()
+        '
+        'Label2
+        '
+        Me.Label2.BackColor = System.Drawing.Color.Transparent
+        Me.Label2.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label2.Location = New System.Drawing.Point(8, 64)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(160, 24)
+        Me.Label2.TabIndex = 22
+        Me.Label2.Text = "Label2"
+        Me.Label2.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'Label1
+        '
+        Me.Label1.BackColor = System.Drawing.Color.Transparent
+        Me.Label1.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label1.Location = New System.Drawing.Point(8, 32)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(160, 24)
+        Me.Label1.TabIndex = 20
+        Me.Label1.Text = "Label1"
+        Me.Label1.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'BottomRightColor
+        '
+        Me.BottomRightColor.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.BottomRightColor.Color = System.Drawing.SystemColors.Control
+        Me.BottomRightColor.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(238, Byte))
+        Me.BottomRightColor.ForeColor = System.Drawing.Color.Cyan
+        Me.BottomRightColor.Location = New System.Drawing.Point(733, 291)
+        Me.BottomRightColor.Name = "BottomRightColor"
+        Me.BottomRightColor.Size = New System.Drawing.Size(12, 12)
+        Me.BottomRightColor.TabIndex = 11
+        Me.BottomRightColor.Text = "ColorPicker1"
+        Me.BottomRightColor.TextDisplayed = False
+        '
+        'TopLeftColor
+        '
+        Me.TopLeftColor.Color = System.Drawing.SystemColors.Control
+        Me.TopLeftColor.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(238, Byte))
+        Me.TopLeftColor.ForeColor = System.Drawing.Color.Cyan
+        Me.TopLeftColor.Location = New System.Drawing.Point(0, 0)
+        Me.TopLeftColor.Name = "TopLeftColor"
+        Me.TopLeftColor.Size = New System.Drawing.Size(12, 12)
+        Me.TopLeftColor.TabIndex = 12
+        Me.TopLeftColor.Text = "ColorPicker1"
+        Me.TopLeftColor.TextDisplayed = False
+        '
+        'cmdEliminar
+        '
+        Me.cmdEliminar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdEliminar.BackColor = System.Drawing.Color.Transparent
+        Me.cmdEliminar.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdEliminar.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdEliminar.Location = New System.Drawing.Point(537, 112)
+        Me.cmdEliminar.Name = "cmdEliminar"
+        Me.cmdEliminar.Size = New System.Drawing.Size(96, 23)
+        Me.cmdEliminar.TabIndex = 4
+        Me.cmdEliminar.Text = "&Eliminar"
+        '
+        'cmdCancelar
+        '
+        Me.cmdCancelar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdCancelar.BackColor = System.Drawing.Color.Transparent
+        Me.cmdCancelar.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdCancelar.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdCancelar.Location = New System.Drawing.Point(537, 88)
+        Me.cmdCancelar.Name = "cmdCancelar"
+        Me.cmdCancelar.Size = New System.Drawing.Size(96, 23)
+        Me.cmdCancelar.TabIndex = 3
+        Me.cmdCancelar.Text = "&Cancelar"
+        '
+        'cmdModificar
+        '
+        Me.cmdModificar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdModificar.BackColor = System.Drawing.Color.Transparent
+        Me.cmdModificar.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdModificar.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdModificar.Location = New System.Drawing.Point(537, 40)
+        Me.cmdModificar.Name = "cmdModificar"
+        Me.cmdModificar.Size = New System.Drawing.Size(96, 23)
+        Me.cmdModificar.TabIndex = 1
+        Me.cmdModificar.Text = "&Modificar"
+        '
+        'cmdNuevo
+        '
+        Me.cmdNuevo.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdNuevo.BackColor = System.Drawing.Color.Transparent
+        Me.cmdNuevo.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdNuevo.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdNuevo.Location = New System.Drawing.Point(537, 16)
+        Me.cmdNuevo.Name = "cmdNuevo"
+        Me.cmdNuevo.Size = New System.Drawing.Size(96, 23)
+        Me.cmdNuevo.TabIndex = 0
+        Me.cmdNuevo.Text = "&Nuevo"
+        '
+        'cmdGrabar
+        '
+        Me.cmdGrabar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdGrabar.BackColor = System.Drawing.Color.Transparent
+        Me.cmdGrabar.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdGrabar.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdGrabar.Location = New System.Drawing.Point(537, 64)
+        Me.cmdGrabar.Name = "cmdGrabar"
+        Me.cmdGrabar.Size = New System.Drawing.Size(96, 23)
+        Me.cmdGrabar.TabIndex = 2
+        Me.cmdGrabar.Text = "&Grabar"
+        '
+        'cmdBuscar
+        '
+        Me.cmdBuscar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdBuscar.BackColor = System.Drawing.Color.Transparent
+        Me.cmdBuscar.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdBuscar.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdBuscar.Location = New System.Drawing.Point(632, 112)
+        Me.cmdBuscar.Name = "cmdBuscar"
+        Me.cmdBuscar.Size = New System.Drawing.Size(96, 23)
+        Me.cmdBuscar.TabIndex = 9
+        Me.cmdBuscar.Text = "&Buscar"
+        '
+        'cmdUltimo
+        '
+        Me.cmdUltimo.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdUltimo.BackColor = System.Drawing.Color.Transparent
+        Me.cmdUltimo.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdUltimo.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdUltimo.Location = New System.Drawing.Point(632, 88)
+        Me.cmdUltimo.Name = "cmdUltimo"
+        Me.cmdUltimo.Size = New System.Drawing.Size(96, 23)
+        Me.cmdUltimo.TabIndex = 8
+        Me.cmdUltimo.Text = "&Ultimo"
+        '
+        'cmdSiguiente
+        '
+        Me.cmdSiguiente.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdSiguiente.BackColor = System.Drawing.Color.Transparent
+        Me.cmdSiguiente.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdSiguiente.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdSiguiente.Location = New System.Drawing.Point(632, 64)
+        Me.cmdSiguiente.Name = "cmdSiguiente"
+        Me.cmdSiguiente.Size = New System.Drawing.Size(96, 23)
+        Me.cmdSiguiente.TabIndex = 7
+        Me.cmdSiguiente.Text = "&Siguiente"
+        '
+        'cmdAnterior
+        '
+        Me.cmdAnterior.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdAnterior.BackColor = System.Drawing.Color.Transparent
+        Me.cmdAnterior.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdAnterior.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdAnterior.Location = New System.Drawing.Point(632, 40)
+        Me.cmdAnterior.Name = "cmdAnterior"
+        Me.cmdAnterior.Size = New System.Drawing.Size(96, 23)
+        Me.cmdAnterior.TabIndex = 6
+        Me.cmdAnterior.Text = "&Anterior"
+        '
+        'cmdPrimero
+        '
+        Me.cmdPrimero.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdPrimero.BackColor = System.Drawing.Color.Transparent
+        Me.cmdPrimero.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdPrimero.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdPrimero.Location = New System.Drawing.Point(632, 16)
+        Me.cmdPrimero.Name = "cmdPrimero"
+        Me.cmdPrimero.Size = New System.Drawing.Size(96, 23)
+        Me.cmdPrimero.TabIndex = 5
+        Me.cmdPrimero.Text = "&Primero"
+        '
+        'TxtMoneda1
+        '
+        Me.TxtMoneda1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.TxtMoneda1.Location = New System.Drawing.Point(176, 96)
+        Me.TxtMoneda1.Name = "TxtMoneda1"
+        Me.TxtMoneda1.Size = New System.Drawing.Size(136, 20)
+        Me.TxtMoneda1.TabIndex = 15
+        Me.TxtMoneda1.Text = "TxtMoneda1"
+        Me.TxtMoneda1.TxtMonedaBase = "0"
+        Me.TxtMoneda1.TxtMonedaDecimales = Nothing
+        '
+        'cmdReporte
+        '
+        Me.cmdReporte.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdReporte.BackColor = System.Drawing.Color.Transparent
+        Me.cmdReporte.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.cmdReporte.ForeColor = System.Drawing.Color.SteelBlue
+        Me.cmdReporte.Location = New System.Drawing.Point(632, 136)
+        Me.cmdReporte.Name = "cmdReporte"
+        Me.cmdReporte.Size = New System.Drawing.Size(96, 23)
+        Me.cmdReporte.TabIndex = 25
+        Me.cmdReporte.Text = "&Reporte"
+        '
+        'Label3
+        '
+        Me.Label3.BackColor = System.Drawing.Color.Transparent
+        Me.Label3.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label3.Location = New System.Drawing.Point(16, 96)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(152, 20)
+        Me.Label3.TabIndex = 26
+        Me.Label3.Text = "Label3"
+        Me.Label3.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'Label5
+        '
+        Me.Label5.BackColor = System.Drawing.Color.Transparent
+        Me.Label5.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label5.Location = New System.Drawing.Point(16, 128)
+        Me.Label5.Name = "Label5"
+        Me.Label5.Size = New System.Drawing.Size(152, 24)
+        Me.Label5.TabIndex = 30
+        Me.Label5.Text = "Label5"
+        Me.Label5.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'Label6
+        '
+        Me.Label6.BackColor = System.Drawing.Color.Transparent
+        Me.Label6.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label6.Location = New System.Drawing.Point(320, 128)
+        Me.Label6.Name = "Label6"
+        Me.Label6.Size = New System.Drawing.Size(320, 24)
+        Me.Label6.TabIndex = 31
+        Me.Label6.Text = "Label6"
+        Me.Label6.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+        '
+        'TxtConta1
+        '
+        Me.TxtConta1.BackColor = System.Drawing.Color.White
+        Me.TxtConta1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.TxtConta1.Cuenta = "1"
+        Me.TxtConta1.Cursor = System.Windows.Forms.Cursors.IBeam
+        Me.TxtConta1.Location = New System.Drawing.Point(176, 128)
+        Me.TxtConta1.Mask = "##&##&##&##&###"
+        Me.TxtConta1.Name = "TxtConta1"
+        Me.TxtConta1.NivelCuenta = CType(1, Long)
+        Me.TxtConta1.ReadOnly = True
+        Me.TxtConta1.Reset = False
+        Me.TxtConta1.Size = New System.Drawing.Size(136, 20)
+        Me.TxtConta1.TabIndex = 32
+        Me.TxtConta1.Text = "txtconta1"
+        '
+        'MonthCalendar2
+        '
+        Me.MonthCalendar2.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.MonthCalendar2.BackColor = System.Drawing.Color.White
+        Me.MonthCalendar2.Location = New System.Drawing.Point(320, 64)
+        Me.MonthCalendar2.Name = "MonthCalendar2"
+        Me.MonthCalendar2.TabIndex = 285
+        Me.MonthCalendar2.TitleBackColor = System.Drawing.Color.DarkGreen
+        Me.MonthCalendar2.TitleForeColor = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(192, Byte), Integer))
+        Me.MonthCalendar2.TrailingForeColor = System.Drawing.SystemColors.AppWorkspace
+        Me.MonthCalendar2.Visible = False
+        '
+        'MonthCalendar1
+        '
+        Me.MonthCalendar1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.MonthCalendar1.BackColor = System.Drawing.Color.White
+        Me.MonthCalendar1.Location = New System.Drawing.Point(320, 32)
+        Me.MonthCalendar1.Name = "MonthCalendar1"
+        Me.MonthCalendar1.TabIndex = 284
+        Me.MonthCalendar1.TitleBackColor = System.Drawing.Color.DarkGreen
+        Me.MonthCalendar1.TitleForeColor = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(192, Byte), Integer))
+        Me.MonthCalendar1.TrailingForeColor = System.Drawing.SystemColors.AppWorkspace
+        Me.MonthCalendar1.Visible = False
+        '
+        'PictureBox2
+        '
+        Me.PictureBox2.BackColor = System.Drawing.Color.Transparent
+        Me.PictureBox2.Image = CType(resources.GetObject("PictureBox2.Image"), System.Drawing.Image)
+        Me.PictureBox2.Location = New System.Drawing.Point(296, 64)
+        Me.PictureBox2.Name = "PictureBox2"
+        Me.PictureBox2.Size = New System.Drawing.Size(32, 24)
+        Me.PictureBox2.TabIndex = 283
+        Me.PictureBox2.TabStop = False
+        '
+        'PictureBox1
+        '
+        Me.PictureBox1.BackColor = System.Drawing.Color.Transparent
+        Me.PictureBox1.Image = CType(resources.GetObject("PictureBox1.Image"), System.Drawing.Image)
+        Me.PictureBox1.Location = New System.Drawing.Point(296, 32)
+        Me.PictureBox1.Name = "PictureBox1"
+        Me.PictureBox1.Size = New System.Drawing.Size(32, 24)
+        Me.PictureBox1.TabIndex = 282
+        Me.PictureBox1.TabStop = False
+        '
+        'Fecha2
+        '
+        Me.Fecha2.BackColor = System.Drawing.Color.White
+        Me.Fecha2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Fecha2.Cursor = System.Windows.Forms.Cursors.IBeam
+        Me.Fecha2.FechaDate = New Date(1900, 1, 1, 0, 0, 0, 0)
+        Me.Fecha2.Location = New System.Drawing.Point(176, 64)
+        Me.Fecha2.MaxLength = 10
+        Me.Fecha2.Name = "Fecha2"
+        Me.Fecha2.ReadOnly = True
+        Me.Fecha2.Size = New System.Drawing.Size(120, 20)
+        Me.Fecha2.TabIndex = 281
+        Me.Fecha2.Text = ""
+        '
+        'Fecha1
+        '
+        Me.Fecha1.BackColor = System.Drawing.Color.White
+        Me.Fecha1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Fecha1.Cursor = System.Windows.Forms.Cursors.IBeam
+        Me.Fecha1.FechaDate = New Date(1900, 1, 1, 0, 0, 0, 0)
+        Me.Fecha1.Location = New System.Drawing.Point(176, 32)
+        Me.Fecha1.MaxLength = 10
+        Me.Fecha1.Name = "Fecha1"
+        Me.Fecha1.ReadOnly = True
+        Me.Fecha1.Size = New System.Drawing.Size(120, 20)
+        Me.Fecha1.TabIndex = 280
+        Me.Fecha1.Text = ""
+        '
+        'TextBox1
+        '
+        Me.TextBox1.Location = New System.Drawing.Point(176, 32)
+        Me.TextBox1.Name = "TextBox1"
+        Me.TextBox1.Size = New System.Drawing.Size(56, 20)
+        Me.TextBox1.TabIndex = 286
+        Me.TextBox1.Text = ""
+        '
+        'SaldoInicialFinanciero
+        '
+        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
+        Me.ClientSize = New System.Drawing.Size(744, 302)
+        Me.Controls.Add(Me.Fecha1)
+        Me.Controls.Add(Me.MonthCalendar2)
+        Me.Controls.Add(Me.MonthCalendar1)
+        Me.Controls.Add(Me.PictureBox2)
+        Me.Controls.Add(Me.PictureBox1)
+        Me.Controls.Add(Me.Fecha2)
+        Me.Controls.Add(Me.TxtConta1)
+        Me.Controls.Add(Me.TxtMoneda1)
+        Me.Controls.Add(Me.Label5)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.cmdReporte)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.BottomRightColor)
+        Me.Controls.Add(Me.TopLeftColor)
+        Me.Controls.Add(Me.cmdEliminar)
+        Me.Controls.Add(Me.cmdCancelar)
+        Me.Controls.Add(Me.cmdModificar)
+        Me.Controls.Add(Me.cmdNuevo)
+        Me.Controls.Add(Me.cmdGrabar)
+        Me.Controls.Add(Me.cmdBuscar)
+        Me.Controls.Add(Me.cmdUltimo)
+        Me.Controls.Add(Me.cmdSiguiente)
+        Me.Controls.Add(Me.cmdAnterior)
+        Me.Controls.Add(Me.cmdPrimero)
+        Me.Controls.Add(Me.Label6)
+        Me.Controls.Add(Me.TextBox1)
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.KeyPreview = True
+        Me.Name = "SaldoInicialFinanciero"
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "Saldo Inicial del Estado Financiero"
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class
