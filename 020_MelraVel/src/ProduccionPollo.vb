@@ -4,7 +4,7 @@ Imports System.Globalization
 Public Class ProduccionPollo
     'Inicialización de Objetos
     Private funcion As New Funcion.Funcion
-    Private auditoria As New VelneLin.Auditoria
+    Private auditoria As New SentAuditoria.Auditoria
 
     Private ser As New BD.ABD
     Private sqlc As SqlConnection
