@@ -660,7 +660,7 @@ Public Class FormulaFabrica
 
         Try
             sql = ""
-            sql = "UPDATE PRODUCCIONFORMULA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
+            sql = "UPDATE PRODUCCIONFORMULAFABRICA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
@@ -690,7 +690,7 @@ Public Class FormulaFabrica
 
         Try
             sql = ""
-            sql = "UPDATE PRODUCCIONFORMULAFABRICA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
+            sql = "UPDATE PRODUCCIONFORMULA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
