@@ -11,6 +11,7 @@ Imports System.ComponentModel
 Public Class Complemento
 
     Dim SentComplemento As New SentComplemento.SentComplemento
+    Dim sentFuncion As New Funcion.Funcion
     ''' <summary>
     ''' When True, the next VerificarDatos reloads ds.
     ''' </summary>

@@ -70,14 +70,14 @@ Public Class InfContratoPorProveedor
     End Sub
 
     ''' <summary>
-    ''' Reads OndaNet.xml next to the executing assembly. Under configuration/Usuario, an "add"
+    ''' Reads ElriVo.xml next to the executing assembly. Under configuration/Usuario, an "add"
     ''' entry keyed by the form name holds "1" for maximised; any other value gives Normal. Keys
     ''' "&lt;form name&gt;Color1" and "&lt;form name&gt;Color2" hold the gradient colour names.
     ''' </summary>
     Private Sub Configuraciones()
 
         Dim ArchivoXML As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-        Dim appinfo As New System.IO.FileInfo(System.IO.Path.GetDirectoryName(ArchivoXML.Location) & "\OndaNet.xml")
+        Dim appinfo As New System.IO.FileInfo(System.IO.Path.GetDirectoryName(ArchivoXML.Location) & "\ElriVo.xml")
         Dim vDocumentMain As New System.Xml.XmlDocument
         vDocumentMain.Load(appinfo.FullName)
 
@@ -123,7 +123,7 @@ Public Class InfContratoPorProveedor
     Private Sub _Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
         Dim ArchivoXML As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-        Dim appinfo As New System.IO.FileInfo(System.IO.Path.GetDirectoryName(ArchivoXML.Location) & "\OndaNet.xml")
+        Dim appinfo As New System.IO.FileInfo(System.IO.Path.GetDirectoryName(ArchivoXML.Location) & "\ElriVo.xml")
         Dim vDocumentMain As New System.Xml.XmlDocument
         vDocumentMain.Load(appinfo.FullName)
 

@@ -58,7 +58,7 @@ Public Class InfFlujoActual
         Refresh()
     End Sub
     ''' <summary>
-    ''' Restores window state and gradient colours from OndaNet.xml next to the executing assembly,
+    ''' Restores window state and gradient colours from ElriVo.xml next to the executing assembly,
     ''' matching add entries under configuration/Usuario by this form's Name. A missing file,
     ''' section or key attribute throws out of the Load handler.
     ''' </summary>
@@ -67,7 +67,7 @@ Public Class InfFlujoActual
         Dim rutaAplicacion As String = Proceso.Location
         Dim directorioTrabajo As String = rutaAplicacion
         directorioTrabajo = System.IO.Path.GetDirectoryName(rutaAplicacion)
-        Dim Config As System.IO.FileInfo = New System.IO.FileInfo(directorioTrabajo & "\OndaNet.xml")
+        Dim Config As System.IO.FileInfo = New System.IO.FileInfo(directorioTrabajo & "\ElriVo.xml")
         Dim xmDoc As XmlDocument = New XmlDocument
         Dim a As XmlNode
         xmDoc.Load(Config.FullName)
@@ -92,7 +92,7 @@ Public Class InfFlujoActual
         Dim rutaAplicacion As String = Proceso.Location
         Dim directorioTrabajo As String = rutaAplicacion
         directorioTrabajo = System.IO.Path.GetDirectoryName(rutaAplicacion)
-        Dim Config As System.IO.FileInfo = New System.IO.FileInfo(directorioTrabajo & "\OndaNet.xml")
+        Dim Config As System.IO.FileInfo = New System.IO.FileInfo(directorioTrabajo & "\ElriVo.xml")
         Dim xmDoc As XmlDocument = New XmlDocument
         Dim a As XmlNode
         xmDoc.Load(Config.FullName)

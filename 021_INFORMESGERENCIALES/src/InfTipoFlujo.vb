@@ -54,7 +54,7 @@ Public Class InfTipoFlujo
         Dim path As String = aEnsamblado.Location
         Dim directorio As String = System.IO.Path.GetDirectoryName(path)
 
-        Dim appEXE As New System.IO.FileInfo(directorio & "\OndaNet.xml")
+        Dim appEXE As New System.IO.FileInfo(directorio & "\ElriVo.xml")
         Dim myXmlDoc As New XmlDocument
         myXmlDoc.Load(appEXE.FullName)
 
@@ -95,7 +95,7 @@ Public Class InfTipoFlujo
         Dim path As String = aEnsamblado.Location
         Dim directorio As String = System.IO.Path.GetDirectoryName(path)
 
-        Dim appEXE As New System.IO.FileInfo(directorio & "\OndaNet.xml")
+        Dim appEXE As New System.IO.FileInfo(directorio & "\ElriVo.xml")
         Dim myXmlDoc As New XmlDocument
         myXmlDoc.Load(appEXE.FullName)
 

@@ -1,0 +1,24 @@
+Option Strict On
+Option Explicit On
+
+Namespace My
+
+    'NOTA: este archivo se genera automáticamente; no lo modifique directamente.
+    'Para realizar cambios, use el Diseñador de proyectos (Propiedades del proyecto, panel Aplicación).
+    Partial Friend Class MyApplication
+
+        <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+        Public Sub New()
+            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+            Me.IsSingleInstance = False
+            Me.EnableVisualStyles = True
+            Me.SaveMySettingsOnExit = False
+            Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+        End Sub
+
+        <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.INFORMESGERENCIALES.Madre
+        End Sub
+    End Class
+End Namespace
