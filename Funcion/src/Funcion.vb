@@ -142,9 +142,10 @@ Public Class Funcion
 End Class
 
 Public Class Sistema
-    ' The folder of the running program, with a closing "\" when conBarra is True.
+    ' The folder of the running program (its application domain's base), with a closing "\" when
+    ' conBarra is True.
     Public Function AppPath(ByVal conBarra As Boolean) As String
-        Return Application.StartupPath & If(conBarra, "\", "")
+        Return AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c) & If(conBarra, "\", "")
     End Function
 End Class
 
