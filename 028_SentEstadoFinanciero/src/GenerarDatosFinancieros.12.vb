@@ -212,7 +212,7 @@ Partial Public Class GenerarDatosFinancieros
                        ByVal condiciones As String) As String
 
 
-        Dim cmd As SqlCommand = cnn.CreateCommand()
+        Dim cmd As New SqlCommand
         ser = New BD.ABD
         cnn = New SqlConnection
         cnn = ser.Abrir

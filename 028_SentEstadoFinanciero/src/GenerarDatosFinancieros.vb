@@ -7,7 +7,7 @@ Partial Public Class GenerarDatosFinancieros
 
     Dim sql, sql1 As String
     Dim sentFuncion As New Funcion.Funcion
-    Dim cmd As SqlCommand
+    Dim cmd As New SqlCommand
     Dim ds As DataSet
     Dim dr As SqlDataReader
     Dim da As SqlDataAdapter

@@ -645,6 +645,10 @@ Public Class Traductor
                    Not String.Equals(f.Tabla, calificador, StringComparison.OrdinalIgnoreCase) Then Continue For
                 For Each col In f.Columnas
                     If String.Equals(col.Nombre, nombre, StringComparison.OrdinalIgnoreCase) Then
+                        ' A bare name that two tables of the same FROM have is ambiguous, as in SQL Server.
+                        If calificador Is Nothing AndAlso a.Fuentes.Any(Function(o) o IsNot f AndAlso o.Columnas.Any(Function(k) String.Equals(k.Nombre, nombre, StringComparison.OrdinalIgnoreCase))) Then
+                            Throw New ErrorSql(209, "Ambiguous column name '" & nombre & "'.")
+                        End If
                         Return New Expr(Q(f.Alias) & "." & Q(col.SqlNombre), col.Tipo)
                     End If
                 Next
