@@ -11,8 +11,8 @@ Public Class ProgramaTests
         madre.Show()
         Try
             Dim abiertas As New List(Of Form)
-            For Each menu As MenuItem In madre.MainMenu1.MenuItems
-                For Each item As MenuItem In menu.MenuItems
+            For Each menu As MenuItem In madre.MainMenu1.MenuItems.Cast(Of MenuItem).ToList()
+                For Each item As MenuItem In menu.MenuItems.Cast(Of MenuItem).ToList()
                     item.PerformClick()
                     Application.DoEvents()
                     abiertas.Add(madre.MdiChildren.Single(Function(f) Not abiertas.Contains(f)))

@@ -175,7 +175,7 @@ Public Class SentComplemento
                                         "f.FECGRA, 108) AS FECGRA  FROM FLUJODEDATOS F INNER JOIN TIPOFLUJODET TF " & _
                                         "ON TF.CODTIPOFLUJODET = F.CODTIPOFLUJODET WHERE F.codTipoflujodet = " & _
                                         codTipoflujodet & "  and ANIO = " & Anio & " AND  MES = @mes" & _
-                                        " AND f.CODEMPRESA = " & codempresa & "  AND COMPLEMENTO = 1 ", cnn)
+                                        " AND f.CODEMPRESA = " & codempresa & "  AND f.COMPLEMENTO = 1 ", cnn)
         da.SelectCommand.Parameters.AddWithValue("@mes", mes)
         ds = New DataSet
 

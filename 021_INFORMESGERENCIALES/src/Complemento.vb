@@ -421,7 +421,7 @@ Public Class Complemento
     End Sub
 
     Private Sub Buscar()
-        Buscar_Tabla("FLUJODEDATOS f inner join tipoflujodet tf on tf.CODTIPOFLUJODET = f.CODTIPOFLUJODET", "tf.destipoflujodet", "f.CODTIPOFLUJODET", "str(ANIO) + ' - ' + ltrim(str(MES))", "Buscar Complemento del Flujo de Caja", "Complemento = 1 and f.codempresa = ", "", "", "f.FECGRA", "Fecha de Grabación", "totalcalculado", "Complemento", "", "", "", "", "")
+        Buscar_Tabla("FLUJODEDATOS f inner join tipoflujodet tf on tf.CODTIPOFLUJODET = f.CODTIPOFLUJODET", "tf.destipoflujodet", "f.CODTIPOFLUJODET", "str(ANIO) + ' - ' + ltrim(str(MES))", "Buscar Complemento del Flujo de Caja", "f.Complemento = 1 and f.codempresa = ", "", "", "f.FECGRA", "Fecha de Grabación", "totalcalculado", "Complemento", "", "", "", "", "")
         ' Campo_clave_tablas is 0 when nothing was picked. Otherwise Campo_numero_tablas holds the
         ' year and month text parsed by AsignarDataBindsBuscar.
         If Campo_clave_tablas <> 0 Then
