@@ -679,6 +679,9 @@ Public Class Traductor
     End Function
 
     Private Function Binaria(op As BinaryExpressionType, x As Expr, y As Expr) As Expr
+        ' Text against a number takes the number's type (T-SQL's data type precedence).
+        If x.EsTexto AndAlso y.EsNumero Then x = New Expr(Num(x), y.Tipo)
+        If y.EsTexto AndAlso x.EsNumero Then y = New Expr(Num(y), x.Tipo)
         Select Case op
             Case BinaryExpressionType.Add
                 If (x.EsTexto AndAlso (y.EsTexto OrElse y.Tipo Is Nothing)) OrElse (y.EsTexto AndAlso x.Tipo Is Nothing) Then
