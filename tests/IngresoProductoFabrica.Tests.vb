@@ -1,6 +1,7 @@
 Imports Xunit
 
 Public Class IngresoProductoFabricaTests
+    Inherits Produccion
     Const Empresa As Long = 902, Comprobante As Long = 9002
 
     ' The receipt takes the workstation's next free number, records the lines, moves the
@@ -35,5 +36,13 @@ Public Class IngresoProductoFabricaTests
         Dim stock = Sql("SELECT CODPRODUCTO, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = 1 AND CODPRODUCTO IN (90201, 90202) ORDER BY CODPRODUCTO")
         Assert.Equal({90201D, 15.5D, 10D, DBNull.Value}, stock.Rows(0).ItemArray)
         Assert.Equal({90202D, 3D, 0D, #12/31/2023#}, stock.Rows(1).ItemArray)
+    End Sub
+
+    ' Against a factory order (see Produccion.vb), and the order's products with its voucher type and number.
+    <Fact>
+    Public Sub IngresoCantidadesConsultasYBaja()
+        Dim ingreso As New SentIngresoProductoFabrica.IngresoProductoFabrica
+        CicloIngreso(ingreso, Empresa, 9021, "ORDENPRODUCCIONFABRICA", "ORDENPRODUCCIONDETALLEFABRICA")
+        Assert.Equal({90210D, 9021D, "7"}, ingreso.ProductoDatos(9021).Rows(0).ItemArray)
     End Sub
 End Class
