@@ -541,6 +541,7 @@ Public Class DevolucionCompra
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
+            ser.Cerrar(sqlc)
         End Try
         Return 0
     End Function
