@@ -560,7 +560,11 @@ Public Class Traductor
             Dim b = CType(e, BinaryExpression)
             Return Binaria(b.BinaryExpressionType, Escalar(b.FirstExpression, amb), Escalar(b.SecondExpression, amb))
         ElseIf TypeOf e Is FunctionCall Then
-            Return Funcion(CType(e, FunctionCall), amb)
+            Dim r = Funcion(CType(e, FunctionCall), amb)
+            ' An aggregate of outer columns only is the outer query's (T-SQL); SQLite takes it there
+            ' when it stands alone in a subquery of its own.
+            If AgregadoExterno(CType(e, FunctionCall), amb) Then Return New Expr("(SELECT " & r.Sql & ")", r.Tipo)
+            Return r
         ElseIf TypeOf e Is LeftFunctionCall Then
             Dim p = CType(e, LeftFunctionCall).Parameters
             Return New Expr("t_left(" & Txt(Escalar(p(0), amb)) & ", " & Escalar(p(1), amb).Sql & ")", Tipo.Texto)
@@ -658,6 +662,23 @@ Public Class Traductor
             Throw New ErrorSql(4104, "The multi-part identifier """ & String.Join(".", ids.Select(Function(i) i.Value)) & """ could not be bound.")
         End If
         Throw New ErrorSql(207, "Invalid column name '" & nombre & "'.")
+    End Function
+
+    Private Class Referencias
+        Inherits TSqlFragmentVisitor
+        Public Lista As New List(Of ColumnReferenceExpression)
+        Public Overrides Sub Visit(c As ColumnReferenceExpression)
+            Lista.Add(c)
+        End Sub
+    End Class
+
+    Private Shared Function AgregadoExterno(f As FunctionCall, amb As Ambito) As Boolean
+        If amb.Padre Is Nothing OrElse Not {"SUM", "AVG", "MAX", "MIN", "COUNT", "COUNT_BIG"}.Contains(f.FunctionName.Value.ToUpperInvariant()) Then Return False
+        Dim v As New Referencias
+        For Each p In f.Parameters : p.Accept(v) : Next
+        Return v.Lista.Count > 0 AndAlso v.Lista.All(Function(c) c.MultiPartIdentifier IsNot Nothing AndAlso Not amb.Fuentes.Any(
+            Function(k) (c.MultiPartIdentifier.Count = 1 OrElse {k.Alias, k.Tabla}.Contains(c.MultiPartIdentifier(c.MultiPartIdentifier.Count - 2).Value, StringComparer.OrdinalIgnoreCase)) AndAlso
+                        k.Columnas.Any(Function(col) String.Equals(col.Nombre, Ultimo(c.MultiPartIdentifier), StringComparison.OrdinalIgnoreCase))))
     End Function
 
     ' A number from an expression that may be text: T-SQL converts text to the number's type.
