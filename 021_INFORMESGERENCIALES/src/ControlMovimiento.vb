@@ -73,10 +73,10 @@ Public Class ControlMovimiento
                         Me.WindowState = FormWindowState.Normal
                     End If
                 End If
-                If node.Attributes.GetNamedItem("key").Value = "MadreColor1" Then
+                If node.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color1" Then
                     Me.TopLeftColor.Color = Color.FromName(node.Attributes.GetNamedItem("value").Value.ToString)
                 End If
-                If node.Attributes.GetNamedItem("key").Value = "MadreColor2" Then
+                If node.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color2" Then
                     Me.BottomRightColor.Color = Color.FromName(node.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If

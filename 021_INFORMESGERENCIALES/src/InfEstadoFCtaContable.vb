@@ -99,11 +99,11 @@ Partial Public Class InfEstadoFCtaContable
                         Me.WindowState = FormWindowState.Normal
                     End If
                 End If
-                ' Colours are read from the keys MadreColor1 and MadreColor2.
-                If nod.Attributes.GetNamedItem("key").Value = "MadreColor1" Then
+                ' Colours are read from the keys _Closing writes: the form name and Color1 or Color2.
+                If nod.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color1" Then
                     Me.TopLeftColor.Color = Color.FromName(nod.Attributes.GetNamedItem("value").Value.ToString)
                 End If
-                If nod.Attributes.GetNamedItem("key").Value = "MadreColor2" Then
+                If nod.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color2" Then
                     Me.BottomRightColor.Color = Color.FromName(nod.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If

@@ -30,7 +30,7 @@ Public Class InformeDetalladoFujoCaja
             TextBox1.Text = TextBox1.Text & vbCrLf
 
             If FlatCheckBox1.Checked Then
-                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS NORMALES%' --", "", EmpCodigo)
+                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS NORMALES%' AND ''", "", EmpCodigo)
                 valor = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", infDetalle, EmpCodigo)
 
                 Dim nFunciones As New Funcion.Sistema
@@ -65,7 +65,7 @@ Public Class InformeDetalladoFujoCaja
             End If
 
             If FlatCheckBox2.Checked Then
-                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS EXCEPCIONALES%' --", "", EmpCodigo)
+                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS EXCEPCIONALES%' AND ''", "", EmpCodigo)
                 valor = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", infDetalle, EmpCodigo)
 
                 '******************************************
@@ -103,7 +103,7 @@ Public Class InformeDetalladoFujoCaja
             End If
 
             If FlatCheckBox3.Checked Then
-                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%SALIDAS NORMALES%' --", "", EmpCodigo)
+                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%SALIDAS NORMALES%' AND ''", "", EmpCodigo)
                 valor = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", infDetalle, EmpCodigo)
 
                 '******************************************
@@ -140,7 +140,7 @@ Public Class InformeDetalladoFujoCaja
             End If
 
             If FlatCheckBox4.Checked Then
-                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%GASTOS OPERATIVO%' --", "", EmpCodigo)
+                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%GASTOS OPERATIVO%' AND ''", "", EmpCodigo)
                 valor = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", infDetalle, EmpCodigo)
 
 
@@ -177,7 +177,7 @@ Public Class InformeDetalladoFujoCaja
             End If
 
             If FlatCheckBox5.Checked Then
-                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%Salidas Excepciona%' --", "", EmpCodigo)
+                infDetalle = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%Salidas Excepciona%' AND ''", "", EmpCodigo)
                 valor = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", infDetalle, EmpCodigo)
 
 

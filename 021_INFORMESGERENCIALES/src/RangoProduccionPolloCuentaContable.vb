@@ -380,7 +380,7 @@ Public Class RangoProduccionPolloCuentaContable
         End If
 
         If KeyAscii = 42 Then
-            Mensaje(Fecha1.Mensaje)
+            Mensaje(Fecha3.Mensaje)
         End If
 
     End Sub
@@ -394,7 +394,7 @@ Public Class RangoProduccionPolloCuentaContable
         End If
 
         If KeyAscii = 42 Then
-            Mensaje(Fecha2.Mensaje)
+            Mensaje(Fecha4.Mensaje)
         End If
 
     End Sub
@@ -408,7 +408,7 @@ Public Class RangoProduccionPolloCuentaContable
         End If
 
         If KeyAscii = 42 Then
-            Mensaje(Fecha2.Mensaje)
+            Mensaje(Fecha5.Mensaje)
         End If
 
     End Sub
@@ -422,7 +422,7 @@ Public Class RangoProduccionPolloCuentaContable
         End If
 
         If KeyAscii = 42 Then
-            Mensaje(Fecha2.Mensaje)
+            Mensaje(Fecha6.Mensaje)
         End If
 
     End Sub

@@ -88,8 +88,10 @@ Public Class Informes
     ' Campo8 the total it belongs to ("TOTAL DISPONIBLE" or "TOTAL SALIDAS");
     ' Numero1-12 the months of FLUJODEDATOS (calculated and complements), Numero13 the year;
     ' Numero25, 27 .. 47 the inflows of each month and Numero26, 28 .. 48 the outflows (the same
-    ' on every row); Numero49-60 the opening balance of each month (SALDOINICIAL, then MES2 to
-    ' MES12 of FLUJOCAJAINICIAL, as TipoFlujoCaja.ProcesarSaldos leaves them).
+    ' on every row); Numero49 the year's opening balance and Numero50-60 how much each of January
+    ' to November moved it, so that their running sums give each month's opening balance, as the
+    ' screens' Excel exports add them up (the openings are SALDOINICIAL, then MES2 to MES12 of
+    ' FLUJOCAJAINICIAL, as TipoFlujoCaja.ProcesarSaldos leaves them).
     ' The projection takes the previous year's amounts times (1 + PROYECTA / 100) of the year's
     ' FLUJOCAJAINICIAL row, and its month openings follow from SALDOINICIAL and the projected
     ' months. "Cabecera": Campo1 title, Campo2 year, Campo3 the title-on-every-page flag.
@@ -154,7 +156,7 @@ Public Class Informes
             For mes As Integer = 1 To 12
                 fila("Numero" & (23 + 2 * mes)) = entradas(mes)
                 fila("Numero" & (24 + 2 * mes)) = salidas(mes)
-                fila("Numero" & (48 + mes)) = saldos(mes)
+                fila("Numero" & (48 + mes)) = saldos(mes) - If(mes > 1, saldos(mes - 1), 0)
             Next
         Next
 
@@ -488,7 +490,16 @@ Public Class Informes
     Private Function Grupos(ByVal codEmpresa As Long, ByVal fechaDesde As String, ByVal fechaHasta As String) As Dictionary(Of String, Decimal())
         Dim saldos As New Dictionary(Of String, Decimal())
         Dim orden As DataTable = Llenar(New DataSet, "Orden", "SELECT ACTIVO, PATRIMONIO, PASIVO, INGRESOS, EGRESOS, RESULTADO FROM ORDENPLANDECUENTAS WHERE CODEMPRESA = @CODEMPRESA", "@CODEMPRESA", codEmpresa)
-        Dim cuentasPeriodo As DataTable = Cuentas(New DataSet, codEmpresa, fechaDesde, fechaHasta, 0)
+        ' Every account of the plan: one with an opening balance and no movement in the period
+        ' still counts. Numero1 its opening balances (as in Cuentas), Numero4 debit minus credit.
+        Dim cuentasPeriodo As DataTable = Llenar(New DataSet, "Cuentas", _
+               "SELECT RTRIM(P.NUMPLANCUENTA) AS Campo1, " & _
+               "ISNULL((SELECT SUM(S.SALDOINICIAL) FROM SALDOINICIALFINANCIERO S WHERE S.CODPLANCUENTA = P.CODPLANCUENTA " & _
+               "AND S.CODEMPRESA = @CODEMPRESA AND S.INICIOPERIODO < @HASTA AND S.FINPERIODO >= @DESDE), 0) AS Numero1, " & _
+               "ISNULL((SELECT SUM(ISNULL(D.IMPORTEDEBE, 0) - ISNULL(D.IMPORTEHABER, 0)) FROM MOVIFINANCIERO M " & _
+               "INNER JOIN MOVIFINANCIERODET D ON D.CODFINANCIERO = M.CODFINANCIERO " & LibroPeriodo & "AND D.CODPLANCUENTA = P.CODPLANCUENTA), 0) AS Numero4 " & _
+               "FROM PLANCUENTAS P WHERE P.CODEMPRESA = @CODEMPRESA", _
+               "@CODEMPRESA", codEmpresa, "@DESDE", Desde(fechaDesde), "@HASTA", Hasta(fechaHasta))
         Dim prefijo As String
         Dim movimiento As Decimal
 
