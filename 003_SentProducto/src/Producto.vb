@@ -173,7 +173,7 @@ Public Class Producto
             If direccionImagen <> "" Then
 
                 file = New FileStream(direccionImagen, FileMode.Open)
-                ReDim datos(file.Length)
+                ReDim datos(file.Length - 1)
                 file.Read(datos, 0, file.Length)
                 sql = ""
 
@@ -339,7 +339,7 @@ Public Class Producto
             If direccionImagen <> "" Then
 
                 file = New FileStream(direccionImagen, FileMode.Open)
-                ReDim datos(file.Length)
+                ReDim datos(file.Length - 1)
                 file.Read(datos, 0, file.Length)
                 sql = ""
 

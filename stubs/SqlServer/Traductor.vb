@@ -723,7 +723,10 @@ Public Class Traductor
         If x.Tipo Is Nothing Then Return x.Sql
         If Not explicito AndAlso Compatible(x.Tipo, t) Then Return x.Sql
         If explicito AndAlso x.Tipo.ToString() = t.ToString() Then Return x.Sql
-        Return "t_conv(" & x.Sql & ", '" & x.Tipo.ToString() & "', '" & t.ToString() & "', " & estilo & ")"
+        Dim c = "t_conv(" & x.Sql & ", '" & x.Tipo.ToString() & "', '" & t.ToString() & "', " & estilo & ")"
+        ' An empty blob a function returns reaches SQLite as NULL: zeroblob(0) puts it back.
+        If t.Nombre = "VARBINARY" Then c = "coalesce(" & c & ", CASE WHEN " & x.Sql & " IS NOT NULL THEN zeroblob(0) END)"
+        Return c
     End Function
 
     Private Shared Function Compatible(de As Tipo, a As Tipo) As Boolean
