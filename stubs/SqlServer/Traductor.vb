@@ -410,7 +410,13 @@ Public Class Traductor
                 End If
                 If x Is Nothing Then
                     If amb Is Nothing Then
-                        If TypeOf o.Expression Is IntegerLiteral Then x = New Expr(CType(o.Expression, IntegerLiteral).Value, Nothing) Else Throw NoSoportado(o)
+                        If TypeOf o.Expression Is IntegerLiteral Then
+                            x = New Expr(CType(o.Expression, IntegerLiteral).Value, Nothing)
+                        Else
+                            Dim k = PosicionEnUnion(qe, o.Expression)
+                            If k < 0 Then Throw NoSoportado(o)
+                            x = New Expr(CStr(k + 1), Nothing)
+                        End If
                     Else
                         x = Escalar(o.Expression, amb)
                     End If
@@ -425,6 +431,23 @@ Public Class Traductor
             r.Sql &= " LIMIT " & Escalar(t.Expression, amb).Sql
         End If
         Return r
+    End Function
+
+    ' An ORDER BY expression of a UNION that repeats an item of the first query's select list (as
+    ' SQL Server allows): that item's position, -1 when none.
+    Private Shared Function PosicionEnUnion(qe As QueryExpression, e As ScalarExpression) As Integer
+        While TypeOf qe Is BinaryQueryExpression OrElse TypeOf qe Is QueryParenthesisExpression
+            qe = If(TypeOf qe Is BinaryQueryExpression, CType(qe, BinaryQueryExpression).FirstQueryExpression, CType(qe, QueryParenthesisExpression).QueryExpression)
+        End While
+        Dim qs = TryCast(qe, QuerySpecification)
+        If qs Is Nothing Then Return -1
+        Dim texto = Function(f As TSqlFragment) String.Concat(Enumerable.Range(f.FirstTokenIndex, f.LastTokenIndex - f.FirstTokenIndex + 1).
+            Where(Function(i) f.ScriptTokenStream(i).TokenType <> TSqlTokenType.WhiteSpace).Select(Function(i) f.ScriptTokenStream(i).Text.ToUpperInvariant()))
+        For k = 0 To qs.SelectElements.Count - 1
+            Dim s = TryCast(qs.SelectElements(k), SelectScalarExpression)
+            If s IsNot Nothing AndAlso texto(s.Expression) = texto(e) Then Return k
+        Next
+        Return -1
     End Function
 
     ' A member of UNION: SQLite takes no ORDER BY or LIMIT inside one, so such a member is wrapped.
