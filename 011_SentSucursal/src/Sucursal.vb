@@ -216,8 +216,7 @@ Public Class Sucursal
         sql = "SELECT (RTRIM(Z.DESZONA)+' / '+RTRIM(P.DESPAIS)+' / '+RTRIM(D.DESDEPARTAMENTO)+' / '+RTRIM(C.DESCIUDAD)) AS DESCRIPCION, Z.CODZONA AS CODIGO FROM ZONA Z INNER JOIN CIUDAD C ON Z.CODCIUDAD = C.CODCIUDAD" & _
                             " INNER JOIN DEPARTAMENTO D ON C.CODDEPARTAMENTO = D.CODDEPARTAMENTO " & _
                             " INNER JOIN PAIS P ON D.CODPAIS = P.CODPAIS" & _
-                            " LEFT OUTER JOIN SUCURSAL SP ON SP.CODSUCURSAL = CODSUCURSALPERTENECE " & _
-                            "WHERE Z.CODEMPRESA = " & codEmpresa & " ORDER BY Z.DESZONA"
+                            " WHERE Z.CODEMPRESA = " & codEmpresa & " ORDER BY Z.DESZONA"
 
         Try
             cmd.Connection = sqlc
