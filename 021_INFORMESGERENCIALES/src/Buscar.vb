@@ -546,7 +546,7 @@ Partial Friend Class Buscar
         For Each xnSalir In XmlDoc.Item("configuration").Item("Usuario")
             If xnSalir.Name = "add" Then
                 ' Stores "1" when maximized and "0" otherwise.
-                If xnSalir.Attributes.GetNamedItem("key").Value = "BuscarEstado" Then
+                If xnSalir.Attributes.GetNamedItem("key").Value = "Buscar" Then
                     If Me.WindowState = FormWindowState.Maximized Then
                         xnSalir.Attributes.GetNamedItem("value").Value = "1"
                     Else

@@ -190,7 +190,7 @@ Partial Public Class ContratoAlquileresOtros
                 dtDetalle.Rows(0)("CUOTA") = TxtMoneda8.TxtMonedaBase
                 montoporind = montoporind + diferencia
             ElseIf putear > CDec(TxtMoneda2.TxtMonedaBase) Then
-                diferencia = Math.Round(montoporind - TxtMoneda7.TxtMonedaBase, canDecimales)
+                diferencia = Math.Round(montoporind - TxtMoneda2.TxtMonedaBase, canDecimales)
                 ' codigo holds the instalment count, so codigo - 1 is the last row. An excess is
                 ' taken off the last instalment rather than the first.
                 dtDetalle.Rows(codigo - 1)("CUOTA") = dtDetalle.Rows(codigo - 1)("CUOTA") - diferencia

@@ -303,7 +303,7 @@ Public Class SaldoInicialFinanciero
         If cmdGrabar.Text = "&Grabar"  Then
             ' The amount is sent from TxtMonedaBase, the unformatted value, not from the displayed
             ' text.
-            If f.Insertar(Fecha1.Text, Fecha2.Text, TxtConta1.Text, TxtMoneda1.TxtMonedaBase, CStr(UsuCodigo), CStr(EmpCodigo)) Then
+            If f.Insertar(Fecha1.Text, Fecha2.Text, TxtConta1.Tag, TxtMoneda1.TxtMonedaBase, CStr(UsuCodigo), CStr(EmpCodigo)) Then
                 Mensaje("Registro guardado correctamente")
             Else
                 Mensaje("El registro no se ha guardado")
@@ -314,7 +314,7 @@ Public Class SaldoInicialFinanciero
         Else
             ' Updates the row whose key is in TextBox1.Tag, which is either the last record
             ' browsed to or the last one found by Buscar.
-            res = f.Modificar(CInt(TextBox1.Tag), Fecha1.FechaCadena, Fecha2.FechaCadena, TxtConta1.Text, TxtMoneda1.TxtMonedaBase, UsuCodigo, EmpCodigo)
+            res = f.Modificar(CInt(TextBox1.Tag), Fecha1.FechaCadena, Fecha2.FechaCadena, TxtConta1.Tag, TxtMoneda1.TxtMonedaBase, UsuCodigo, EmpCodigo)
             If res Then
                 Mensaje("Registro Modificado")
             Else
@@ -446,8 +446,10 @@ Public Class SaldoInicialFinanciero
         Fecha1.DataBindings.Add(New Binding("Text", DsMover, "Table.INICIO"))
         Fecha2.DataBindings.Add(New Binding("Text", DsMover, "Table.FIN"))
         TxtMoneda1.DataBindings.Add(New Binding("Text", DsMover, "Table.SALDOINICIAL"))
-        TxtConta1.DataBindings.Add(New Binding("Tag", DsMover, "Table.NUMPLANCUENTA"))
         TxtConta1.DataBindings.Add(New Binding("Text", DsMover, "Table.NUMPLANCUENTA"))
+        ' Tag holds the account's key (CODPLANCUENTA), as after validation or lookup; Grabar
+        ' passes it.
+        TxtConta1.Tag = funcion.Validar_Tabla("CODPLANCUENTA", "PLANCUENTAS", "NUMPLANCUENTA", TxtConta1.Cuenta, CStr(EmpCodigo))
         Label6.DataBindings.Add(New Binding("Text", DsMover, "Table.DESPLANCUENTA"))
         ' A Tag of 0 means the record has no account, so the mask is reset. Otherwise SetText
         ' reformats the number to the mask.
@@ -473,8 +475,8 @@ Public Class SaldoInicialFinanciero
         Fecha1.DataBindings.Add(New Binding("Text", DsMover, "Table.INICIO"))
         Fecha2.DataBindings.Add(New Binding("Text", DsMover, "Table.FIN"))
         TxtMoneda1.DataBindings.Add(New Binding("Text", DsMover, "Table.SALDOINICIAL"))
-        TxtConta1.DataBindings.Add(New Binding("Tag", DsMover, "Table.NUMPLANCUENTA"))
         TxtConta1.DataBindings.Add(New Binding("Text", DsMover, "Table.NUMPLANCUENTA"))
+        TxtConta1.Tag = funcion.Validar_Tabla("CODPLANCUENTA", "PLANCUENTAS", "NUMPLANCUENTA", TxtConta1.Cuenta, CStr(EmpCodigo))
         Label6.DataBindings.Add(New Binding("Text", DsMover, "Table.DESPLANCUENTA"))
         If TxtConta1.Tag = 0 Then
             TxtConta1.Reset = True

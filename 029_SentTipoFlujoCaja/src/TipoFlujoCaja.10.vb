@@ -138,11 +138,8 @@ Partial Public Class TipoFlujoCaja
                 tipoFlujodet = CInt(dt.Rows(i)("TIPOFLUJO"))
 
 
-                ' var carries over from the previous row, so the class of a row depends on row
-                ' order as well as on TIPOFLUJO. The first row counts as inflow only when its
-                ' TIPOFLUJO is 1. After that, a row counts as inflow when its TIPOFLUJO equals the
-                ' var left by the previous row.
-                If var = tipoFlujodet Then
+                ' A flow type with TIPOFLUJO 1 is an inflow (var 1), any other an outflow (var 2).
+                If tipoFlujodet = 1 Then
                     var = 1
                     tipoflujo = "TOTAL DISPONIBLE"
                 Else
