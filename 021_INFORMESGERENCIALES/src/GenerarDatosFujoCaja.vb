@@ -82,7 +82,7 @@ Public Class GenerarDatosFujoCaja
                 TextBox1.Text = TextBox1.Text + vbNewLine
                 Dim iTipoEntradaNormal, iTipoEntradaNormalDET, i As Integer
                 'entradas normales
-                iTipoEntradaNormal = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS NORMALES%' --", "", EmpCodigo)
+                iTipoEntradaNormal = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS NORMALES%' AND ''", "", EmpCodigo)
                 ' Number of detail rows for this flow type. The loop below uses it as the upper
                 ' bound of ORDEN2.
                 iTipoEntradaNormalDET = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", iTipoEntradaNormal, EmpCodigo)
@@ -122,7 +122,7 @@ Public Class GenerarDatosFujoCaja
                 TextBox1.Text = TextBox1.Text + vbNewLine
                 Dim iTipoEntradaExepcional, iTipoEntradaExepcionalDET As Integer
                 Dim sqlDatareader As SqlDataReader
-                iTipoEntradaExepcional = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS EXCEPCIONAL%' --", "", EmpCodigo)
+                iTipoEntradaExepcional = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%ENTRADAS EXCEPCIONAL%' AND ''", "", EmpCodigo)
                 iTipoEntradaExepcionalDET = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", iTipoEntradaExepcional, EmpCodigo)
                 ' Unlike Entradas Normales, this category lists its details by reading the rows
                 ' returned for this flow type and company.
@@ -164,7 +164,7 @@ Public Class GenerarDatosFujoCaja
                 Dim CantDet As Integer
 
                 'salidas normales
-                iTipoSalidaNormal = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%SALIDAS NORMALES%' --", "", EmpCodigo)
+                iTipoSalidaNormal = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%SALIDAS NORMALES%' AND ''", "", EmpCodigo)
                 SqlDatareader2 = funcion.Buscar_Tabla("CODTIPOFLUJODET", "NUMTIPOFLUJODET", "DESTIPOFLUJODET", "TIPOFLUJODET", "CODTIPOFLUJO = " & iTipoSalidaNormal & " AND CODEMPRESA = ", EmpCodigo, 0)
 
                 CantDet = funcion.Descripcion_Tabla("COUNT(CODTIPOFLUJODET)", "TIPOFLUJODET", "CODTIPOFLUJO", iTipoSalidaNormal, EmpCodigo)
@@ -202,7 +202,7 @@ Public Class GenerarDatosFujoCaja
                 Dim SqlDatareader4 As SqlDataReader
 
                 'gastos operativos
-                iTipoGastoOperativo = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%GASTOS OPERATIVO%' --", "", EmpCodigo)
+                iTipoGastoOperativo = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%GASTOS OPERATIVO%' AND ''", "", EmpCodigo)
                 SqlDatareader4 = funcion.Buscar_Tabla("CODTIPOFLUJODET", "NUMTIPOFLUJODET", "DESTIPOFLUJODET", "TIPOFLUJODET", "CODTIPOFLUJO = " & iTipoGastoOperativo & " AND CODEMPRESA = ", EmpCodigo, 0)
 
                 TextBox1.Text = TextBox1.Text + "Procesando..."
@@ -240,7 +240,7 @@ Public Class GenerarDatosFujoCaja
                 Dim SqlDatareader3 As SqlDataReader
 
                 'salidas excepcionales
-                iTipoSalidaExepcional = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%SALIDAS EXCEPCIONALES%' --", "", EmpCodigo)
+                iTipoSalidaExepcional = funcion.Descripcion_Tabla("CODTIPOFLUJO", "TIPOFLUJO", "DESTIPOFLUJO LIKE '%SALIDAS EXCEPCIONALES%' AND ''", "", EmpCodigo)
                 SqlDatareader3 = funcion.Buscar_Tabla("CODTIPOFLUJODET", "NUMTIPOFLUJODET", "DESTIPOFLUJODET", "TIPOFLUJODET", "CODTIPOFLUJO = " & iTipoSalidaExepcional & " AND CODEMPRESA = ", EmpCodigo, 0)
 
                 TextBox1.Text = TextBox1.Text + "Procesando..."
