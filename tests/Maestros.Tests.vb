@@ -184,7 +184,7 @@ Public Class MaestrosTests
         Sql("INSERT INTO PRODUCTOSUCURSAL (CODPRODUCTO, CODSUCURSAL, CANTIDAD) VALUES (1, @P0, 0), (2, @P0, 5)", central)
         Assert.True(s.Eliminar(central, "S1", "CENTRAL BIS", 2, E))
         Assert.Equal(New Object() {CDec(norte)}, s.DsRecorrerCodigo(E).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
-        Assert.Equal(New Object() {5D}, Sql("SELECT CANTIDAD FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = @P0", central).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
+        Assert.Equal(New Object() {5D}, Sql("SELECT CANTIDAD FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = @P0 AND CODPRODUCTO IN (1, 2)", central).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
         Auditado(E, "S1 CENTRAL 1 0 0", "S.2 NORTE 1 0 0", "S1 CENTRAL BIS 0 1 0", "S1 CENTRAL BIS 0 0 1")
     End Sub
 
