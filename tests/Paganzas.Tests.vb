@@ -30,6 +30,7 @@ Public Class PaganzasTests
         If Sql("SELECT * FROM MONEDA WHERE CODEMPRESA = @P0", Empresa).Rows.Count > 0 Then Return
         Sql("INSERT INTO MONEDA (CODEMPRESA, CODMONEDA, DECIMALES, DESMONEDA, NUMMONEDA, PRIORIDAD) VALUES (@P0, 1, 0, 'GUARANIES', 'GS', 1)", Empresa)
         Sql("INSERT INTO PROVEEDOR (CODPROVEEDOR, NUMPROVEEDOR, NOMBRE, APELLIDO, CODEMPRESA) VALUES (61801, 'P1', 'ANA', 'GOMEZ', @P0)", Empresa)
+        Sql("INSERT INTO BANCO (CODBANCO, NUMBANCO, DESBANCO, CODEMPRESA) VALUES (61801, 'B1', 'BANCO UNO', @P0)", Empresa)
         Sql("INSERT INTO SUCURSAL (CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODEMPRESA) VALUES (1, '1', 'CENTRAL', @P0)", Empresa)
         Sql("INSERT INTO TIPOCOMPROBANTE (CODCOMPROBANTE, CODEMPRESA, DESCOMPROBANTE, NUMTIPOCOMPRO) VALUES (61801, @P0, 'ORDEN DE PAGO', 'OP')", Empresa)
     End Sub
@@ -44,14 +45,15 @@ Public Class PaganzasTests
         Dim facturas = Tabla("CodCompra Cuota CODMONEDA COTIZACIONDEBITO Importe SALDOMONEDAPRINCIPAL CotizacionDia CantidadDecimales",
                              {61801L, 1L, 1L, 1D, 1000000D, 1000000D, 1D, 0}, {61801L, 2L, 1L, 1D, 1000000D, 1000000D, 1D, 0})
         Dim cheque = Tabla("numerocheque codmoneda codTipoFP codbanco Vencimiento importe cotizacion1 cotizacion2 Beneficiario",
-                           {"5501", 1L, 2L, 3L, #4/1/2090#, 1500000D, 1D, 0.00014D, "ANA GOMEZ"})
+                           {"5501", 1L, 2L, 61801L, #4/1/2090#, 1500000D, 1D, 0.00014D, "ANA GOMEZ"})
 
         Dim codigo = p.Insertar(7, 1, Empresa, 61801, "OP-1", "1", "15/03/2090", "0", 1, "1", "1", 61801, forma, facturas, cheque, 0, "0")
 
         Assert.NotEqual(0L, codigo)
         Assert.Equal({0D, 500000D}, Saldos(61801))
         Assert.Equal({1000000D, 500000D}, Sql("SELECT IMPORTE FROM FACTURAPAGOAFECTADA WHERE CODPAGANZAS = @P0 ORDER BY NUMEROCUOTA", codigo).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
-        Assert.Equal({5501D, 1500000D, 0.00014D}, Sql("SELECT NUMEROCHEQUE, IMPORTE, COTIZACION2 FROM CHEQUEEMITIDO WHERE CODPAGANZAS = @P0", codigo).Rows(0).ItemArray)
+        Dim ch = p.DsCargarCheque(codigo, 1, 2, Empresa).Tables(0).Rows(0)
+        Assert.Equal({5501D, 1500000D, 0.00014D}, {ch("NUMCHEQUE"), ch("IMPORTE"), ch("COTIZACION2")})
         Assert.Equal(codigo, CLng(p.DsRecorrerCodigo(Empresa, "1", "1").Tables(0).Rows.Cast(Of DataRow)().Single()(0)))
         Dim d = p.DsRecorrerDescripcion(codigo, Empresa).Tables(0).Rows(0)
         Assert.Equal("15/03/2090 GOMEZ, ANA 1500000", String.Join(" ", d("FECHAPAGO"), d("NOMBREPROVEEDOR"), CDec(d("SALDO")).ToString("0")))
