@@ -48,15 +48,21 @@ Public Class GenerarDatosFinancierosTests
     Public Sub VentasStock()
         Const e = 2801
         Base(e)
-        ' A cash sale and a credit sale of 2 x 1100 with IVA.
-        For v = 1 To 2
+        ' A cash sale (15/03) and a credit sale (20/03) of 2 x 1100 with IVA, the cash one with 3000 exempt
+        ' more; a void sale of 20/03.
+        For v = 1 To 3
             Fila("VENTAS", "CODVENTA", e * 10 + v, "NUMVENTA", "00" & v, "CODMONEDA", e, "CODSUCURSAL", e, "CODCLIENTE", e, "CODCOMPROBANTE", e,
-                 "FECHAVENTA", Dia, "ESTADO", 0, "COTIZACION1", 1, "COTIZACION2", 1, "MODALIDADPAGO", v - 1, "CODEMPRESA", e)
+                 "FECHAVENTA", Dia.AddDays(If(v = 1, 0, 5)), "ESTADO", If(v = 3, 1, 0), "COTIZACION1", 1, "COTIZACION2", 1, "MODALIDADPAGO", v - 1, "CODEMPRESA", e)
             Fila("VENTASDETALLE", "CODVENTA", e * 10 + v, "CODPRODUCTO", e, "CANTIDADVENTA", 2, "PRECIOVENTABRUTO", 1100, "[DESC]", 0, "IVA", 10, "CANTIDADMINIMA", 0, "CANTIDADENVASE", 1)
         Next
+        Fila("VENTASDETALLE", "CODVENTA", e * 10 + 1, "CODPRODUCTO", e, "CANTIDADVENTA", 1, "PRECIOVENTABRUTO", 3000, "[DESC]", 0, "IVA", 0, "CANTIDADMINIMA", 0, "CANTIDADENVASE", 1)
         Assert.Equal(" -Datos:  2", g.VentasStock(e, 1, 0, Marzo))
-        Assert.Equal("11 2200 0; 13 2200 0; 22 0 400; 41 0 4000", Asiento(e))
+        Const esperado = "11 5200 0; 13 2200 0; 22 0 400; 41 0 7000"
+        Assert.Equal(esperado, Asiento(e))
         Assert.Equal($"{e * 10 + 1} {e * 10 + 2}", Movi(e, "CODVENTA"))
+        ' The posted sales are linked: a second run posts nothing.
+        Assert.Equal(" -Sin Datos.", g.VentasStock(e, 1, 0, Marzo))
+        Assert.Equal(esperado, Asiento(e))
     End Sub
 
     <Fact>
