@@ -91,10 +91,11 @@ Public Class TipoFlujoCajaTests
     End Sub
 
     ' Bank credits by their type's line, sales of fixed assets (accounts 1220...) and customer
-    ' advances (each receipt once, in guaraníes).
+    ' advances (each receipt once, in guaraníes); another company's line of the same name is left alone.
     <Fact>
     Public Sub EntradasExcepcionales()
         Const Emp As Long = 2903
+        Flujo(Emp * 10, 1, "VENTAS DE ACTIVO FIJO")
         Dim c = Flujo(Emp, 1, "CREDITOS BANCARIOS", "APORTES", "VENTAS DE ACTIVO FIJO", "ANTICIPOS DE CLIENTES")
         Sql("INSERT INTO FLUJODEDATOS (CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, COMPLEMENTO) VALUES (@P0, 2043, 5, 9, 0)", c(2))
         Sql("INSERT INTO TIPOCREDITO (CODTIPOCREDITO, CODTIPOFLUJODET) VALUES (29301, @P0), (29302, @P1)", c(1), c(2))
@@ -168,10 +169,12 @@ Public Class TipoFlujoCajaTests
     End Sub
 
     ' Supplier cheques (added up), other debits by type, debits by the goods' account, purchases of
-    ' fixed assets (accounts 1220...) and advances to suppliers paid from cash boxes of the flow.
+    ' fixed assets (accounts 1220...) and advances to suppliers paid from cash boxes of the flow;
+    ' another company's line of the same name is left alone.
     <Fact>
     Public Sub SalidasExcepcionales()
         Const Emp As Long = 2906
+        Flujo(Emp * 10, 2, "INVERSION EN ACTIVOS FIJOS")
         Dim c = Flujo(Emp, 2, "PRESTAMOS", "DIVIDENDOS", "MAQUINAS", "INVERSION EN ACTIVOS FIJOS", "ANTICIPO A PROVEEDORES")
         Sql("INSERT INTO PROVEEDOR (CODPROVEEDOR, CODTIPOFLUJODET) VALUES (29601, @P0), (29602, NULL)", c(1))
         Sql("INSERT INTO ORDENPAGO (NROORDEN, CODEMPRESA, CODPROVEEDOR, CODCOMPRA) VALUES (29601, @P0, 29601, NULL), (29602, @P0, 29602, 29602), (29603, @P0, 29602, 29603)", Emp)

@@ -128,7 +128,7 @@ Partial Public Class TipoFlujoCaja
             strImporte = strImporte.Replace(",", ".")
             Dim intCodigoDeFlujo As Integer
 
-            intCodigoDeFlujo = sentFuncion.Descripcion_Tabla("CODTIPOFLUJODET", "TIPOFLUJODET", "DESTIPOFLUJODET LIKE 'VENTAS DE ACTIVO FIJO%' ----", "VENTAS DE ACTIVO FIJO", empCodigo)
+            intCodigoDeFlujo = sentFuncion.Descripcion_Tabla("CODTIPOFLUJODET", "TIPOFLUJODET", "DESTIPOFLUJODET LIKE 'VENTAS DE ACTIVO FIJO%' AND 'VENTAS DE ACTIVO FIJO'", "VENTAS DE ACTIVO FIJO", empCodigo)
 
             If ANIO > 0 And MES > 0 And dblTotalVenta > 0 Then
                 sql = ""

@@ -244,7 +244,7 @@ Partial Public Class TipoFlujoCaja
             Dim cturcadimx As String = montototaladquisicion
             cturcadimx = cturcadimx.Replace(".", "")
             cturcadimx = cturcadimx.Replace(",", ".")
-            codigoFlujo = sentFuncion.Descripcion_Tabla("CODTIPOFLUJODET", "TIPOFLUJODET", "DESTIPOFLUJODET LIKE 'INVERSION EN ACTIVOS FIJOS%' ----", "COMPRA DE ACTIVO FIJO%", empCodigo)
+            codigoFlujo = sentFuncion.Descripcion_Tabla("CODTIPOFLUJODET", "TIPOFLUJODET", "DESTIPOFLUJODET LIKE 'INVERSION EN ACTIVOS FIJOS%' AND 'COMPRA DE ACTIVO FIJO%'", "COMPRA DE ACTIVO FIJO%", empCodigo)
             If ANIO > 0 And MES > 0 And montototaladquisicion > 0 Then
                 sql = ""
                 sql = " IF EXISTS (SELECT CODTIPOFLUJODET FROM FLUJODEDATOS " & vbCrLf & _
