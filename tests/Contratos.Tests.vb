@@ -4,7 +4,8 @@ Public Class ContratosTests
     Const Empresa As Long = 5022
 
     ' The contract takes the next number of all companies' contracts and stores one instalment
-    ' per grid row, its balance equal to its amount; Modificar replaces the schedule,
+    ' per grid row, its balance equal to its amount; Modificar (amounts and rates as the screen
+    ' gives them, "2.000,5") replaces the schedule,
     ' ActualizarVencimiento moves the listed instalments to one date, Eliminar removes it all.
     <Fact>
     Public Sub CrearModificarReprogramarEliminar()
@@ -23,11 +24,11 @@ Public Class ContratosTests
                      Filas(c.DsRecorrerDescripcion(codigo)))
         Assert.Equal({"1 10/02/2024 1100,50000 1100,50000", "2 10/03/2024 1100,50000 1100,50000", "3 10/04/2024 1100,00000 1100,00000"}, Filas(c.DsRecorrerDetalle(codigo)))
 
-        Assert.Equal(codigo, c.Modificar(codigo, CStr(numero), "11/01/2024", 5022, 0, 5022, "1", "1", "2", "2000", 5D, 100D, "2100", "11/02/2024", 5022, 7,
-                                         Tabla("VENCIMIENTO, CUOTA", {"11/02/2024", "1.050"}, {"11/03/2024", "1.050"}), 4, Empresa))
+        Assert.Equal(codigo, c.Modificar(codigo, CStr(numero), "11/01/2024", 5022, 0, 5022, "1", "7.300,5", "2", "2.000,5", 5D, 100D, "2.100,5", "11/02/2024", 5022, 7,
+                                         Tabla("VENCIMIENTO, CUOTA", {"11/02/2024", "1.050,25"}, {"11/03/2024", "1.050,25"}), 4, Empresa))
         Assert.True(c.ActualizarVencimiento(codigo, c.DsConsultarDetalle(codigo), "15/05/2024"))
-        Assert.Equal({"1 15/05/2024 1050,00000 1050,00000 ", "2 15/05/2024 1050,00000 1050,00000 "}, Filas(c.DsRecorrerDetalle(codigo)))
-        Assert.Equal("2 2000,00000 2100,00000", String.Join(" ", Sql("SELECT CANTIDADCUOTAS, MONTO, TOTALCONTRATO FROM CONTRATOS WHERE CODCONTRATO = @P0", codigo).Rows(0).ItemArray))
+        Assert.Equal({"1 15/05/2024 1050,25000 1050,25000 ", "2 15/05/2024 1050,25000 1050,25000 "}, Filas(c.DsRecorrerDetalle(codigo)))
+        Assert.Equal("2 2000,50000 2100,50000 7300,50000", String.Join(" ", Sql("SELECT CANTIDADCUOTAS, MONTO, TOTALCONTRATO, COTIZACION2 FROM CONTRATOS WHERE CODCONTRATO = @P0", codigo).Rows(0).ItemArray))
         Assert.Equal({codigo.ToString()}, Filas(c.DsRecorrerCodigo(Empresa)))
 
         Assert.True(c.Eliminar(codigo, CStr(numero), "11/01/2024", 5022, 5022, "1", "1", "2", "2000", "2000", "5", "100", "2100", "11/02/2024", 5022, 4, Empresa))

@@ -84,38 +84,50 @@ Public Class PantallasTests
         Next
     End Sub
 
+    ' Amounts keep their decimals. Buscar then brings back another complement of the month, which
+    ' Modificar and Eliminar act on.
     <Fact>
-    Public Sub ComplementoCreaModificaRecorreInformaYElimina()
-        Sql("INSERT INTO TIPOFLUJODET (CODTIPOFLUJODET, NUMTIPOFLUJODET, DESTIPOFLUJODET, CODEMPRESA) VALUES (4801, 'C48', 'COMPLEMENTO 48', @P0)", Emp)
+    Public Sub ComplementoCreaModificaRecorreInformaBuscaYElimina()
+        Sql("INSERT INTO TIPOFLUJODET (CODTIPOFLUJODET, NUMTIPOFLUJODET, DESTIPOFLUJODET, CODEMPRESA) VALUES (4801, 'C48', 'COMPLEMENTO 48', @P0), (4807, 'O48', 'OTRO 48', @P0)", Emp)
         Dim f = Abrir(Of Complemento)(madre.mnuComplemento)
         Dim fila = Function() Sql("SELECT TOTALCALCULADO FROM FLUJODEDATOS WHERE CODTIPOFLUJODET = 4801 AND ANIO = 2014 AND MES = 5 AND COMPLEMENTO = 1 AND CODEMPRESA = @P0", Emp)
+        Dim complementos = Function() Filas(Sql("SELECT CODTIPOFLUJODET, TOTALCALCULADO FROM FLUJODEDATOS WHERE ANIO = 2014 AND MES = 5 AND COMPLEMENTO = 1 AND CODEMPRESA = @P0 ORDER BY CODTIPOFLUJODET", Emp))
         f.cmdNuevo.PerformClick()
         f.numericUp.Value = 2014
         f.TextBox3.Text = "C48" : Validar(f.TextBox3)
-        f.TxtMoneda1.Text = "1.500"
+        f.TxtMoneda1.Text = "1.500,5" : Validar(f.TxtMoneda1)
         f.cmdGrabar.PerformClick()
         Assert.Equal("Ingrese un mes", Mensaje())
         f.TextBox2.Text = "5"
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro guardado correctamente", Mensaje())
-        Assert.Equal(1500D, CDec(fila().Rows.Cast(Of DataRow).Single()(0)))
+        Assert.Equal(1500.5D, CDec(fila().Rows.Cast(Of DataRow).Single()(0)))
 
         f.cmdPrimero.PerformClick()
-        Assert.Equal({"2014", "5", "C48", "COMPLEMENTO 48", "1.500,00"}, {f.TextBox1.Text, f.TextBox2.Text, f.TextBox3.Text, f.Label6.Text, f.TxtMoneda1.Text})
+        Assert.Equal({"2014", "5", "C48", "COMPLEMENTO 48", "1.500,50"}, {f.TextBox1.Text, f.TextBox2.Text, f.TextBox3.Text, f.Label6.Text, f.TxtMoneda1.Text})
         f.cmdModificar.PerformClick()
-        f.TxtMoneda1.Text = "2.000"
+        f.TxtMoneda1.Text = "2.000" : Validar(f.TxtMoneda1)
         f.cmdGrabar.PerformClick()
         Assert.Equal(2000D, CDec(fila().Rows.Cast(Of DataRow).Single()(0)))
 
         f.cmdReporte.PerformClick()
         Assert.Equal(2000D, CDec(Informe("Complementos").Select("NUMTIPOFLUJODET = 'C48'").Single()("TOTALCALCULADO")))
+        Sql("INSERT INTO FLUJODEDATOS (CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, COMPLEMENTO, CODEMPRESA) VALUES (4807, 2014, 5, 700, 1, @P0)", Emp)
+        enBuscar = Sub(b) b.txtBuscar.Text = "OTRO 4"
+        f.cmdBuscar.PerformClick()
+        Assert.Equal({"2014", "5", "O48", "700,00"}, {f.TextBox1.Text, f.TextBox2.Text, f.TextBox3.Text, f.TxtMoneda1.Text})
+        f.cmdModificar.PerformClick()
+        f.TxtMoneda1.Text = "900"
+        f.cmdGrabar.PerformClick()
+        Assert.Equal({"4801 2000,00000", "4807 900,00000"}, complementos())
         f.cmdEliminar.PerformClick()
         Assert.Equal("Registro Eliminado", Mensaje())
-        Assert.Equal(0, fila().Rows.Count)
+        Assert.Equal({"4801 2000,00000"}, complementos())
     End Sub
 
     ' 2000 in 3 instalments of 667 leaves 1 too many, taken off the last one. One instalment is then
-    ' changed in the grid (a click on its row, a new due date, Enter).
+    ' changed in the grid (a click on its row, a new due date, Enter). A US$ contract (2 decimals)
+    ' of 1.500,50 in 2 instalments is split 750,25 + 750,25.
     <Fact>
     Public Sub ContratoCreaConSusCuotasModificaUnaCuotaYElimina()
         Sql("INSERT INTO SUCURSAL (CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODEMPRESA) VALUES (@P0, '48', 'SUCURSAL 48', @P0)", Emp)
@@ -125,7 +137,7 @@ Public Class PantallasTests
         Sql("INSERT INTO TIPOFLUJODET (CODTIPOFLUJODET, NUMTIPOFLUJODET, DESTIPOFLUJODET, CODEMPRESA) VALUES (4805, 'A48', 'ALQUILERES 48', @P0)", Emp)
         Dim f = Abrir(Of ContratoAlquileresOtros)(madre.mnuContratoAlquileresOtros)
         Dim cuotas = Function() Sql("SELECT D.IMPORTECUOTA, D.FECHAVCTO FROM CONTRATOSDETALLE D INNER JOIN CONTRATOS C ON C.CODCONTRATO = D.CODCONTRATO " &
-                                    "WHERE C.CODEMPRESA = @P0 ORDER BY D.NUMEROCUOTA", Emp).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0)) & " " & CDate(r(1)).ToString("dd/MM/yyyy"))
+                                    "WHERE C.CODEMPRESA = @P0 ORDER BY D.NUMEROCUOTA", Emp).Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0)).ToString("0.##") & " " & CDate(r(1)).ToString("dd/MM/yyyy"))
         f.cmdNuevo.PerformClick()
         f.Fecha1.Text = "01/03/2013" : f.TxtMoneda1.Text = "2000" : f.TextBox2.Text = "3" : f.Fecha2.Text = "01/04/2013"
         Validar(f.TxtMoneda3)
@@ -154,6 +166,17 @@ Public Class PantallasTests
         Assert.Equal("Registro Eliminado", Mensaje())
         Assert.Empty(cuotas())
         Assert.Equal(0, Sql("SELECT CODCONTRATO FROM CONTRATOS WHERE CODEMPRESA = @P0", Emp).Rows.Count)
+
+        Sql("INSERT INTO MONEDA (CODMONEDA, NUMMONEDA, DESMONEDA, DECIMALES, PRIORIDAD, CODEMPRESA) VALUES (4806, 'D48', 'DOLAR 48', 2, 2, @P0)", Emp)
+        f.cmdNuevo.PerformClick()
+        f.Fecha1.Text = "01/03/2013" : f.TextBox7.Text = "D48" : Validar(f.TextBox7)
+        f.TxtMoneda1.Text = "1.500,50" : f.TextBox2.Text = "2" : f.Fecha2.Text = "01/04/2013"
+        Validar(f.TxtMoneda3)
+        f.TextBox3.Text = "P48" : Validar(f.TextBox3) : f.TextBox5.Text = "A48" : Validar(f.TextBox5)
+        f.cmdGrabar.PerformClick()
+        Assert.Equal("Registro guardado correctamente", Mensaje())
+        Assert.Equal(1500.5D, CDec(Sql("SELECT MONTO FROM CONTRATOS WHERE CODEMPRESA = @P0", Emp).Rows(0)(0)))
+        Assert.Equal({"750,25 01/04/2013", "750,25 01/05/2013"}, cuotas())
     End Sub
 
     ' January 2013: a cash sale (1000), a bank credit (300), and debits for the three outflow types
@@ -230,22 +253,22 @@ Public Class PantallasTests
         f.TxtConta1.Text = "1010148" : Validar(f.TxtConta1)
         f.cmdGrabar.PerformClick()
         Assert.Equal("Ingrese el monto inicial", Mensaje())
-        f.TxtMoneda1.Text = "3.000"
+        f.TxtMoneda1.Text = "3.500,25"
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro guardado correctamente", Mensaje())
-        Assert.Equal({4802D, 3000D}, fila().Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(v) CDec(v)))
+        Assert.Equal({4802D, 3500.25D}, fila().Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(v) CDec(v)))
 
         enBuscar = Sub(b) b.txtBuscar.Text = "CAJA 4"
         f.cmdBuscar.PerformClick()
         Assert.Equal({"01/01/2013", "31/12/2013", "10.10.14.8", "CAJA 48", "4802"}, {f.Fecha1.Text, f.Fecha2.Text, f.TxtConta1.Text, f.Label6.Text, CStr(f.TxtConta1.Tag)})
         f.cmdModificar.PerformClick()
-        f.TxtMoneda1.Text = "4.000"
+        f.TxtMoneda1.Text = "12.500" : Validar(f.TxtMoneda1)
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro Modificado", Mensaje())
-        Assert.Equal({4802D, 4000D}, fila().Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(v) CDec(v)))
+        Assert.Equal({4802D, 12500D}, fila().Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(v) CDec(v)))
 
         f.cmdReporte.PerformClick()
-        Assert.Equal(4000D, CDec(Informe("SaldoInicial").Select("NUMPLANCUENTA = '1010148'").Single()("SALDOINICIAL")))
+        Assert.Equal(12500D, CDec(Informe("SaldoInicial").Select("NUMPLANCUENTA = '1010148'").Single()("SALDOINICIAL")))
         f.cmdPrimero.PerformClick()
         f.cmdEliminar.PerformClick()
         Assert.Equal("Registro Eliminado", Mensaje())

@@ -34,7 +34,7 @@ Public Class SentComplemento
             cms.Parameters.AddWithValue("@codTipoflujodet", codTipoflujodet)
             cms.Parameters.AddWithValue("@anio", anio)
             cms.Parameters.AddWithValue("@mes", mes)
-            cms.Parameters.AddWithValue("@totalsaldo", totalsaldo)
+            cms.Parameters.AddWithValue("@totalsaldo", totalsaldo.Replace(".", "").Replace(",", "."))
             cms.Parameters.AddWithValue("@usugra", usugra)
             cms.Parameters.AddWithValue("@empcodigo", empcodigo)
             cms.ExecuteNonQuery()
@@ -127,7 +127,7 @@ Public Class SentComplemento
                  " FECGRA = GETDATE()  WHERE codTipoflujodet = " & codTipoflujodet & "  and ANIO = " & Anio & " AND  MES = @mes AND COMPLEMENTO = 1 "
             cms.CommandText = sql
             cms.Parameters.AddWithValue("@mes", mes)
-            cms.Parameters.AddWithValue("@totalsaldo", totalsaldo)
+            cms.Parameters.AddWithValue("@totalsaldo", totalsaldo.Replace(".", "").Replace(",", "."))
             cms.ExecuteNonQuery()
             myTrans.Commit()
             Return True

@@ -425,7 +425,7 @@ Public Class Complemento
         ' Campo_clave_tablas is 0 when nothing was picked. Otherwise Campo_numero_tablas holds the
         ' year and month text parsed by AsignarDataBindsBuscar.
         If Campo_clave_tablas <> 0 Then
-            TextBox1.Tag = Campo_clave_tablas
+            TextBox3.Tag = Campo_clave_tablas
             AsignarDataBindsBuscar(Campo_clave_tablas, Campo_numero_tablas)
         End If
     End Sub

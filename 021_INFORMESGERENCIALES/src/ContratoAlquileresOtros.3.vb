@@ -332,6 +332,7 @@ Partial Public Class ContratoAlquileresOtros
         TxtMoneda2.TxtMonedaDecimales = canDecimales
         TxtMoneda4.TxtMonedaDecimales = canDecimales
         TxtMoneda6.TxtMonedaDecimales = canDecimales
+        TxtMoneda8.TxtMonedaDecimales = canDecimales
 
 
     End Sub

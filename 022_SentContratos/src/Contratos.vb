@@ -108,10 +108,10 @@ Public Class Contratos
             AgregarParametro("@FECHAPRESTAMO", fechaprestamo)
             AgregarParametro("@COTIZACION1", cotizacion1)
             AgregarParametro("@COTIZACION2", cotizacion2)
-            AgregarParametro("@MONTO", MONTO)
+            AgregarParametro("@MONTO", MONTO.Replace(".", "").Replace(",", "."))
             AgregarParametro("@PORINTERES", porinteres)
             AgregarParametro("@TOTALINTERES", totalInteres)
-            AgregarParametro("@TOTALPRESTAMO", totalprestamo)
+            AgregarParametro("@TOTALPRESTAMO", totalprestamo.Replace(".", "").Replace(",", "."))
             AgregarParametro("@NROCUOTAS", nrocuotas)
             AgregarParametro("@PRIMERVENCIMIENTO", primerVencimiento)
             ' The batch always ends with a SELECT of the new code and number. The reader must be
@@ -406,19 +406,17 @@ Public Class Contratos
 
         Try
             sql = ""
-            ' Only the row of this contract within codEmpresa is updated. cotizacion1 and
-            ' cotizacion2 are sent as received here, without the separator conversion Insertar
-            ' applies.
+            ' Only the row of this contract within codEmpresa is updated.
             sql = "UPDATE CONTRATOS SET NUMCONTRATO = @NUM , FECHACONTRATO= @FECHAPRESTAMO, CODPROVEEDOR = " & codempleado & " , CODMONEDA = " & codMoneda & ", cotizacion1 = @COTIZACION1  , cotizacion2 = @COTIZACION2 , MONTO = @MONTO, PORINTERES = @PORINTERES , INTERES = @TOTALINTERES , TOTALCONTRATO = @TOTALPRESTAMO , CANTIDADCUOTAS = @NROCUOTAS , PRIMERVENCIMIENTO= @PRIMERVENCIMIENTO  , CODSUCURSAL = " & CodSucursal & " , CODTIPOFLUJODET= " & CODTIPOFLUJODET & ", CODUSUARIO = " & codUsuario & "   WHERE CODCONTRATO = " & cod & " AND CODEMPRESA =" & codEmpresa
             cmd.CommandText = sql
             AgregarParametro("@NUM", NUM)
             AgregarParametro("@FECHAPRESTAMO", fechaprestamo)
-            AgregarParametro("@COTIZACION1", cotizacion1)
-            AgregarParametro("@COTIZACION2", cotizacion2)
-            AgregarParametro("@MONTO", MONTO)
+            AgregarParametro("@COTIZACION1", cotizacion1.Replace(".", "").Replace(",", "."))
+            AgregarParametro("@COTIZACION2", cotizacion2.Replace(".", "").Replace(",", "."))
+            AgregarParametro("@MONTO", MONTO.Replace(".", "").Replace(",", "."))
             AgregarParametro("@PORINTERES", porinteres)
             AgregarParametro("@TOTALINTERES", totalInteres)
-            AgregarParametro("@TOTALPRESTAMO", totalprestamo)
+            AgregarParametro("@TOTALPRESTAMO", totalprestamo.Replace(".", "").Replace(",", "."))
             AgregarParametro("@NROCUOTAS", nrocuotas)
             AgregarParametro("@PRIMERVENCIMIENTO", primerVencimiento)
             cmd.ExecuteNonQuery()

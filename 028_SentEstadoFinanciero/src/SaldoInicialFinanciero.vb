@@ -56,7 +56,7 @@ Public Class SaldoInicialFinanciero
                    " @CODUSUARIO , @CODEMPRESA, GETDATE() )"
             cmdinsert.CommandText = sql
             cmdinsert.Parameters.AddWithValue("@CODPLANCUENTA", CODPLANCUENTA)
-            cmdinsert.Parameters.AddWithValue("@SALDOINICIAL", totalsaldo)
+            cmdinsert.Parameters.AddWithValue("@SALDOINICIAL", totalsaldo.Replace(".", "").Replace(",", "."))
             cmdinsert.Parameters.AddWithValue("@DESDE", DESDE)
             cmdinsert.Parameters.AddWithValue("@HASTA", HASTA)
             cmdinsert.Parameters.AddWithValue("@CODUSUARIO", usugra)
@@ -157,7 +157,7 @@ Public Class SaldoInicialFinanciero
                      ",  FECGRA = GETDATE() " & _
                      " WHERE CODFINANCIERO = " & CODFINANCIERO & " AND INICIOPERIODO = @DESDE AND FINPERIODO = @HASTA "
             cmdmod.CommandText = sql
-            cmdmod.Parameters.AddWithValue("@SALDOINICIAL", totalsaldo)
+            cmdmod.Parameters.AddWithValue("@SALDOINICIAL", totalsaldo.Replace(".", "").Replace(",", "."))
             cmdmod.Parameters.AddWithValue("@DESDE", DESDE)
             cmdmod.Parameters.AddWithValue("@HASTA", HASTA)
             cmdmod.ExecuteNonQuery()
