@@ -5,8 +5,9 @@ Imports Xunit
 Public Class ProduccionMataderoTests
     ' A run takes its sources off stock (a purchase by weight from its branch, a transfer by
     ' units from its destination, an indirect cost not at all), adds its outputs to the branch's
-    ' stock and sets their costs, skipping a zero output; Modificar replaces the outputs and
-    ' Eliminar gives all the stock back.
+    ' stock and sets their costs, skipping a zero output; after runs 9 and 10 it is run 11;
+    ' Modificar gives back the stored sources' stock before it takes the new ones (a heavier
+    ' purchase) and replaces the outputs, and Eliminar gives all the stock back.
     Shared Sub Corrida(p As Object, b As Long, cabecera As String, clave As String)
         Sql("INSERT INTO SUCURSAL (CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODEMPRESA) VALUES (@P0, '1', 'MATADERO', @P0)", b)
         Sql("INSERT INTO MONEDA (CODMONEDA, NUMMONEDA, DESMONEDA, CODEMPRESA) VALUES (@P0, 'GS', 'GUARANIES', @P0)", b)
@@ -20,7 +21,8 @@ Public Class ProduccionMataderoTests
         Dim origen = Tabla("CODCOMPRA, CODTRANSFERENCIA, CODPRODUCTO, CANTIDAD, PESO, COSTO", {b, "0", b * 100 + 1, "50", "120,5", "8.000"},
                            {"0", b, b * 100 + 1, "40", "100", "8.000"}, {"0", "0", b * 100 + 4, "1", "0", "50.000"})
         Dim stock = Function() Filas(Sql("SELECT CODSUCURSAL, CODPRODUCTO, CANTIDAD FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL IN (@P0, @P1) ORDER BY CODSUCURSAL, CODPRODUCTO", b, b * 10 + 1))
-        Dim numero = CLng(Sql($"SELECT ISNULL(MAX({clave.Replace("COD", "NUM")}), 0) + 1 FROM {cabecera}").Rows(0)(0))
+        Sql($"INSERT INTO {cabecera} ({clave}, {clave.Replace("COD", "NUM")}) VALUES (@P0, 9), (@P0 + 1, 10)", b * 10 + 2)
+        Dim numero = CLng(Sql($"SELECT MAX(CAST({clave.Replace("COD", "NUM")} AS NUMERIC(18))) + 1 FROM {cabecera}").Rows(0)(0))
 
         Assert.True(p.Insertar(3, b, b, b, 0, "15/03/2024", "1", "1", origen,
                                Tabla("CODPRODUCTO, CANTIDAD, COSTO, PRECIO", {b * 100 + 2, "200,5", "9.500,5", "12.000"}, {b * 100 + 3, "30", "2.000", "3.000"}, {b * 100 + 4, "0", "1", "1"})))
@@ -33,9 +35,10 @@ Public Class ProduccionMataderoTests
         Assert.Equal("5,00000 9500,50000 9500,50000", String.Join(" ", Sql("SELECT COSTOANTERIOR, ULTIMOCOSTO, COSTOPP FROM PRODUCTOS WHERE CODPRODUCTO = @P0", b * 100 + 2).Rows(0).ItemArray))
         Assert.Equal("31/12/2023", Sql("SELECT CONVERT(VARCHAR(10), ULTIMOINVENTARIO, 103) FROM PRODUCTOSUCURSAL WHERE CODPRODUCTO = @P0", b * 100 + 3).Rows(0)(0))
 
+        origen.Rows(0)("PESO") = "170,5"
         Assert.True(p.Modificar(codigo, 3, b, b, b, numero, "16/03/2024", "1", "1", origen, Tabla("CODPRODUCTO, CANTIDAD, COSTO, PRECIO", {b * 100 + 2, "150", "9.000", "12.000"})))
         Assert.Equal({$"{b * 100 + 2} 150,00000 9000,00000 12000,00000 1350000,0000000000"}, Filas(p.DsRecorrerDetalle(codigo)).Select(Function(f) f.Replace(" C2 P", "")))
-        Assert.Equal({$"{b} {b * 100 + 1} 60,00000", $"{b} {b * 100 + 2} 160,00000", $"{b} {b * 100 + 3} 0,00000", $"{b * 10 + 1} {b * 100 + 1} 379,50000"}, stock())
+        Assert.Equal({$"{b} {b * 100 + 1} 60,00000", $"{b} {b * 100 + 2} 160,00000", $"{b} {b * 100 + 3} 0,00000", $"{b * 10 + 1} {b * 100 + 1} 329,50000"}, stock())
 
         Assert.True(p.Eliminar(codigo, CStr(numero), "", 3, b, b, origen))
         Assert.Equal(0, p.DsRecorrerCodigo(b).Rows.Count)

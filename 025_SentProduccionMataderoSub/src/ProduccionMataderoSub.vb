@@ -272,8 +272,10 @@ Public Class ProduccionMataderoSub
         codSucursalOrigen = funcion.Validar_Tabla("CODSUCURSAL", "PRODUCCIONMATADEROSUB", _
         "CODPRODUCCIONSUB", codProduccion, codEmpresa)
 
-        ' Eliminar opens, commits and closes its own transaction before the one below starts.
-        Eliminar(codProduccion, numProduccion, "", codUsuario, codEmpresa, codSucursalOrigen, dtOrigenCosto)
+        ' Eliminar opens, commits and closes its own transaction before the one below starts. It
+        ' is given the run's stored sources, so that their stock is what goes back (read by
+        ' another instance, so that a table the caller got from this one is kept).
+        Eliminar(codProduccion, numProduccion, "", codUsuario, codEmpresa, codSucursalOrigen, New ProduccionMataderoSub().DsRecorrerOrigenCosto(codProduccion))
 
         ser.Abrir(sqlc)
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadCommitted, "ModificarProduccionMataderoSub")

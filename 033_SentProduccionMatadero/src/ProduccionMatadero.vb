@@ -234,8 +234,9 @@ Public Class ProduccionMatadero
         ' Eliminar opens, commits and closes its own transaction before the one below starts, so
         ' the old rows and the stock reversal are already committed when the re-insert begins. It
         ' is given the branch stored on the run, so stock is reversed where it was booked, not at
-        ' the branch passed in.
-        Eliminar(codProduccion, numProduccion, "", codUsuario, codEmpresa, codSucursalAnterior, dtOrigenCosto)
+        ' the branch passed in, and the run's stored sources, so that their stock is what goes
+        ' back (read by another instance, so that a table the caller got from this one is kept).
+        Eliminar(codProduccion, numProduccion, "", codUsuario, codEmpresa, codSucursalAnterior, New ProduccionMatadero().DsRecorrerOrigenCosto(codProduccion))
 
         ser.Abrir(sqlc)
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadCommitted, "ModificarProduccionMatadero")
