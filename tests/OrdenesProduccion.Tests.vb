@@ -45,7 +45,8 @@ Public Class OrdenProduccionTests
 End Class
 
 ' For a day other than today the stock comes from dbo.FN_STOCK_SUCURSAL, for each branch that
-' belongs to the order's.
+' belongs to the order's: as of that day, so an order of the next day (400,5 of the raw
+' material) is not yet taken off.
 Public Class OrdenProduccionDerivadoTests
     Inherits Produccion
     Const Empresa As Long = 917, B As Long = 9171
@@ -55,6 +56,9 @@ Public Class OrdenProduccionDerivadoTests
         Dim orden As New SentOrdenProduccionDerivado.OrdenProduccionDerivado
         CicloOrden(orden, Empresa, B)
         Formula("PRODUCCIONDERIVADO", Empresa, B)
+        orden.Insertar(B, B, B, B, "16/03/2024", "LOTE", B, "1", "1", Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", B * 10, 1, "1.000", "1", B),
+                       Tabla("CODPRODUCTO,CODSUCURSAL,LIN,CANTIDAD,COSTO", B * 10 + 1, B, 1, "400,5", "10"), Ip, 1, Empresa)
+        Assert.Equal({599.5D, 0.2D}, Columna(orden.DsMateriaPrima(B * 10, B, Empresa, "2", "16/03/2024", 0, 0), "STOCK"))
         Assert.Equal({1000D, 0.2D}, Columna(orden.DsMateriaPrima(B * 10, B, Empresa, "2", Dia, 0, 0), "STOCK"))
         Sql("INSERT INTO SUCURSAL (CODSUCURSAL, CODSUCURSALPERTENECE) VALUES (@P0 + 1, @P0)", B)
         Sql("INSERT INTO PRODUCTOSUCURSAL (CODPRODUCTO, CODSUCURSAL, CANTIDAD) VALUES (@P0 * 10 + 1, @P0 + 1, 30)", B)
