@@ -98,12 +98,15 @@ Public Class MaestrosTests
                     Function(k, n, d) l.Eliminar(k, n, d, "Linea", 2, 414), Function() l.DsRecorrerCodigo(414), Function(k) l.DsRecorrerDescripcion(k))
     End Sub
 
-    ' Sizes are keyed by their number within the company.
+    ' Sizes are keyed by their number within the company: another company's XS outlives the
+    ' deletion of this one's.
     <Fact>
     Public Sub Talle()
         Dim t As New SentTalle.Talle
+        Assert.True(t.Insertar("XS", "OTRA", "Talle", 1, 4160))
         CicloSimple(416, "XL", "XS", Function(n, d) t.Insertar(n, d, "Talle", 1, 416), Function(k, n, d) t.Modificar(k, d, "Talle", 2, 416),
                     Function(k, n, d) t.Eliminar(k, d, "Talle", 2, 416), Function() t.DsRecorrerCodigo(416), Function(k) t.DsRecorrerDescripcion(k, 416))
+        Assert.Equal({"XS"}, t.DsRecorrerCodigo(4160).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
     End Sub
 
     ' The key comes from Funcion.Maximo; the description joins the three products.

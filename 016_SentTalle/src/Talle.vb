@@ -134,10 +134,11 @@ Public Class Talle
         cmd.Transaction = myTrans
         Try
             sql = ""
-            sql = "DELETE FROM TALLE WHERE NUMTALLE = @NUMTALLE "
+            sql = "DELETE FROM TALLE WHERE NUMTALLE = @NUMTALLE AND CODEMPRESA = @CODEMPRESA "
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@NUMTALLE", If(codigo, ""))
+            cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()
 
