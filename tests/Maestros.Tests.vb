@@ -170,25 +170,25 @@ Public Class MaestrosTests
         Dim s As New SentSucursal.Sucursal
         Assert.True(s.Insertar("S1", "CENTRAL", CStr(zona), "CALLE 1", "021 111", 1, E, "0"))
         Dim central = CLng(s.DsRecorrerCodigo(E).Rows(0)(0))
-        Assert.True(s.Insertar("S.2", "NORTE", Nothing, "CALLE 2", "021 222", 1, E, CStr(central)))
+        Assert.True(s.Insertar("S.2", "ÑEMBY", Nothing, "CALLE 2", "021 222", 1, E, CStr(central)))
         Dim norte = central + 1
         Assert.True(s.Modificar(central, "S1", "CENTRAL BIS", CStr(zona), "CALLE 3", "021 333", 2, E, "0"))
         Assert.Equal(New Object() {"S1", "CENTRAL BIS", CDec(zona), "NORTE", "CALLE 3", "021 333", 0D, "", ""}, s.DsRecorrerDescripcion(central).Rows(0).ItemArray)
-        Assert.Equal(New Object() {"S.2", "NORTE", 0D, " ", "CALLE 2", "021 222", CDec(central), "S1", "CENTRAL BIS"}, s.DsRecorrerDescripcion(norte).Rows(0).ItemArray)
+        Assert.Equal(New Object() {"S.2", "ÑEMBY", 0D, " ", "CALLE 2", "021 222", CDec(central), "S1", "CENTRAL BIS"}, s.DsRecorrerDescripcion(norte).Rows(0).ItemArray)
         Assert.Equal({"NORTE / PARAGUAY / CENTRAL / LUQUE " & zona}, Opciones(s.Zona(E)))
 
         Assert.True(s.ActualizarEstado(norte, E, "1"))
         Dim datos = s.DsRecorrerDatos(E)
-        Assert.Equal(New Object() {"S.2", "NORTE", 1}, datos.Rows.Cast(Of DataRow)().Single().ItemArray)
+        Assert.Equal(New Object() {"S.2", "ÑEMBY", 1}, datos.Rows.Cast(Of DataRow)().Single().ItemArray)
         Dim carpeta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "erp411")).FullName
         Assert.True(s.Exportartxt(carpeta, E, datos))
-        Assert.Equal({"S2        NORTE" & Space(45) & "1"}, File.ReadAllLines(Path.Combine(carpeta, "sucursales.txt")))
+        Assert.Equal({"S2        ÑEMBY" & Space(45) & "1"}, File.ReadAllLines(Path.Combine(carpeta, "sucursales.txt"), Text.Encoding.GetEncoding(1252)))
 
         Sql("INSERT INTO PRODUCTOSUCURSAL (CODPRODUCTO, CODSUCURSAL, CANTIDAD) VALUES (1, @P0, 0), (2, @P0, 5)", central)
         Assert.True(s.Eliminar(central, "S1", "CENTRAL BIS", 2, E))
         Assert.Equal(New Object() {CDec(norte)}, s.DsRecorrerCodigo(E).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
         Assert.Equal(New Object() {5D}, Sql("SELECT CANTIDAD FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = @P0 AND CODPRODUCTO IN (1, 2)", central).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
-        Auditado(E, "S1 CENTRAL 1 0 0", "S.2 NORTE 1 0 0", "S1 CENTRAL BIS 0 1 0", "S1 CENTRAL BIS 0 0 1")
+        Auditado(E, "S1 CENTRAL 1 0 0", "S.2 ÑEMBY 1 0 0", "S1 CENTRAL BIS 0 1 0", "S1 CENTRAL BIS 0 0 1")
     End Sub
 
     <Fact>

@@ -729,7 +729,7 @@ Public Class Producto
             End If
             Dim nombre As String = "BALANZA"
             Dim documento As String = direccion & nombre & "-" & Now.ToString.Replace("/", "-").Replace(":", "-") & ".txt"
-            richTextBox.SaveFile(documento, RichTextBoxStreamType.PlainText)
+            IO.File.WriteAllText(documento, richTextBox.Text, System.Text.Encoding.GetEncoding(1252))
 
             mensaje = "Proceso terminado" & vbNewLine & Me.dtDescripcion.Rows.Count & " registros exportados"
 
@@ -804,7 +804,7 @@ Public Class Producto
             End If
             Dim nombre As String = "BALANZA"
             Dim documento As String = direccion & nombre & ".txt"
-            richTextBox.SaveFile(documento, RichTextBoxStreamType.PlainText)
+            IO.File.WriteAllText(documento, richTextBox.Text, System.Text.Encoding.GetEncoding(1252))
 
             Return True
 
@@ -851,7 +851,7 @@ Public Class Producto
             End If
             Dim nombre As String = "productos"
             Dim documento As String = direccion & nombre & ".txt"
-            richTextBox.SaveFile(documento, RichTextBoxStreamType.PlainText)
+            IO.File.WriteAllText(documento, richTextBox.Text, System.Text.Encoding.GetEncoding(1252))
 
             Return True
 

@@ -287,7 +287,7 @@ Public Class Sucursal
             Direccio = direccion & Archivo & ".txt"
             ' The text is saved as plain text, so no RTF markup goes into the file. The file name
             ' is always sucursales.txt in the given folder.
-            rch.SaveFile(Direccio, RichTextBoxStreamType.PlainText)
+            IO.File.WriteAllText(Direccio, rch.Text, System.Text.Encoding.GetEncoding(1252))
             Return True
         Catch ex As Exception
             Return False
