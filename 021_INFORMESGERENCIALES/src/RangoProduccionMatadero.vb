@@ -423,7 +423,7 @@ Public Class RangoProduccionMatadero
     ''' without a time means midnight.
     ''' </summary>
     Private Sub ArmarCondicion()
-        condiciones = ""
+        condiciones = "AND PM.CODEMPRESA = " & EmpCodigo & " "
         '==> Sucursal
         If TextBox1.Text.Trim.Length <> 0 And TextBox2.Text.Trim.Length <> 0 Then
             '==> Si introdujo desde y hasta
@@ -571,6 +571,7 @@ Public Class RangoProduccionMatadero
 
     Private Sub TextBox3_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox3.Validated
         Mensaje(funcion.descripcion_rango(TextBox3, Label11, "NUMMONEDA", "MONEDA", "DESMONEDA", EmpCodigo))
+        TextBox3.Tag = funcion.Validar_Tabla("CODMONEDA", "MONEDA", "NUMMONEDA", TextBox3.Text.Trim, EmpCodigo)
         ' Clearing the currency reloads the default. Otherwise the decimals and exchange rate
         ' follow the currency typed.
         If TextBox3.Text = "" Then

@@ -423,7 +423,7 @@ Public Class RangoProduccionMataderoSubProducto
     ''' Example: TextBox1 "3" with TextBox2 empty gives "AND S.NUMSUCURSAL &gt;= '3' ".
     ''' </summary>
     Private Sub ArmarCondicion()
-        condiciones = ""
+        condiciones = "AND PM.CODEMPRESA = " & EmpCodigo & " "
 
         If TextBox1.Text.Trim.Length <> 0 And TextBox2.Text.Trim.Length <> 0 Then
             condiciones &= "AND S.NUMSUCURSAL >= '" & TextBox1.Text.Trim.Replace("'", "''") & "' AND S.NUMSUCURSAL <= '" & TextBox2.Text.Trim.Replace("'", "''") & "' "
@@ -569,6 +569,7 @@ Public Class RangoProduccionMataderoSubProducto
     ''' </summary>
     Private Sub TextBox3_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox3.Validated
         Mensaje(funcion.descripcion_rango(TextBox3, Label11, "NUMMONEDA", "MONEDA", "DESMONEDA", EmpCodigo))
+        TextBox3.Tag = funcion.Validar_Tabla("CODMONEDA", "MONEDA", "NUMMONEDA", TextBox3.Text.Trim, EmpCodigo)
         If TextBox3.Text = "" Then
             Call MonedaPredeterminada()
         Else

@@ -594,7 +594,7 @@ Public Class RangoProduccionPolloCuentaContable
     Private Sub ArmarCondicion()
 
         ' Reset on every run so clauses do not pile up across clicks.
-        condiciones = ""
+        condiciones = " AND PP.CODEMPRESA = " & EmpCodigo & " "
         condicionesMovimiento = ""
 
         ' Lot numbers are compared as quoted strings, the same ordering Validaciones uses. With
@@ -786,6 +786,7 @@ Public Class RangoProduccionPolloCuentaContable
     Private Sub TextBox3_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox3.Validated
 
         Mensaje(funcion.descripcion_rango(TextBox3, Label11, "NUMMONEDA", "MONEDA", "DESMONEDA", EmpCodigo))
+        TextBox3.Tag = funcion.Validar_Tabla("CODMONEDA", "MONEDA", "NUMMONEDA", TextBox3.Text.Trim, EmpCodigo)
 
         ' An emptied currency falls back to the default. Otherwise decimals and rate are reloaded
         ' for the typed number.

@@ -56,8 +56,10 @@ Public Class Informes
         Return CInt(Val(texto))
     End Function
 
-    ' The first day of a period: a date, or the 1 January of a bare year.
+    ' The first day of a period: a date, or the 1 January of a bare year; an empty text is read
+    ' as SQL Server reads an empty date (1/1/1900), so the period has no lower bound.
     Private Shared Function Desde(ByVal texto As String) As Date
+        If texto.Trim.Length = 0 Then Return New Date(1900, 1, 1)
         If texto.Trim.Length > 4 Then Return CDate(texto).Date
         Return New Date(Anio(texto), 1, 1)
     End Function
