@@ -1,14 +1,22 @@
-' Lookups on the company's tables that every part shares. Descripcion_Tabla, Validar_Tabla,
-' Maximo and the screen helpers paste their arguments into the SQL as given: callers pass
+' Lookups on the company's tables that every part shares. Values (valor, the company) go as
+' parameters; columns, tables and conditions are pasted into the SQL as given: callers pass
 ' conditions and expressions in them, and may end a condition with "--" to comment out the rest
 ' of the line, so the statement stays on one line.
 Public Class Funcion
     Private ser As New BD.ABD
 
-    Private Function PrimerValor(ByVal sql As String, ByVal siNoHay As Object) As Object
+    Private Function Comando(ByVal cnn As SqlConnection, ByVal sql As String, ByVal ParamArray valores() As Object) As SqlCommand
+        Dim cmd As New SqlCommand(sql, cnn)
+        For i As Integer = 0 To valores.Length - 1
+            cmd.Parameters.AddWithValue("@P" & i, valores(i))
+        Next
+        Return cmd
+    End Function
+
+    Private Function PrimerValor(ByVal sql As String, ByVal siNoHay As Object, ByVal ParamArray valores() As Object) As Object
         Dim cnn As SqlConnection = ser.Abrir()
         Try
-            Dim dr As SqlDataReader = New SqlCommand(sql, cnn).ExecuteReader()
+            Dim dr As SqlDataReader = Comando(cnn, sql, valores).ExecuteReader()
             ' The value is read from the last column: callers may put a column of their own first.
             If dr.Read() AndAlso Not dr.IsDBNull(dr.FieldCount - 1) Then Return dr(dr.FieldCount - 1)
             Return siNoHay
@@ -21,11 +29,7 @@ Public Class Funcion
         Dim ds As New DataSet
         Dim cnn As SqlConnection = ser.Abrir()
         Try
-            Dim cmd As New SqlCommand(sql, cnn)
-            For i As Integer = 0 To valores.Length - 1
-                cmd.Parameters.AddWithValue("@P" & i, valores(i))
-            Next
-            Call New SqlDataAdapter(cmd).Fill(ds)
+            Call New SqlDataAdapter(Comando(cnn, sql, valores)).Fill(ds)
         Finally
             ser.Cerrar(cnn)
         End Try
@@ -35,13 +39,13 @@ Public Class Funcion
     ' The trimmed text of campo in the row of tabla where clave = valor for the company; "0" when
     ' there is none.
     Public Function Descripcion_Tabla(ByVal campo As String, ByVal tabla As String, ByVal clave As String, ByVal valor As String, ByVal codEmpresa As String) As String
-        Return CStr(PrimerValor("SELECT RTRIM(" & campo & ") FROM " & tabla & " WHERE " & clave & " = '" & valor & "' AND CODEMPRESA = " & codEmpresa, "0"))
+        Return CStr(PrimerValor("SELECT RTRIM(" & campo & ") FROM " & tabla & " WHERE " & clave & " = @P0 AND CODEMPRESA = @P1", "0", valor, Val(codEmpresa)))
     End Function
 
     ' The value of campo in the row of tabla where clave = valor for the company; 0 when there is
     ' none.
     Public Function Validar_Tabla(ByVal campo As String, ByVal tabla As String, ByVal clave As String, ByVal valor As String, ByVal codEmpresa As String) As Object
-        Return PrimerValor("SELECT " & campo & " FROM " & tabla & " WHERE " & clave & " = '" & valor & "' AND CODEMPRESA = " & codEmpresa, 0)
+        Return PrimerValor("SELECT " & campo & " FROM " & tabla & " WHERE " & clave & " = @P0 AND CODEMPRESA = @P1", 0, valor, Val(codEmpresa))
     End Function
 
     ' The highest campo in tabla (tabla may carry its own WHERE); 0 for an empty table, -1 on an
@@ -78,12 +82,12 @@ Public Class Funcion
         Return Val(Predeterminado("DECIMALES", "NUMMONEDA", "DESMONEDA", "MONEDA", codEmpresa, "PRIORIDAD").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r(0)).FirstOrDefault()) <> 0
     End Function
 
-    ' An open reader on the rows of tabla that meet condicion & codEmpresa, with the columns
+    ' An open reader on the rows of tabla that meet condicion & the company, with the columns
     ' Codigo, Numero and Descripcion; it closes its connection when it is closed.
     Public Function Buscar_Tabla(ByVal clave As String, ByVal numero As String, ByVal descripcion As String, ByVal tabla As String, ByVal condicion As String, ByVal codEmpresa As String, ByVal orden As Integer) As SqlDataReader
         Dim cnn As SqlConnection = ser.Abrir()
-        Return New SqlCommand("SELECT " & clave & " AS Codigo, RTRIM(" & numero & ") AS Numero, RTRIM(" & descripcion & ") AS Descripcion FROM " & tabla &
-                              " WHERE " & condicion & codEmpresa & " ORDER BY " & If(orden = 0, clave, numero), cnn).ExecuteReader(CommandBehavior.CloseConnection)
+        Return Comando(cnn, "SELECT " & clave & " AS Codigo, RTRIM(" & numero & ") AS Numero, RTRIM(" & descripcion & ") AS Descripcion FROM " & tabla &
+                       " WHERE " & condicion & "@P0 ORDER BY " & If(orden = 0, clave, numero), Val(codEmpresa)).ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     ' A range field: an empty box means "all" and clears the label; a number that exists shows its
