@@ -6,7 +6,6 @@ Imports Microsoft.Data.Sqlite
 
 Public Module Funciones
     Private ReadOnly Tipos As New Dictionary(Of String, Tipo)
-    Private ReadOnly Dias As String() = {"Domingo", "Lunes", "Martes", "Miércoles", "Jueves", "Viernes", "Sábado"}
 
     Public Sub Registrar(cn As SqliteConnection)
         cn.CreateCollation("CI", Function(a As String, b As String) String.Compare(a.TrimEnd(" "c), b.TrimEnd(" "c), CultureInfo.InvariantCulture, CompareOptions.IgnoreCase))
@@ -14,21 +13,14 @@ Public Module Funciones
         Definir(cn, "t_num", Function(a) ANumero(a(0)))
         Definir(cn, "t_div", AddressOf Dividir)
         Definir(cn, "t_getdate", Function(a) Iso(DateTime.Now))
-        Definir(cn, "t_datepart", Function(a) If(EsNulo(a(1)), DBNull.Value, CObj(ParteFecha(CStr(a(0)), Fecha(a(1))))))
-        Definir(cn, "t_datename", AddressOf NombreParte)
-        Definir(cn, "t_dateadd", AddressOf SumarFecha)
-        Definir(cn, "t_datediff", AddressOf DiferenciaFechas)
+        Definir(cn, "t_datepart", Function(a) If(EsNulo(a(1)), DBNull.Value, CObj(CLng(If(CStr(a(0)) = "YEAR", Fecha(a(1)).Year, Fecha(a(1)).Month)))))
+        Definir(cn, "t_datename", Function(a) If(EsNulo(a(1)), DBNull.Value, CObj(NombreMes(Fecha(a(1))))))
         Definir(cn, "t_round", AddressOf Redondeo)
-        Definir(cn, "t_floor", Function(a) Entero(a(0), AddressOf Math.Floor))
-        Definir(cn, "t_ceiling", Function(a) Entero(a(0), AddressOf Math.Ceiling))
-        Definir(cn, "t_power", Function(a) If(EsNulo(a(0)) OrElse EsNulo(a(1)), DBNull.Value, CObj(Math.Pow(CDbl(a(0)), CDbl(a(1))))))
         Definir(cn, "t_len", Function(a) If(EsNulo(a(0)), DBNull.Value, CObj(CLng(CStr(a(0)).TrimEnd(" "c).Length))))
         Definir(cn, "t_upper", Function(a) If(EsNulo(a(0)), DBNull.Value, CObj(CStr(a(0)).ToUpperInvariant())))
-        Definir(cn, "t_lower", Function(a) If(EsNulo(a(0)), DBNull.Value, CObj(CStr(a(0)).ToLowerInvariant())))
         Definir(cn, "t_substring", Function(a) Subcadena(a(0), a(1), a(2)))
         Definir(cn, "t_left", Function(a) Subcadena(a(0), 1L, a(1)))
         Definir(cn, "t_right", Function(a) If(EsNulo(a(0)) OrElse EsNulo(a(1)), DBNull.Value, Subcadena(a(0), CStr(a(0)).Length - CLng(a(1)) + 1, a(1))))
-        Definir(cn, "t_replace", AddressOf Reemplazar)
         Definir(cn, "t_charindex", Function(a) If(EsNulo(a(0)) OrElse EsNulo(a(1)), DBNull.Value,
             CObj(CLng(CStr(a(1)).IndexOf(CStr(a(0)), Math.Min(CStr(a(1)).Length, Math.Max(0, CInt(CLng(ANumero(a(2))) - 1))), StringComparison.OrdinalIgnoreCase) + 1))))
         Definir(cn, "t_replicate", Function(a) If(EsNulo(a(0)) OrElse EsNulo(a(1)) OrElse CLng(a(1)) < 0, DBNull.Value,
@@ -58,7 +50,7 @@ Public Module Funciones
     End Function
 
     Private Function Fecha(v As Object) As DateTime
-        If TypeOf v Is String Then Return LeerFecha(CStr(v), -1)
+        If TypeOf v Is String Then Return LeerFecha(CStr(v))
         Return CDate(Convertir(v, Tipo.Fecha))
     End Function
 
@@ -68,71 +60,6 @@ Public Module Funciones
         If CDbl(y) = 0 Then Throw New ErrorSql(8134, "Divide by zero error encountered.")
         If CLng(a(2)) = 1 AndAlso TypeOf x Is Long AndAlso TypeOf y Is Long Then Return CLng(x) \ CLng(y)
         Return CDbl(x) / CDbl(y)
-    End Function
-
-    Private Function ParteFecha(parte As String, d As DateTime) As Long
-        Select Case parte
-            Case "YEAR" : Return d.Year
-            Case "QUARTER" : Return (d.Month - 1) \ 3 + 1
-            Case "MONTH" : Return d.Month
-            Case "DAYOFYEAR" : Return d.DayOfYear
-            Case "DAY" : Return d.Day
-            Case "WEEK" : Return (d.DayOfYear - 1 + (CInt(New DateTime(d.Year, 1, 1).DayOfWeek) + 6) Mod 7) \ 7 + 1
-            Case "WEEKDAY" : Return (CInt(d.DayOfWeek) + 6) Mod 7 + 1 ' Spanish: the week starts on Monday
-            Case "HOUR" : Return d.Hour
-            Case "MINUTE" : Return d.Minute
-            Case "SECOND" : Return d.Second
-            Case Else : Return d.Millisecond
-        End Select
-    End Function
-
-    Private Function NombreParte(a As Object()) As Object
-        If EsNulo(a(1)) Then Return DBNull.Value
-        Dim d = Fecha(a(1))
-        Select Case CStr(a(0))
-            Case "MONTH" : Return NombreMes(d)
-            Case "WEEKDAY" : Return Dias(CInt(d.DayOfWeek))
-            Case Else : Return ParteFecha(CStr(a(0)), d).ToString(Inv)
-        End Select
-    End Function
-
-    Private Function SumarFecha(a As Object()) As Object
-        If EsNulo(a(1)) OrElse EsNulo(a(2)) Then Return DBNull.Value
-        Dim d = Fecha(a(2))
-        Dim n = CDbl(ANumero(a(1)))
-        Dim k = CInt(Math.Truncate(n))
-        Select Case CStr(a(0))
-            Case "YEAR" : d = d.AddYears(k)
-            Case "QUARTER" : d = d.AddMonths(3 * k)
-            Case "MONTH" : d = d.AddMonths(k)
-            Case "WEEK" : d = d.AddDays(7 * k)
-            Case "DAY", "DAYOFYEAR", "WEEKDAY" : d = d.AddDays(k)
-            Case "HOUR" : d = d.AddHours(k)
-            Case "MINUTE" : d = d.AddMinutes(k)
-            Case "SECOND" : d = d.AddSeconds(k)
-            Case Else : d = d.AddMilliseconds(k)
-        End Select
-        Return Iso(d)
-    End Function
-
-    Private Function DiferenciaFechas(a As Object()) As Object
-        If EsNulo(a(1)) OrElse EsNulo(a(2)) Then Return DBNull.Value
-        Dim x = Fecha(a(1)), y = Fecha(a(2))
-        Select Case CStr(a(0))
-            Case "YEAR" : Return CLng(y.Year - x.Year)
-            Case "QUARTER" : Return CLng((y.Year - x.Year) * 4 + ((y.Month - 1) \ 3 - (x.Month - 1) \ 3))
-            Case "MONTH" : Return CLng((y.Year - x.Year) * 12 + y.Month - x.Month)
-            Case "WEEK" : Return CLng((y.Date.AddDays(-CInt(y.DayOfWeek)) - x.Date.AddDays(-CInt(x.DayOfWeek))).TotalDays / 7)
-            Case "DAY", "DAYOFYEAR", "WEEKDAY" : Return CLng((y.Date - x.Date).TotalDays)
-            Case "HOUR" : Return CLng((Trunc(y, TimeSpan.TicksPerHour) - Trunc(x, TimeSpan.TicksPerHour)) / TimeSpan.TicksPerHour)
-            Case "MINUTE" : Return CLng((Trunc(y, TimeSpan.TicksPerMinute) - Trunc(x, TimeSpan.TicksPerMinute)) / TimeSpan.TicksPerMinute)
-            Case "SECOND" : Return CLng((Trunc(y, TimeSpan.TicksPerSecond) - Trunc(x, TimeSpan.TicksPerSecond)) / TimeSpan.TicksPerSecond)
-            Case Else : Return CLng((y - x).TotalMilliseconds)
-        End Select
-    End Function
-
-    Private Function Trunc(d As DateTime, unidad As Long) As Long
-        Return d.Ticks - d.Ticks Mod unidad
     End Function
 
     ' ROUND(x, n[, f]): half away from zero on the exact decimal value; f <> 0 truncates.
@@ -154,13 +81,6 @@ Public Module Funciones
         Return CDbl(d)
     End Function
 
-    Private Function Entero(v As Object, f As Func(Of Double, Double)) As Object
-        If EsNulo(v) Then Return DBNull.Value
-        Dim x = ANumero(v)
-        If TypeOf x Is Long Then Return x
-        Return f(CDbl(x))
-    End Function
-
     ' SUBSTRING as T-SQL counts it: a start before 1 shortens the length.
     Private Function Subcadena(s As Object, inicio As Object, largo As Object) As Object
         If EsNulo(s) OrElse EsNulo(inicio) OrElse EsNulo(largo) Then Return DBNull.Value
@@ -170,12 +90,6 @@ Public Module Funciones
         Dim desde = Math.Max(i, 1), hasta = Math.Min(i + n - 1, t.Length)
         If hasta < desde Then Return ""
         Return t.Substring(CInt(desde - 1), CInt(hasta - desde + 1))
-    End Function
-
-    Private Function Reemplazar(a As Object()) As Object
-        If EsNulo(a(0)) OrElse EsNulo(a(1)) OrElse EsNulo(a(2)) Then Return DBNull.Value
-        If CStr(a(1)) = "" Then Return a(0)
-        Return CStr(a(0)).Replace(CStr(a(1)), CStr(a(2)), StringComparison.OrdinalIgnoreCase)
     End Function
 
     ' STR(x, length, decimals): right-aligned; asterisks when it does not fit.

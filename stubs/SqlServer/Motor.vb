@@ -34,7 +34,7 @@ Public Class FuncionUsuario
     Public Cuerpo As IList(Of TSqlStatement)
 End Class
 
-' BREAK, CONTINUE and RETURN leave the statements they are in.
+' RETURN (and a cancelled batch) leaves the statements it is in.
 Public Class Salto
     Inherits Exception
     Public Clase As String
@@ -283,7 +283,6 @@ End Class
 
 ' One batch being run: its variables, table variables and cursors.
 Public Class Contexto
-    Public Shared ReadOnly Globales As New HashSet(Of String) From {"@G_FETCH_STATUS", "@G_ROWCOUNT", "@G_IDENTITY", "@G_ERROR", "@G_TRANCOUNT"}
     Private Shared ultimaTabla As Integer
     Public ReadOnly Sesion As Sesion
     Public ReadOnly Salida As List(Of Object)
@@ -292,8 +291,6 @@ Public Class Contexto
     Private ReadOnly cursores As New Dictionary(Of String, Cursor)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly traducidas As New Dictionary(Of TSqlFragment, Sentencia)
     Private estadoFetch As Long = -1
-    Private filas As Long
-    Private identidad As Object = DBNull.Value
 
     Public Sub New(sesion As Sesion, salida As List(Of Object))
         Me.Sesion = sesion : Me.Salida = salida
@@ -334,16 +331,7 @@ Public Class Contexto
         Dim c = Motor.Cn.CreateCommand()
         c.CommandText = s.Sql
         For Each n In s.Variables
-            Dim v As Object
-            Select Case n
-                Case "@G_FETCH_STATUS" : v = estadoFetch
-                Case "@G_ROWCOUNT" : v = filas
-                Case "@G_IDENTITY" : v = identidad
-                Case "@G_TRANCOUNT" : v = If(Sesion Is Nothing, 0, Sesion.Nivel)
-                Case "@G_ERROR" : v = 0
-                Case Else : v = ParaSqlite(Variables(n).Valor)
-            End Select
-            c.Parameters.AddWithValue(n, v)
+            c.Parameters.AddWithValue(n, If(n = "@G_FETCH_STATUS", estadoFetch, ParaSqlite(Variables(n).Valor)))
         Next
         Return c
     End Function
@@ -374,9 +362,7 @@ Public Class Contexto
     Private Function Cambiar(s As Sentencia) As Long
         Motor.ErrorPendiente = Nothing
         Using c = Comando(s)
-            Dim n = c.ExecuteNonQuery()
-            filas = n
-            Return n
+            Return c.ExecuteNonQuery()
         End Using
     End Function
 
@@ -426,15 +412,8 @@ Public Class Contexto
                 Dim s = CType(st, SetVariableStatement)
                 If s.Expression Is Nothing OrElse s.Variable Is Nothing Then Throw NoSoportado(st)
                 Dim de As Tipo = Nothing
-                Dim valor As Object
-                If s.AssignmentKind = AssignmentKind.Equals Then
-                    valor = Evaluar(s.Expression, de)
-                Else
-                    valor = Evaluar(New BinaryExpression With {.FirstExpression = s.Variable, .SecondExpression = s.Expression,
-                        .BinaryExpressionType = CType([Enum].Parse(GetType(BinaryExpressionType), s.AssignmentKind.ToString().Replace("Equals", "")), BinaryExpressionType)}, de)
-                End If
+                Dim valor = Evaluar(s.Expression, de)
                 Asignar(s.Variable.Name, valor, de)
-                filas = 1
             Case TypeOf st Is SelectStatement
                 Seleccionar(CType(st, SelectStatement))
             Case TypeOf st Is InsertStatement
@@ -457,19 +436,10 @@ Public Class Contexto
                 Dim s = CType(st, WhileStatement)
                 While Cierto(s.Predicate)
                     If Sesion IsNot Nothing AndAlso Sesion.Cancelado() Then Throw New Salto("ATTENTION")
-                    Try
-                        Ejecutar(s.Statement)
-                    Catch x As Salto When x.Clase = "BREAK"
-                        Exit While
-                    Catch x As Salto When x.Clase = "CONTINUE"
-                    End Try
+                    Ejecutar(s.Statement)
                 End While
             Case TypeOf st Is BeginEndBlockStatement
                 Ejecutar(CType(st, BeginEndBlockStatement).StatementList.Statements)
-            Case TypeOf st Is BreakStatement
-                Throw New Salto("BREAK")
-            Case TypeOf st Is ContinueStatement
-                Throw New Salto("CONTINUE")
             Case TypeOf st Is ReturnStatement
                 Dim r = CType(st, ReturnStatement)
                 Dim de As Tipo = Nothing
@@ -489,22 +459,14 @@ Public Class Contexto
                 Dim f = CType(st, FetchCursorStatement)
                 Dim c = BuscarCursor(f.Cursor)
                 If c.Filas Is Nothing Then Throw New ErrorSql(16917, "Cursor is not open.")
-                Dim orientacion = If(f.FetchType Is Nothing, FetchOrientation.Next, f.FetchType.Orientation)
-                Select Case orientacion
-                    Case FetchOrientation.Next, FetchOrientation.None : c.Posicion += 1
-                    Case FetchOrientation.First : c.Posicion = 0
-                    Case FetchOrientation.Prior : c.Posicion -= 1
-                    Case FetchOrientation.Last : c.Posicion = c.Filas.Count - 1
-                    Case Else : Throw NoSoportado(st)
-                End Select
-                If c.Posicion >= 0 AndAlso c.Posicion < c.Filas.Count Then
+                c.Posicion += 1
+                If c.Posicion < c.Filas.Count Then
                     estadoFetch = 0
                     For i = 0 To f.IntoVariables.Count - 1
                         Asignar(f.IntoVariables(i).Name, c.Filas(c.Posicion)(i), c.Columnas(i).Tipo)
                     Next
                 Else
                     estadoFetch = -1
-                    c.Posicion = Math.Max(-1, Math.Min(c.Posicion, c.Filas.Count))
                 End If
             Case TypeOf st Is CloseCursorStatement
                 BuscarCursor(CType(st, CloseCursorStatement).Cursor).Filas = Nothing
@@ -512,30 +474,15 @@ Public Class Contexto
                 Dim c = CType(st, DeallocateCursorStatement).Cursor
                 BuscarCursor(c)
                 cursores.Remove(c.Name.Value)
-            Case TypeOf st Is BeginTransactionStatement
-                Agregar(TransaccionDe(st).Comenzar(If(CType(st, BeginTransactionStatement).Name?.Identifier?.Value, "")))
-            Case TypeOf st Is CommitTransactionStatement
-                Agregar(TransaccionDe(st).Confirmar())
-            Case TypeOf st Is RollbackTransactionStatement
-                Agregar(TransaccionDe(st).Deshacer(If(CType(st, RollbackTransactionStatement).Name?.Identifier?.Value, "")))
-            Case TypeOf st Is SaveTransactionStatement
-                TransaccionDe(st).Guardar(CType(st, SaveTransactionStatement).Name.Identifier.Value)
             Case TypeOf st Is CreateTableStatement
                 Dim c = CType(st, CreateTableStatement)
                 Dim nombre = c.SchemaObjectName.BaseIdentifier.Value
                 Dim cols As New List(Of Columna)
                 Motor.Correr(Traductor.CrearTabla(Traductor.Q(nombre), c.Definition, cols))
                 Motor.Tablas(nombre) = cols
-            Case TypeOf st Is CreateIndexStatement
-                Dim c = CType(st, CreateIndexStatement)
-                Motor.Correr("CREATE " & If(c.Unique, "UNIQUE ", "") & "INDEX " & Traductor.Q(c.Name.Value) & " ON " & Traductor.Q(c.OnName.BaseIdentifier.Value) &
-                             " (" & String.Join(", ", c.Columns.Select(Function(k) Traductor.Q(k.Column.MultiPartIdentifier.Identifiers.Last().Value))) & ")")
             Case TypeOf st Is CreateFunctionStatement
                 Dim texto = String.Concat(Enumerable.Range(st.FirstTokenIndex, st.LastTokenIndex - st.FirstTokenIndex + 1).Select(Function(i) st.ScriptTokenStream(i).Text))
                 Motor.CrearFuncion(CType(st, CreateFunctionStatement), texto)
-            Case TypeOf st Is PrintStatement, TypeOf st Is PredicateSetStatement, TypeOf st Is SetTransactionIsolationLevelStatement,
-                 TypeOf st Is SetOnOffStatement, TypeOf st Is SetCommandStatement
-                ' no effect on the results the stand-in gives
             Case Else
                 Throw NoSoportado(st)
         End Select
@@ -544,15 +491,6 @@ Public Class Contexto
     Private Shared Function NoSoportado(st As TSqlFragment) As ErrorSql
         Return New ErrorSql(40001, "The SQL Server stand-in does not support " & st.GetType().Name & ".")
     End Function
-
-    Private Function TransaccionDe(st As TSqlStatement) As Sesion
-        If Sesion Is Nothing Then Throw NoSoportado(st)
-        Return Sesion
-    End Function
-
-    Private Sub Agregar(c As CambioTransaccion)
-        If c IsNot Nothing Then Salida.Add(c)
-    End Sub
 
     Private Function BuscarCursor(c As CursorId) As Cursor
         Dim r As Cursor = Nothing
@@ -565,7 +503,6 @@ Public Class Contexto
         If st.Into IsNot Nothing Then Throw NoSoportado(st)
         Dim s = Traducir(st, Function(t) t.Seleccion(st.QueryExpression))
         Dim r = Consultar(s)
-        filas = r.Count
         If s.Asignaciones.Count > 0 Then
             If r.Count > 0 Then
                 Dim ultima = r(r.Count - 1)

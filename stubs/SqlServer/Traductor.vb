@@ -128,10 +128,6 @@ Public Class Traductor
         Dim sql = "INSERT INTO " & Tabla(destino) & " (" & String.Join(", ", cols.Select(Function(c) Q(c.SqlNombre))) & ") "
         If TypeOf ins.InsertSource Is ValuesInsertSource Then
             Dim v = CType(ins.InsertSource, ValuesInsertSource)
-            If v.IsDefaultValues Then
-                s.Sql = "INSERT INTO " & Tabla(destino) & " DEFAULT VALUES"
-                Return s
-            End If
             Dim filas As New List(Of String)
             For Each fila In v.RowValues
                 If fila.ColumnValues.Count <> cols.Count Then
@@ -185,9 +181,6 @@ Public Class Traductor
             If a Is Nothing OrElse a.Column Is Nothing OrElse a.Variable IsNot Nothing Then Throw NoSoportado(sc)
             Dim col = BuscarEn(objetivo, Ultimo(a.Column.MultiPartIdentifier))
             Dim v = Escalar(a.NewValue, amb)
-            If a.AssignmentKind <> AssignmentKind.Equals Then
-                v = Binaria(Compuesta(a.AssignmentKind), New Expr(Q(objetivo.Alias) & "." & Q(col.SqlNombre), col.Tipo), v)
-            End If
             asignaciones.Add(Tuple.Create(col, ConvertirA(v, col.Tipo)))
         Next
         Dim donde = If(u.WhereClause IsNot Nothing, Condicion(u.WhereClause.SearchCondition, amb), Nothing)
@@ -244,22 +237,7 @@ Public Class Traductor
         For Each c In def.ColumnDefinitions
             Dim t = Tipo.Leer(TextoTipo(c.DataType))
             columnas.Add(New Columna(c.ColumnIdentifier.Value, t))
-            Dim p = Q(c.ColumnIdentifier.Value) & " " & t.ToString() & If(t.EsTexto, " COLLATE CI", "")
-            For Each r In c.Constraints
-                If TypeOf r Is NullableConstraintDefinition AndAlso Not CType(r, NullableConstraintDefinition).Nullable Then p &= " NOT NULL"
-                If TypeOf r Is UniqueConstraintDefinition Then p &= If(CType(r, UniqueConstraintDefinition).IsPrimaryKey, " PRIMARY KEY", " UNIQUE")
-            Next
-            If c.DefaultConstraint IsNot Nothing AndAlso TypeOf c.DefaultConstraint.Expression Is Literal Then
-                Dim l = CType(c.DefaultConstraint.Expression, Literal)
-                p &= " DEFAULT " & If(TypeOf l Is StringLiteral, Cadena(l.Value), l.Value)
-            End If
-            partes.Add(p)
-        Next
-        For Each r In def.TableConstraints
-            Dim u = TryCast(r, UniqueConstraintDefinition)
-            If u IsNot Nothing Then
-                partes.Add(If(u.IsPrimaryKey, "PRIMARY KEY", "UNIQUE") & " (" & String.Join(", ", u.Columns.Select(Function(c) Q(Ultimo(c.Column.MultiPartIdentifier)))) & ")")
-            End If
+            partes.Add(Q(c.ColumnIdentifier.Value) & " " & t.ToString() & If(t.EsTexto, " COLLATE CI", ""))
         Next
         Return "CREATE TABLE " & nombre & " (" & String.Join(", ", partes) & ")"
     End Function
@@ -336,37 +314,14 @@ Public Class Traductor
             Dim j = CType(t, QualifiedJoin)
             Dim i = TablaRef(j.FirstTableReference, amb)
             Dim d = TablaRef(j.SecondTableReference, amb)
-            Dim clase = ClaseJoin(j.QualifiedJoinType)
-            Return i & clase & d & " ON " & Condicion(j.SearchCondition, amb)
-        ElseIf TypeOf t Is UnqualifiedJoin Then
-            Dim j = CType(t, UnqualifiedJoin)
-            If j.UnqualifiedJoinType <> UnqualifiedJoinType.CrossJoin Then Throw NoSoportado(t)
-            Return TablaRef(j.FirstTableReference, amb) & " CROSS JOIN " & TablaRef(j.SecondTableReference, amb)
-        ElseIf TypeOf t Is JoinParenthesisTableReference Then
-            Return "(" & TablaRef(CType(t, JoinParenthesisTableReference).Join, amb) & ")"
+            Return i & If(j.QualifiedJoinType = QualifiedJoinType.LeftOuter, " LEFT JOIN ", " INNER JOIN ") & d & " ON " & Condicion(j.SearchCondition, amb)
         ElseIf TypeOf t Is QueryDerivedTable Then
             Dim d = CType(t, QueryDerivedTable)
             Dim c = Consulta(d.QueryExpression, amb.Padre, False)
-            Dim cols = c.Columnas
-            If d.Columns.Count > 0 Then
-                cols = New List(Of Columna)
-                For i = 0 To d.Columns.Count - 1
-                    cols.Add(New Columna(d.Columns(i).Value, c.Columnas(i).Tipo, c.Columnas(i).SqlNombre))
-                Next
-            End If
-            amb.Fuentes.Add(New Fuente(d.Alias.Value, Nothing, cols))
+            amb.Fuentes.Add(New Fuente(d.Alias.Value, Nothing, c.Columnas))
             Return "(" & c.Sql & ") AS " & Q(d.Alias.Value)
         End If
         Throw NoSoportado(t)
-    End Function
-
-    Private Shared Function ClaseJoin(t As QualifiedJoinType) As String
-        Select Case t
-            Case QualifiedJoinType.LeftOuter : Return " LEFT JOIN "
-            Case QualifiedJoinType.RightOuter : Return " RIGHT JOIN "
-            Case QualifiedJoinType.FullOuter : Return " FULL JOIN "
-            Case Else : Return " INNER JOIN "
-        End Select
     End Function
 
     Private Function BuscarEn(f As Fuente, columna As String) As Columna
@@ -383,15 +338,11 @@ Public Class Traductor
         Dim amb As Ambito = Nothing
         If TypeOf qe Is QuerySpecification Then
             r = Especificacion(CType(qe, QuerySpecification), padre, posicional, amb)
-        ElseIf TypeOf qe Is QueryParenthesisExpression Then
-            r = Consulta(CType(qe, QueryParenthesisExpression).QueryExpression, padre, posicional)
-            If qe.OrderByClause IsNot Nothing Then r.Sql = "SELECT * FROM (" & r.Sql & ")"
         ElseIf TypeOf qe Is BinaryQueryExpression Then
             Dim b = CType(qe, BinaryQueryExpression)
             Dim i = Miembro(b.FirstQueryExpression, padre, posicional)
             Dim d = Miembro(b.SecondQueryExpression, padre, posicional)
-            Dim op = If(b.BinaryQueryExpressionType = BinaryQueryExpressionType.Union, "UNION", If(b.BinaryQueryExpressionType = BinaryQueryExpressionType.Except, "EXCEPT", "INTERSECT"))
-            r = New Sentencia With {.Sql = i.Sql & " " & op & If(b.All, " ALL ", " ") & d.Sql}
+            r = New Sentencia With {.Sql = i.Sql & " UNION" & If(b.All, " ALL ", " ") & d.Sql}
             For k = 0 To i.Columnas.Count - 1
                 r.Columnas.Add(New Columna(i.Columnas(k).Nombre, Tipo.Mayor(i.Columnas(k).Tipo, If(k < d.Columnas.Count, d.Columnas(k).Tipo, Nothing)), i.Columnas(k).SqlNombre))
             Next
@@ -436,8 +387,8 @@ Public Class Traductor
     ' An ORDER BY expression of a UNION that repeats an item of the first query's select list (as
     ' SQL Server allows): that item's position, -1 when none.
     Private Shared Function PosicionEnUnion(qe As QueryExpression, e As ScalarExpression) As Integer
-        While TypeOf qe Is BinaryQueryExpression OrElse TypeOf qe Is QueryParenthesisExpression
-            qe = If(TypeOf qe Is BinaryQueryExpression, CType(qe, BinaryQueryExpression).FirstQueryExpression, CType(qe, QueryParenthesisExpression).QueryExpression)
+        While TypeOf qe Is BinaryQueryExpression
+            qe = CType(qe, BinaryQueryExpression).FirstQueryExpression
         End While
         Dim qs = TryCast(qe, QuerySpecification)
         If qs Is Nothing Then Return -1
@@ -486,7 +437,6 @@ Public Class Traductor
             ElseIf TypeOf el Is SelectSetVariable Then
                 Dim v = CType(el, SelectSetVariable)
                 Dim x = Escalar(v.Expression, amb)
-                If v.AssignmentKind <> AssignmentKind.Equals Then x = Binaria(Compuesta(v.AssignmentKind), Variable(v.Variable.Name), x)
                 r.Asignaciones.Add(v)
                 Agregar(r, cols, "", x, True)
             Else
@@ -508,7 +458,6 @@ Public Class Traductor
             Next
             sql &= " GROUP BY " & String.Join(", ", g)
         End If
-        If qe.HavingClause IsNot Nothing Then sql &= " HAVING " & Condicion(qe.HavingClause.SearchCondition, amb)
         r.Sql = sql
         Return r
     End Function
@@ -527,16 +476,6 @@ Public Class Traductor
         Return New Expr(v.Nombre, v.Tipo)
     End Function
 
-    Private Shared Function Compuesta(k As AssignmentKind) As BinaryExpressionType
-        Select Case k
-            Case AssignmentKind.AddEquals : Return BinaryExpressionType.Add
-            Case AssignmentKind.SubtractEquals : Return BinaryExpressionType.Subtract
-            Case AssignmentKind.MultiplyEquals : Return BinaryExpressionType.Multiply
-            Case AssignmentKind.DivideEquals : Return BinaryExpressionType.Divide
-            Case Else : Return BinaryExpressionType.Modulo
-        End Select
-    End Function
-
     Private Function Escalar(e As ScalarExpression, amb As Ambito) As Expr
         If TypeOf e Is IntegerLiteral Then
             Dim v = CType(e, IntegerLiteral).Value
@@ -546,39 +485,25 @@ Public Class Traductor
             Dim partes = v.Split("."c)
             Dim escala = If(partes.Length > 1, partes(1).Length, 0)
             Return New Expr(v, New Tipo("NUMERIC", Math.Max(1, partes(0).TrimStart("0"c).Length) + escala, escala))
-        ElseIf TypeOf e Is RealLiteral Then
-            Return New Expr(CType(e, RealLiteral).Value, Tipo.Float)
-        ElseIf TypeOf e Is MoneyLiteral Then
-            Return New Expr(CType(e, MoneyLiteral).Value.TrimStart("$"c), New Tipo("NUMERIC", 19, 4))
         ElseIf TypeOf e Is StringLiteral Then
             Dim v = CType(e, StringLiteral).Value
             Return New Expr(Cadena(v), New Tipo("VARCHAR", , , Math.Max(1, v.Length)), v)
         ElseIf TypeOf e Is NullLiteral Then
             Return New Expr("NULL", Nothing)
-        ElseIf TypeOf e Is BinaryLiteral Then
-            Dim v = CType(e, BinaryLiteral).Value
-            Return New Expr("X'" & v.Substring(2) & If(v.Length Mod 2 = 1, "0", "") & "'", New Tipo("VARBINARY", , , -1))
         ElseIf TypeOf e Is VariableReference Then
             Return Variable(CType(e, VariableReference).Name)
         ElseIf TypeOf e Is GlobalVariableExpression Then
-            Dim n = CType(e, GlobalVariableExpression).Name.ToUpperInvariant()
-            Dim nombre = "@G_" & n.Substring(2)
-            If Not Contexto.Globales.Contains(nombre) Then Throw NoSoportado(e)
-            s.Variables.Add(nombre)
-            Return New Expr(nombre, If(n = "@@IDENTITY", New Tipo("NUMERIC", 38, 0), Tipo.Int))
+            If Not CType(e, GlobalVariableExpression).Name.Equals("@@FETCH_STATUS", StringComparison.OrdinalIgnoreCase) Then Throw NoSoportado(e)
+            s.Variables.Add("@G_FETCH_STATUS")
+            Return New Expr("@G_FETCH_STATUS", Tipo.Int)
         ElseIf TypeOf e Is ColumnReferenceExpression Then
             Return ColumnaRef(CType(e, ColumnReferenceExpression), amb)
         ElseIf TypeOf e Is ParenthesisExpression Then
             Dim x = Escalar(CType(e, ParenthesisExpression).Expression, amb)
             Return New Expr("(" & x.Sql & ")", x.Tipo, x.Texto)
         ElseIf TypeOf e Is UnaryExpression Then
-            Dim u = CType(e, UnaryExpression)
-            Dim x = Escalar(u.Expression, amb)
-            Select Case u.UnaryExpressionType
-                Case UnaryExpressionType.Negative : Return New Expr("(-" & Num(x) & ")", If(x.EsTexto, Tipo.Float, x.Tipo))
-                Case UnaryExpressionType.Positive : Return x
-                Case Else : Return New Expr("(~" & x.Sql & ")", x.Tipo)
-            End Select
+            Dim x = Escalar(CType(e, UnaryExpression).Expression, amb)
+            Return New Expr("(-" & Num(x) & ")", If(x.EsTexto, Tipo.Float, x.Tipo))
         ElseIf TypeOf e Is BinaryExpression Then
             Dim b = CType(e, BinaryExpression)
             Return Binaria(b.BinaryExpressionType, Escalar(b.FirstExpression, amb), Escalar(b.SecondExpression, amb))
@@ -638,24 +563,9 @@ Public Class Traductor
                 t = Tipo.Mayor(t, x.Tipo)
             End If
             Return New Expr(sql & " END", t)
-        ElseIf TypeOf e Is IIfCall Then
-            Dim c = CType(e, IIfCall)
-            Dim x = Escalar(c.ThenExpression, amb), y = Escalar(c.ElseExpression, amb)
-            Return New Expr("CASE WHEN " & Condicion(c.Predicate, amb) & " THEN " & x.Sql & " ELSE " & y.Sql & " END", Tipo.Mayor(x.Tipo, y.Tipo))
-        ElseIf TypeOf e Is CoalesceExpression Then
-            Dim xs = CType(e, CoalesceExpression).Expressions.Select(Function(k) Escalar(k, amb)).ToList()
-            Dim t As Tipo = Nothing
-            For Each x In xs : t = Tipo.Mayor(t, x.Tipo) : Next
-            Return New Expr("coalesce(" & String.Join(", ", xs.Select(Function(x) ConvertirA(x, t))) & ")", t)
-        ElseIf TypeOf e Is NullIfExpression Then
-            Dim n = CType(e, NullIfExpression)
-            Dim x = Escalar(n.FirstExpression, amb)
-            Return New Expr("CASE WHEN " & Comparacion(x, "=", Escalar(n.SecondExpression, amb)) & " THEN NULL ELSE " & x.Sql & " END", x.Tipo)
         ElseIf TypeOf e Is ScalarSubquery Then
             Dim c = Consulta(CType(e, ScalarSubquery).QueryExpression, amb, False)
             Return New Expr("(" & c.Sql & ")", If(c.Columnas.Count > 0, c.Columnas(0).Tipo, Nothing))
-        ElseIf TypeOf e Is ParameterlessCall Then
-            If CType(e, ParameterlessCall).ParameterlessCallType = ParameterlessCallType.CurrentTimestamp Then Return New Expr("t_getdate()", Tipo.Fecha)
         End If
         Throw NoSoportado(e)
     End Function
@@ -700,7 +610,7 @@ Public Class Traductor
     End Class
 
     Private Shared Function AgregadoExterno(f As FunctionCall, amb As Ambito) As Boolean
-        If amb.Padre Is Nothing OrElse Not {"SUM", "AVG", "MAX", "MIN", "COUNT", "COUNT_BIG"}.Contains(f.FunctionName.Value.ToUpperInvariant()) Then Return False
+        If amb.Padre Is Nothing OrElse Not {"SUM", "MAX", "MIN", "COUNT"}.Contains(f.FunctionName.Value.ToUpperInvariant()) Then Return False
         Dim v As New Referencias
         For Each p In f.Parameters : p.Accept(v) : Next
         Return v.Lista.Count > 0 AndAlso v.Lista.All(Function(c) c.MultiPartIdentifier IsNot Nothing AndAlso Not amb.Fuentes.Any(
@@ -736,11 +646,8 @@ Public Class Traductor
                     Dim largo = If(x.Tipo Is Nothing OrElse y.Tipo Is Nothing OrElse x.Tipo.Largo < 0 OrElse y.Tipo.Largo < 0, 8000, Math.Min(8000, x.Tipo.Largo + y.Tipo.Largo))
                     Return New Expr("(" & x.Sql & " || " & y.Sql & ")", New Tipo("VARCHAR", , , largo))
                 End If
-                If x.EsFecha AndAlso Not y.EsFecha Then Return New Expr("t_dateadd('DAY', " & Num(y) & ", " & x.Sql & ")", x.Tipo)
-                If y.EsFecha AndAlso Not x.EsFecha Then Return New Expr("t_dateadd('DAY', " & Num(x) & ", " & y.Sql & ")", y.Tipo)
                 Return New Expr("(" & Num(x) & " + " & Num(y) & ")", Tipo.Aritmetica("+", Numerico(x), Numerico(y)))
             Case BinaryExpressionType.Subtract
-                If x.EsFecha AndAlso Not y.EsFecha Then Return New Expr("t_dateadd('DAY', -(" & Num(y) & "), " & x.Sql & ")", x.Tipo)
                 Return New Expr("(" & Num(x) & " - " & Num(y) & ")", Tipo.Aritmetica("-", Numerico(x), Numerico(y)))
             Case BinaryExpressionType.Multiply
                 Return New Expr("(" & Num(x) & " * " & Num(y) & ")", Tipo.Aritmetica("*", Numerico(x), Numerico(y)))
@@ -749,10 +656,6 @@ Public Class Traductor
                 Return New Expr("t_div(" & Num(x) & ", " & Num(y) & ", " & If(t IsNot Nothing AndAlso t.EsEntero, 1, 0) & ")", t)
             Case BinaryExpressionType.Modulo
                 Return New Expr("(" & Num(x) & " % " & Num(y) & ")", Tipo.Aritmetica("%", Numerico(x), Numerico(y)))
-            Case BinaryExpressionType.BitwiseAnd
-                Return New Expr("(" & x.Sql & " & " & y.Sql & ")", Tipo.Mayor(x.Tipo, y.Tipo))
-            Case BinaryExpressionType.BitwiseOr
-                Return New Expr("(" & x.Sql & " | " & y.Sql & ")", Tipo.Mayor(x.Tipo, y.Tipo))
         End Select
         Throw New ErrorSql(40001, "The SQL Server stand-in does not support the operator " & op.ToString())
     End Function
@@ -808,97 +711,56 @@ Public Class Traductor
             Return New Expr("t_udf_" & nombre & "(" & String.Join(", ", xs) & ")", fn.Retorno)
         End If
         Dim x = If(args.Count > 0 AndAlso Not (TypeOf args(0) Is ColumnReferenceExpression AndAlso CType(args(0), ColumnReferenceExpression).ColumnType = ColumnType.Wildcard) AndAlso
-                   Not {"DATEPART", "DATENAME", "DATEADD", "DATEDIFF"}.Contains(nombre), Escalar(args(0), amb), Nothing)
+                   nombre <> "DATENAME", Escalar(args(0), amb), Nothing)
         Dim distinto = If(f.UniqueRowFilter = UniqueRowFilter.Distinct, "DISTINCT ", "")
         Select Case nombre
             Case "ISNULL"
                 Dim y = Escalar(args(1), amb)
                 Return New Expr("ifnull(" & x.Sql & ", " & ConvertirA(y, x.Tipo) & ")", If(x.Tipo, y.Tipo))
-            Case "GETDATE", "SYSDATETIME", "GETUTCDATE"
+            Case "GETDATE"
                 Return New Expr("t_getdate()", Tipo.Fecha)
-            Case "YEAR", "MONTH", "DAY"
+            Case "YEAR", "MONTH"
                 Return New Expr("t_datepart('" & nombre & "', " & x.Sql & ")", Tipo.Int)
-            Case "DATEPART"
-                Return New Expr("t_datepart('" & Parte(args(0)) & "', " & Escalar(args(1), amb).Sql & ")", Tipo.Int)
             Case "DATENAME"
                 Return New Expr("t_datename('" & Parte(args(0)) & "', " & Escalar(args(1), amb).Sql & ")", New Tipo("VARCHAR", , , 30))
-            Case "DATEADD"
-                Dim d = Escalar(args(2), amb)
-                Return New Expr("t_dateadd('" & Parte(args(0)) & "', " & Num(Escalar(args(1), amb)) & ", " & d.Sql & ")", If(d.EsFecha, d.Tipo, Tipo.Fecha))
-            Case "DATEDIFF"
-                Return New Expr("t_datediff('" & Parte(args(0)) & "', " & Escalar(args(1), amb).Sql & ", " & Escalar(args(2), amb).Sql & ")", Tipo.Int)
             Case "SUM"
                 Dim t = If(x.Tipo Is Nothing OrElse x.EsTexto, Tipo.Float, x.Tipo)
                 If t.Nombre = "NUMERIC" Then t = New Tipo("NUMERIC", 38, t.Escala)
                 If t.EsEntero AndAlso t.Nombre <> "BIGINT" Then t = Tipo.Int
                 Return New Expr("sum(" & distinto & Num(x) & ")", t)
-            Case "AVG"
-                Dim t = If(x.Tipo Is Nothing OrElse x.EsTexto, Tipo.Float, x.Tipo)
-                If t.Nombre = "NUMERIC" Then t = New Tipo("NUMERIC", 38, Math.Max(6, t.Escala))
-                If t.EsEntero AndAlso t.Nombre <> "BIGINT" Then t = Tipo.Int
-                Return New Expr(If(t.EsEntero, "CAST(avg(" & distinto & Num(x) & ") AS INTEGER)", "avg(" & distinto & Num(x) & ")"), t)
             Case "MAX", "MIN"
                 Return New Expr(nombre.ToLowerInvariant() & "(" & distinto & If(x.EsTexto, Colacion(x.Sql), x.Sql) & ")", x.Tipo)
-            Case "COUNT", "COUNT_BIG"
-                Return New Expr("count(" & If(x Is Nothing, "*", distinto & x.Sql) & ")", If(nombre = "COUNT", Tipo.Int, Tipo.BigInt))
+            Case "COUNT"
+                Return New Expr("count(" & If(x Is Nothing, "*", distinto & x.Sql) & ")", Tipo.Int)
             Case "ROUND"
                 Dim t = If(x.EsTexto OrElse x.Tipo Is Nothing, Tipo.Float, x.Tipo)
                 Return New Expr("t_round(" & Num(x) & ", " & Escalar(args(1), amb).Sql & If(args.Count > 2, ", " & Escalar(args(2), amb).Sql, ", 0") & ")", t)
-            Case "ABS", "SIGN"
-                Return New Expr(If(nombre = "ABS", "abs(", "sign(") & Num(x) & ")", If(x.EsTexto, Tipo.Float, x.Tipo))
-            Case "FLOOR", "CEILING"
-                Dim t = If(x.EsTexto OrElse x.Tipo Is Nothing, Tipo.Float, If(x.Tipo.Nombre = "NUMERIC", New Tipo("NUMERIC", x.Tipo.Precision, 0), x.Tipo))
-                Return New Expr("t_" & nombre.ToLowerInvariant() & "(" & Num(x) & ")", t)
-            Case "POWER"
-                Return New Expr("t_power(" & Num(x) & ", " & Num(Escalar(args(1), amb)) & ")", If(x.EsNumero, x.Tipo, Tipo.Float))
-            Case "SQRT"
-                Return New Expr("t_power(" & Num(x) & ", 0.5)", Tipo.Float)
+            Case "ABS"
+                Return New Expr("abs(" & Num(x) & ")", If(x.EsTexto, Tipo.Float, x.Tipo))
             Case "LEN"
                 Return New Expr("t_len(" & Txt(x) & ")", Tipo.Int)
             Case "LTRIM", "RTRIM"
                 Return New Expr(nombre.ToLowerInvariant() & "(" & Txt(x) & ", ' ')", New Tipo("VARCHAR", , , If(x.EsTexto AndAlso x.Tipo.Largo <> 0, x.Tipo.Largo, 8000)))
-            Case "UPPER", "LOWER"
-                Return New Expr("t_" & nombre.ToLowerInvariant() & "(" & Txt(x) & ")", If(x.EsTexto, x.Tipo, Tipo.Texto))
+            Case "UPPER"
+                Return New Expr("t_upper(" & Txt(x) & ")", If(x.EsTexto, x.Tipo, Tipo.Texto))
             Case "SUBSTRING"
                 Return New Expr("t_substring(" & Txt(x) & ", " & Num(Escalar(args(1), amb)) & ", " & Num(Escalar(args(2), amb)) & ")", If(x.EsTexto, x.Tipo, Tipo.Texto))
-            Case "LEFT", "RIGHT"
-                Return New Expr("t_" & nombre.ToLowerInvariant() & "(" & Txt(x) & ", " & Num(Escalar(args(1), amb)) & ")", If(x.EsTexto, x.Tipo, Tipo.Texto))
-            Case "REPLACE"
-                Return New Expr("t_replace(" & Txt(x) & ", " & Txt(Escalar(args(1), amb)) & ", " & Txt(Escalar(args(2), amb)) & ")", Tipo.Texto)
             Case "CHARINDEX"
                 Return New Expr("t_charindex(" & Txt(x) & ", " & Txt(Escalar(args(1), amb)) & If(args.Count > 2, ", " & Num(Escalar(args(2), amb)), ", 1") & ")", Tipo.Int)
             Case "REPLICATE"
                 Return New Expr("t_replicate(" & Txt(x) & ", " & Num(Escalar(args(1), amb)) & ")", Tipo.Texto)
-            Case "SPACE"
-                Return New Expr("t_replicate(' ', " & Num(x) & ")", Tipo.Texto)
             Case "STR"
                 Return New Expr("t_str(" & Num(x) & If(args.Count > 1, ", " & Num(Escalar(args(1), amb)), ", 10") & If(args.Count > 2, ", " & Num(Escalar(args(2), amb)), ", 0") & ")", Tipo.Texto)
             Case "ISNUMERIC"
                 Return New Expr("t_isnumeric(" & x.Sql & ")", Tipo.Int)
-            Case "CHAR", "NCHAR"
-                Return New Expr("char(" & Num(x) & ")", New Tipo("VARCHAR", , , 1))
-            Case "ASCII", "UNICODE"
-                Return New Expr("unicode(" & Txt(x) & ")", Tipo.Int)
         End Select
         Throw New ErrorSql(195, "'" & f.FunctionName.Value & "' is not a recognized built-in function name.")
     End Function
 
-    ' The date part named as the first argument of DATEPART, DATEADD ... (MONTH, mm, dd ...).
+    ' The date part named as the first argument of DATENAME (MONTH, mm, m).
     Private Shared Function Parte(e As ScalarExpression) As String
         Dim n = If(TypeOf e Is StringLiteral, CType(e, StringLiteral).Value, e.ScriptTokenStream(e.FirstTokenIndex).Text).ToUpperInvariant()
-        Select Case n
-            Case "YEAR", "YY", "YYYY" : Return "YEAR"
-            Case "QUARTER", "QQ", "Q" : Return "QUARTER"
-            Case "MONTH", "MM", "M" : Return "MONTH"
-            Case "DAYOFYEAR", "DY", "Y" : Return "DAYOFYEAR"
-            Case "DAY", "DD", "D" : Return "DAY"
-            Case "WEEK", "WK", "WW" : Return "WEEK"
-            Case "WEEKDAY", "DW" : Return "WEEKDAY"
-            Case "HOUR", "HH" : Return "HOUR"
-            Case "MINUTE", "MI", "N" : Return "MINUTE"
-            Case "SECOND", "SS", "S" : Return "SECOND"
-            Case "MILLISECOND", "MS" : Return "MILLISECOND"
-        End Select
+        If {"MONTH", "MM", "M"}.Contains(n) Then Return "MONTH"
         Throw New ErrorSql(155, "'" & n & "' is not a recognized datepart option.")
     End Function
 
@@ -912,9 +774,9 @@ Public Class Traductor
                 Case BooleanComparisonType.Equals : op = "="
                 Case BooleanComparisonType.GreaterThan : op = ">"
                 Case BooleanComparisonType.LessThan : op = "<"
-                Case BooleanComparisonType.GreaterThanOrEqualTo, BooleanComparisonType.NotLessThan : op = ">="
-                Case BooleanComparisonType.LessThanOrEqualTo, BooleanComparisonType.NotGreaterThan : op = "<="
-                Case BooleanComparisonType.NotEqualToBrackets, BooleanComparisonType.NotEqualToExclamation : op = "<>"
+                Case BooleanComparisonType.GreaterThanOrEqualTo : op = ">="
+                Case BooleanComparisonType.LessThanOrEqualTo : op = "<="
+                Case BooleanComparisonType.NotEqualToBrackets : op = "<>"
                 Case Else : Throw NoSoportado(b)
             End Select
             Return Comparacion(Escalar(c.FirstExpression, amb), op, Escalar(c.SecondExpression, amb))
@@ -931,8 +793,7 @@ Public Class Traductor
         ElseIf TypeOf b Is BooleanTernaryExpression Then
             Dim c = CType(b, BooleanTernaryExpression)
             Dim x = Escalar(c.FirstExpression, amb)
-            Dim r = "(" & Comparacion(x, ">=", Escalar(c.SecondExpression, amb)) & " AND " & Comparacion(x, "<=", Escalar(c.ThirdExpression, amb)) & ")"
-            Return If(c.TernaryExpressionType = BooleanTernaryExpressionType.NotBetween, "NOT " & r, r)
+            Return "(" & Comparacion(x, ">=", Escalar(c.SecondExpression, amb)) & " AND " & Comparacion(x, "<=", Escalar(c.ThirdExpression, amb)) & ")"
         ElseIf TypeOf b Is InPredicate Then
             Dim c = CType(b, InPredicate)
             Dim x = Escalar(c.Expression, amb)
@@ -947,9 +808,7 @@ Public Class Traductor
             Return If(x.EsTexto, Colacion(x.Sql), x.Sql) & If(c.NotDefined, " NOT IN (", " IN (") & lista & ")"
         ElseIf TypeOf b Is LikePredicate Then
             Dim c = CType(b, LikePredicate)
-            Dim r = Txt(Escalar(c.FirstExpression, amb)) & If(c.NotDefined, " NOT LIKE ", " LIKE ") & Txt(Escalar(c.SecondExpression, amb))
-            If c.EscapeExpression IsNot Nothing Then r &= " ESCAPE " & Escalar(c.EscapeExpression, amb).Sql
-            Return r
+            Return Txt(Escalar(c.FirstExpression, amb)) & If(c.NotDefined, " NOT LIKE ", " LIKE ") & Txt(Escalar(c.SecondExpression, amb))
         ElseIf TypeOf b Is ExistsPredicate Then
             Return "EXISTS (" & Consulta(CType(b, ExistsPredicate).Subquery.QueryExpression, amb, False).Sql & ")"
         End If

@@ -74,18 +74,14 @@ Public Class Tipo
             Case "SMALLINT" : Return New Tipo("SMALLINT", 5)
             Case "TINYINT" : Return New Tipo("TINYINT", 3)
             Case "BIT" : Return New Tipo("BIT", 1)
-            Case "NUMERIC", "DECIMAL", "DEC" : Return New Tipo("NUMERIC", If(p = 0, 18, p), s)
-            Case "MONEY" : Return New Tipo("NUMERIC", 19, 4)
-            Case "SMALLMONEY" : Return New Tipo("NUMERIC", 10, 4)
-            Case "FLOAT", "REAL", "DOUBLE PRECISION" : Return New Tipo("FLOAT", 53)
-            Case "VARCHAR", "NVARCHAR", "CHAR VARYING", "SYSNAME"
-                Return New Tipo("VARCHAR", , , If(a = "MAX", -1, If(p = 0, If(n = "SYSNAME", 128, largoPorOmision), p)))
-            Case "CHAR", "NCHAR" : Return New Tipo("CHAR", , , If(p = 0, largoPorOmision, p))
-            Case "TEXT", "NTEXT" : Return New Tipo("VARCHAR", , , -1)
-            Case "DATETIME", "SMALLDATETIME", "DATETIME2" : Return New Tipo("DATETIME")
+            Case "NUMERIC", "DECIMAL" : Return New Tipo("NUMERIC", If(p = 0, 18, p), s)
+            Case "FLOAT" : Return New Tipo("FLOAT", 53)
+            Case "VARCHAR" : Return New Tipo("VARCHAR", , , If(a = "MAX", -1, If(p = 0, largoPorOmision, p)))
+            Case "CHAR" : Return New Tipo("CHAR", , , If(p = 0, largoPorOmision, p))
+            Case "TEXT" : Return New Tipo("VARCHAR", , , -1)
+            Case "DATETIME" : Return New Tipo("DATETIME")
             Case "DATE" : Return New Tipo("DATE")
-            Case "IMAGE", "VARBINARY", "BINARY" : Return New Tipo("VARBINARY", , , -1)
-            Case "UNIQUEIDENTIFIER" : Return New Tipo("VARCHAR", , , 36)
+            Case "IMAGE", "VARBINARY" : Return New Tipo("VARBINARY", , , -1)
         End Select
         Throw New ErrorSql(2715, "Column, parameter, or variable: cannot find data type " & n & ".")
     End Function
@@ -205,7 +201,7 @@ Public Module Valores
     Public Function Convertir(v As Object, a As Tipo, Optional de As Tipo = Nothing, Optional estilo As Integer = -1) As Object
         v = Normal(v)
         If v Is DBNull.Value OrElse a Is Nothing Then Return v
-        If de IsNot Nothing AndAlso de.EsFecha AndAlso TypeOf v Is String Then v = LeerFecha(CStr(v), -1)
+        If de IsNot Nothing AndAlso de.EsFecha AndAlso TypeOf v Is String Then v = LeerFecha(CStr(v))
         If de IsNot Nothing AndAlso de.Nombre = "NUMERIC" AndAlso (TypeOf v Is Double OrElse TypeOf v Is Long) Then v = ANumerico(v, de.Escala)
         Select Case a.Nombre
             Case "INT", "BIGINT", "SMALLINT", "TINYINT", "BIT"
@@ -281,7 +277,7 @@ Public Module Valores
                 If TypeOf v Is DateTime Then
                     f = CDate(v)
                 ElseIf TypeOf v Is String Then
-                    f = LeerFecha(CStr(v), estilo)
+                    f = LeerFecha(CStr(v))
                 ElseIf TypeOf v Is Byte() Then
                     Throw New ErrorSql(529, "Explicit conversion from data type varbinary to datetime is not allowed.")
                 Else
@@ -323,23 +319,11 @@ Public Module Valores
         Return Meses(d.Month - 1)
     End Function
 
-    ' CONVERT(VARCHAR, date, style) for the styles T-SQL code uses.
+    ' CONVERT(VARCHAR, date, style) for the styles the project's SQL uses (103, 108, none).
     Public Function FechaTexto(d As DateTime, estilo As Integer) As String
         Select Case estilo
-            Case 1 : Return d.ToString("MM/dd/yy", Inv)
-            Case 101 : Return d.ToString("MM/dd/yyyy", Inv)
-            Case 3 : Return d.ToString("dd/MM/yy", Inv)
             Case 103 : Return d.ToString("dd/MM/yyyy", Inv)
-            Case 4 : Return d.ToString("dd.MM.yy", Inv)
-            Case 104 : Return d.ToString("dd.MM.yyyy", Inv)
-            Case 5 : Return d.ToString("dd-MM-yy", Inv)
-            Case 105 : Return d.ToString("dd-MM-yyyy", Inv)
-            Case 8, 108 : Return d.ToString("HH:mm:ss", Inv)
-            Case 12 : Return d.ToString("yyMMdd", Inv)
-            Case 112 : Return d.ToString("yyyyMMdd", Inv)
-            Case 20, 120 : Return d.ToString("yyyy-MM-dd HH:mm:ss", Inv)
-            Case 21, 121, 25 : Return d.ToString("yyyy-MM-dd HH:mm:ss.fff", Inv)
-            Case 126 : Return d.ToString("yyyy-MM-ddTHH:mm:ss.fff", Inv)
+            Case 108 : Return d.ToString("HH:mm:ss", Inv)
             Case Else
                 Dim h = d.Hour Mod 12
                 Return MesesCortos(d.Month - 1) & " " & d.Day.ToString().PadLeft(2) & " " & d.Year & " " &
@@ -347,9 +331,9 @@ Public Module Valores
         End Select
     End Function
 
-    ' A date written as text: dd/mm/yyyy (the session's dmy format; mm/dd/yyyy for styles 1 and
-    ' 101), yyyymmdd, yyyy-mm-dd, each with an optional time.
-    Public Function LeerFecha(t As String, estilo As Integer) As DateTime
+    ' A date written as text: dd/mm/yyyy (the session's dmy format), yyyymmdd, yyyy-mm-dd, each
+    ' with an optional time.
+    Public Function LeerFecha(t As String) As DateTime
         t = t.Trim()
         Dim hora = "(?:[ T]+(\d{1,2}):(\d{1,2})(?::(\d{1,2})(?:[.,:](\d{1,7}))?)?\s*([AaPp])?\.?\s*(?:[Mm]\.?)?)?$"
         Dim a, m, d As Integer
@@ -363,11 +347,7 @@ Public Module Valores
             g = r.Groups
             a = CInt(g(3).Value)
             If g(3).Value.Length = 2 Then a += If(a < 50, 2000, 1900)
-            If estilo = 1 OrElse estilo = 101 Then
-                m = CInt(g(1).Value) : d = CInt(g(2).Value)
-            Else
-                d = CInt(g(1).Value) : m = CInt(g(2).Value)
-            End If
+            d = CInt(g(1).Value) : m = CInt(g(2).Value)
         End If
         Try
             Dim f = New DateTime(a, m, d)
