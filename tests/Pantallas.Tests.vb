@@ -68,7 +68,7 @@ Public Class PantallasTests
 
     ' A table of the DataSet the report window shows.
     Private Shared Function Informe(tabla As String) As DataTable
-        Return DirectCast(Principal.Ver.MyCrystalReportViewer1.ReportSource, ReportDocument).Data.Tables(tabla)
+        Return DirectCast(Principal.Ver.MyCrystalReportViewer1.ReportSource, ReportClass).Data.Tables(tabla)
     End Function
 
     ' Buscar keeps its window state in the settings from one opening to the next (read from the

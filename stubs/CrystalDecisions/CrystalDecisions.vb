@@ -3,33 +3,21 @@
 ' with the list of tables beside them while DisplayGroupTree is set. No layout is rendered.
 Imports System.Windows.Forms
 
-Namespace CrystalDecisions.Shared
-    ' What a viewer shows: the data a report was given.
-    Public Interface IReportData
-        ReadOnly Property Data() As DataSet
-    End Interface
-End Namespace
-
 Namespace CrystalDecisions.CrystalReports.Engine
-    Public Class ReportDocument
-        Implements CrystalDecisions.Shared.IReportData
-
+    ' The base of the program's own report classes (Reportes).
+    Public Class ReportClass
         Private datos As DataSet
 
         Public Sub SetDataSource(ByVal dataSet As DataSet)
             datos = dataSet
         End Sub
 
-        Public ReadOnly Property Data() As DataSet Implements CrystalDecisions.Shared.IReportData.Data
+        ' What the viewer shows: the data the report was given.
+        Public ReadOnly Property Data() As DataSet
             Get
                 Return datos
             End Get
         End Property
-    End Class
-
-    ' The base of the program's own report classes (Reportes).
-    Public Class ReportClass
-        Inherits ReportDocument
     End Class
 End Namespace
 
@@ -50,7 +38,7 @@ Namespace CrystalDecisions.Windows.Forms
             AddHandler tablas.SelectedIndexChanged, Sub() paginas.SelectedIndex = tablas.SelectedIndex
         End Sub
 
-        ' A report (or anything holding IReportData): a tab with a grid for each of its tables.
+        ' A report: a tab with a grid for each of its tables.
         Public Property ReportSource() As Object
             Get
                 Return fuente
@@ -59,7 +47,7 @@ Namespace CrystalDecisions.Windows.Forms
                 fuente = value
                 tablas.Items.Clear()
                 paginas.TabPages.Clear()
-                Dim informe = TryCast(value, CrystalDecisions.Shared.IReportData)
+                Dim informe = TryCast(value, CrystalDecisions.CrystalReports.Engine.ReportClass)
                 If informe Is Nothing OrElse informe.Data Is Nothing Then Return
                 For Each tabla As DataTable In informe.Data.Tables
                     Dim grilla As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .DataSource = tabla}
