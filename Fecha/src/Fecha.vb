@@ -1,16 +1,12 @@
 Imports System.Globalization
 Imports System.Windows.Forms
 
-' The date box of the screens: the user types the date as dd/mm/yyyy (at most 10 characters).
+' The date box of the screens: the user types the date as dd/mm/yyyy.
 ' FechaDate, FechaCadena and Mensaje read the date from the text as it stands.
 Public Class Fecha
     Inherits TextBox
 
     Private fechaSinTexto As Date
-
-    Public Sub New()
-        MaxLength = 10
-    End Sub
 
     ' The date in the text; while the text holds no valid date, the value last given here.
     Public Property FechaDate() As Date
@@ -41,13 +37,6 @@ Public Class Fecha
             Return "La fecha " & Text.Trim & " no es válida, ingrésela como dd/mm/aaaa"
         End Get
     End Property
-
-    ' Only digits, "/" and control keys reach the text; the screens' own handlers see every key
-    ' first (Enter moves on, "*" shows Mensaje).
-    Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
-        MyBase.OnKeyPress(e)
-        If Not (Char.IsDigit(e.KeyChar) OrElse e.KeyChar = "/"c OrElse Char.IsControl(e.KeyChar)) Then e.Handled = True
-    End Sub
 
     ' Day/month/4-digit year; a time after the date (as a bound DATETIME may bring) is ignored.
     Private Function Leer(ByRef valor As Date) As Boolean
