@@ -1,6 +1,7 @@
 Imports CrystalDecisions.CrystalReports.Engine
 
-' The reports the screens of part 021 open: each shows the DataSet its screen gives SetDataSource.
+' The reports the screens of part 021 open. These classes stand in for the report layouts (Crystal
+' .rpt files), which can't be had: each shows the DataSet its screen gives SetDataSource.
 Public Class InfComplementos : Inherits ReportClass : End Class
 Public Class InfContratosDetalle : Inherits ReportClass : End Class
 Public Class InfContratosResumen : Inherits ReportClass : End Class
