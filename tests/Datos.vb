@@ -12,4 +12,9 @@ Module Datos
             Return t
         End Using
     End Function
+
+    ' Inserts a row: columnas "A, B, C" take the values in order.
+    Sub Fila(tabla As String, columnas As String, ParamArray valores() As Object)
+        Sql("INSERT INTO " & tabla & " (" & columnas & ") VALUES (" & String.Join(", ", valores.Select(Function(v, i) "@P" & i)) & ")", valores)
+    End Sub
 End Module

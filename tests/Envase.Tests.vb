@@ -28,6 +28,6 @@ Public Class EnvaseTests
         Dim auditoria = Sql("SELECT CODIGO, DESCRIPCION, INSERTAR, MODIFICAR, ELIMINAR, CODUSUARIO FROM AUDITORIA " &
                             "WHERE TABLA = 'Envase' AND CODEMPRESA = @P0", Empresa)
         Assert.Equal({"E1 CAJA 1 0 0 7", "E1 CAJA GRANDE 0 1 0 8", "E2 BOLSA 0 0 1 8", "E2 BOLSA 1 0 0 7", "E2 NINGUNA 0 1 0 8"},
-                     auditoria.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).OrderBy(Function(t) t, StringComparer.Ordinal))
+                     Filas(auditoria).OrderBy(Function(t) t, StringComparer.Ordinal))
     End Sub
 End Class

@@ -11,16 +11,6 @@ Public Class FormulaTests
             "INSERT INTO MONEDA (CODMONEDA, NUMMONEDA, DESMONEDA) VALUES (@P0, 'GS', 'GUARANI')", e)
     End Sub
 
-    ' A table with the named columns, filled row by row from the values.
-    Private Shared Function Tabla(columnas As String, ParamArray valores() As Object) As DataTable
-        Dim t As New DataTable
-        For Each c In columnas.Split(","c) : t.Columns.Add(c) : Next
-        For i = 0 To valores.Length - 1 Step t.Columns.Count
-            t.Rows.Add(valores.Skip(i).Take(t.Columns.Count).ToArray())
-        Next
-        Return t
-    End Function
-
     Private Shared Function Campos(fila As DataRow, columnas As String) As String
         Return String.Join(" ", columnas.Split(","c).Select(Function(c) fila(c)))
     End Function
@@ -31,8 +21,8 @@ Public Class FormulaTests
     Private Shared Sub Ciclo(alta As Object, f As Object, e As Long)
         Datos(e)
         Dim producto = e * 10 + 1
-        Assert.True(alta.Insertar(producto, "15/03/2024", "1000", 0, 1, e, Tabla("CodProducto,Cantidad", producto + 1, "1.234,5", producto + 2, "0,25"), e, "1", "2"))
-        Assert.True(alta.Insertar(producto, "16/03/2024", "900", 0, 1, e, Tabla("CodProducto,Cantidad", producto + 2, "3"), e, "1", "2"))
+        Assert.True(alta.Insertar(producto, "15/03/2024", "1000", 0, 1, e, Tabla("CodProducto,Cantidad", {producto + 1, "1.234,5"}, {producto + 2, "0,25"}), e, "1", "2"))
+        Assert.True(alta.Insertar(producto, "16/03/2024", "900", 0, 1, e, Tabla("CodProducto,Cantidad", {producto + 2, "3"}), e, "1", "2"))
         Dim codigos As DataTable = f.DsRecorrerCodigo(e)
         Dim uno = CLng(codigos.Rows(0)(0)), dos = CLng(codigos.Rows(1)(0))
         Dim estados = Function() String.Join(" ", {uno, dos}.Select(Function(k) CType(f.DsRecorrerDescripcion(k), DataTable).Rows(0)("ESTADO")))
@@ -45,7 +35,7 @@ Public Class FormulaTests
         Dim detalle As DataTable = f.DsRecorrerDetalle(uno)
         Assert.Equal({"1 " & producto + 1 & " B2 MAIZ 1234,50000 100,00000", "2 " & producto + 2 & " B3 SOJA 0,25000 200,00000"},
                      detalle.Rows.Cast(Of DataRow)().Select(Function(r) Campos(r, "CODLINEA,CODPRODUCTO,CODIGOBARRA,DESPRODUCTO,CANTIDAD,COSTOULTIMO")))
-        Assert.True(f.Modificar(uno, producto, "17/03/2024", "1100", 1, 2, e, Tabla("CodProducto,Cantidad", producto + 2, "2,5"), e, "3", "4"))
+        Assert.True(f.Modificar(uno, producto, "17/03/2024", "1100", 1, 2, e, Tabla("CodProducto,Cantidad", {producto + 2, "2,5"}), e, "3", "4"))
         Dim cabecera As DataRow = CType(f.DsRecorrerDescripcion(uno), DataTable).Rows(0)
         Assert.Equal(uno & " " & producto & " B1 BALANCEADO 17/03/2024 1 " & e & " GS GUARANI 3,00000 4,00000",
                      Campos(cabecera, "CODFORMULA,CODPRODUCTO,CODIGOBARRA,DESPRODUCTO,FECHA,ESTADO,CODMONEDA,NUMMONEDA,DESMONEDA,COTIZACION1,COTIZACION2"))
@@ -83,12 +73,12 @@ Public Class FormulaTests
         Const E = 4274
         Datos(E)
         Dim f As New SentFormula.FormulaFabrica
-        Assert.True(f.Insertar("MEZCLA", "15/03/2024", "1000", 0, 1, E, Tabla("CodProducto,Cantidad", 42742, "1.234,5", 42743, "0,25"),
-                               Tabla("CodProducto,Rendimiento", 42741, "0,75"), E, "1", "1"))
+        Assert.True(f.Insertar("MEZCLA", "15/03/2024", "1000", 0, 1, E, Tabla("CodProducto,Cantidad", {42742, "1.234,5"}, {42743, "0,25"}),
+                               Tabla("CodProducto,Rendimiento", {42741, "0,75"}), E, "1", "1"))
         Dim k = CLng(f.DsRecorrerCodigofabrica(E).Rows.Cast(Of DataRow)().Single()(0))
         Assert.Equal(k & " MEZCLA 15/03/2024 0 4274 GS GUARANI", Campos(f.DsRecorrerDescripcionFabrica(k).Rows(0), "CODFORMULA,CODIGOBARRA,FECHA,ESTADO,CODMONEDA,NUMMONEDA,DESMONEDA"))
         Assert.Equal({"1 42742 1234,50000", "2 42743 0,25000"}, f.DsRecorrerDetalleFabrica(k).Rows.Cast(Of DataRow)().Select(Function(r) Campos(r, "CODLINEA,CODPRODUCTO,CANTIDAD")))
-        Assert.Equal({"1 42741 B1 BALANCEADO 0,75000"}, f.DsRecorrerDetalleProductosFabrica(k).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
+        Assert.Equal({"1 42741 B1 BALANCEADO 0,75000"}, Filas(f.DsRecorrerDetalleProductosFabrica(k)))
 
         Sql("INSERT INTO PRODUCCIONFORMULA (CODFORMULA, CODEMPRESA, ESTADO) VALUES (@P0, @P1, 0)", k, E)
         Dim estados = Function() String.Join(" ", Sql("SELECT F.ESTADO, B.ESTADO FROM PRODUCCIONFORMULAFABRICA F, PRODUCCIONFORMULA B WHERE F.CODFORMULA = @P0 AND B.CODFORMULA = @P0 AND B.CODEMPRESA = @P1", k, E).Rows(0).ItemArray)
@@ -98,7 +88,7 @@ Public Class FormulaTests
         Assert.True(f.DesactivarFabrica(k, 1, E))
         Assert.Equal("0 1", estados())
 
-        Assert.True(f.ModificarFabrica(k, "MEZCLA 2", "16/03/2024", "1200", 1, 2, E, Tabla("CodProducto,Cantidad", 42743, "3"), Tabla("CodProducto,Rendimiento", 42742, "1"), E, "1", "1"))
+        Assert.True(f.ModificarFabrica(k, "MEZCLA 2", "16/03/2024", "1200", 1, 2, E, Tabla("CodProducto,Cantidad", {42743, "3"}), Tabla("CodProducto,Rendimiento", {42742, "1"}), E, "1", "1"))
         Assert.Equal({"1 42743 3,00000"}, f.DsRecorrerDetalleFabrica(k).Rows.Cast(Of DataRow)().Select(Function(r) Campos(r, "CODLINEA,CODPRODUCTO,CANTIDAD")))
         Assert.Equal({"1 42742 1,00000"}, f.DsRecorrerDetalleProductosFabrica(k).Rows.Cast(Of DataRow)().Select(Function(r) Campos(r, "LINEA,CODPRODUCTO,RENDIMIENTO")))
         Assert.Equal("MEZCLA 2 1", Campos(f.DsRecorrerDescripcionFabrica(k).Rows(0), "CODIGOBARRA,ESTADO"))

@@ -16,12 +16,7 @@ Public Class IngresoProductoFabricaTests
         Next
         Sql("INSERT INTO PRODUCTOS (CODPRODUCTO, CODEMPRESA, ULTIMOCOSTO) VALUES (90201, @P0, 100), (90202, @P0, 70)", Empresa)
         Sql("INSERT INTO PRODUCTOSUCURSAL (CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL) VALUES (90201, 1, 10, 10)")
-        Dim detalle As New DataTable
-        For Each c In {"LIN", "CODPRODUCTO", "Cantidad", "Costo", "CODORDEN"}
-            detalle.Columns.Add(c)
-        Next
-        detalle.Rows.Add(1, 90201, "5,5", "1.200,5", 0)
-        detalle.Rows.Add(2, 90202, "3", "80", 0)
+        Dim detalle = Tabla("LIN,CODPRODUCTO,Cantidad,Costo,CODORDEN", {1, 90201, "5,5", "1.200,5", 0}, {2, 90202, "3", "80", 0})
 
         Dim codigo = New SentIngresoProductoFabrica.IngresoProductoFabrica().Insertar(1, Empresa, 1, 1, 0, Comprobante, "15/03/2024", 1, "1", "1", detalle, "127.0.0.1")
 

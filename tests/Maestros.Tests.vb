@@ -38,7 +38,7 @@ Public Class MaestrosTests
     Private Shared Sub Auditado(empresa As Long, ParamArray filas() As String)
         Dim t = Sql("SELECT CODIGO, DESCRIPCION, INSERTAR, MODIFICAR, ELIMINAR FROM AUDITORIA WHERE CODEMPRESA = @P0", empresa)
         Assert.Equal(filas.OrderBy(Function(f) f, StringComparer.Ordinal),
-                     t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).OrderBy(Function(f) f, StringComparer.Ordinal))
+                     Tablas.Filas(t).OrderBy(Function(f) f, StringComparer.Ordinal))
     End Sub
 
     ' A zone of the company in its city, department and country; its code is empresa * 100 + 1.
@@ -244,7 +244,7 @@ Public Class MaestrosTests
         Const E = 435
         Sql("INSERT INTO SUCURSAL (CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODEMPRESA) VALUES (43501, 'S1', 'CENTRAL', @P0), (43503, 'S3', 'NORTE', @P0)", E)
         Dim r As New SentRangoComprobante.RangoComprobante
-        Dim codigos = Function() r.DsRecorrerCodigo(E).Rows.Cast(Of DataRow)().Select(Function(f) String.Join(" ", f.ItemArray)).ToArray()
+        Dim codigos = Function() Filas(r.DsRecorrerCodigo(E))
         Assert.True(r.Insertar("10.0.0.1", "CAJA", "PC1", 1, E, 43501))
         Assert.True(r.Insertar("10.0.0.2", "DEPOSITO", "PC2", 1, E, 43501))
         Assert.True(r.Modificar("10.0.0.1", "PC9", "CAJA 2", 2, E, 43503))

@@ -38,7 +38,7 @@ Public Class OrdenProduccionTests
     Public Sub EliminarQueFallaNoDevuelveStock()
         Sql("INSERT INTO PRODUCTOS (CODPRODUCTO, CODEMPRESA, ACTUALIZARSTOCK) VALUES (93221, @P0, 1)", Empresa)
         Sql("INSERT INTO PRODUCTOSUCURSAL (CODPRODUCTO, CODSUCURSAL, CANTIDAD) VALUES (93221, 9322, 10)")
-        Dim materia = Tabla("CODPRODUCTO,CODSUCURSAL,CANTIDAD", 93221, 9322, "5", 93221, 9322, "x")
+        Dim materia = Tabla("CODPRODUCTO,CODSUCURSAL,CANTIDAD", {93221, 9322, "5"}, {93221, 9322, "x"})
         Assert.False(New SentOrdenProduccion.OrdenProduccion().Eliminar(0, "1", 9322, 9322, 9322, Dia, "", 9322, "1", "1", Nothing, materia, Ip, 1, Empresa))
         Assert.Equal({10D}, Stock(9322))
     End Sub
@@ -56,8 +56,8 @@ Public Class OrdenProduccionDerivadoTests
         Dim orden As New SentOrdenProduccionDerivado.OrdenProduccionDerivado
         CicloOrden(orden, Empresa, B)
         Formula("PRODUCCIONDERIVADO", Empresa, B)
-        orden.Insertar(B, B, B, B, "16/03/2024", "LOTE", B, "1", "1", Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", B * 10, 1, "1.000", "1", B),
-                       Tabla("CODPRODUCTO,CODSUCURSAL,LIN,CANTIDAD,COSTO", B * 10 + 1, B, 1, "400,5", "10"), Ip, 1, Empresa)
+        orden.Insertar(B, B, B, B, "16/03/2024", "LOTE", B, "1", "1", Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", {B * 10, 1, "1.000", "1", B}),
+                       Tabla("CODPRODUCTO,CODSUCURSAL,LIN,CANTIDAD,COSTO", {B * 10 + 1, B, 1, "400,5", "10"}), Ip, 1, Empresa)
         Assert.Equal({599.5D, 0.2D}, Columna(orden.DsMateriaPrima(B * 10, B, Empresa, "2", "16/03/2024", 0, 0), "STOCK"))
         Assert.Equal({1000D, 0.2D}, Columna(orden.DsMateriaPrima(B * 10, B, Empresa, "2", Dia, 0, 0), "STOCK"))
         Sql("INSERT INTO SUCURSAL (CODSUCURSAL, CODSUCURSALPERTENECE) VALUES (@P0 + 1, @P0)", B)

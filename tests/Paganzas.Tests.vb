@@ -3,16 +3,6 @@ Imports Xunit
 Public Class PaganzasTests
     Const Empresa As Long = 618
 
-    ' A table of the named columns (blank-separated), typed by the first row's values.
-    Shared Function Tabla(columnas As String, ParamArray filas As Object()()) As DataTable
-        Dim t As New DataTable, nombres = columnas.Split(" "c)
-        For i = 0 To nombres.Length - 1
-            t.Columns.Add(nombres(i), If(filas.Length > 0, filas(0)(i).GetType(), GetType(String)))
-        Next
-        For Each f In filas : t.Rows.Add(f) : Next
-        Return t
-    End Function
-
     Shared Function Saldos(compra As Long) As Decimal()
         Return Sql("SELECT SALDOCUOTA FROM FACTURAPAGAR WHERE CODCOMPRA = @P0 ORDER BY NUMEROCUOTA", compra).Rows.Cast(Of DataRow)().Select(Function(r) CDec(r(0))).ToArray()
     End Function
@@ -41,10 +31,10 @@ Public Class PaganzasTests
     Public Sub PagoAfectaCuotasSeAplicaYSeElimina()
         Compra(61801, 2)
         Dim p As New SentPaganzas.Paganzas
-        Dim forma = Tabla("CodMoneda CodTipoPago importe importeMonedaPrincipal DecimalMonedaPrincipal cotizacion1 cotizacion2", {1L, 1L, 1500000D, 1500000D, 0, 1D, 1D})
-        Dim facturas = Tabla("CodCompra Cuota CODMONEDA COTIZACIONDEBITO Importe SALDOMONEDAPRINCIPAL CotizacionDia CantidadDecimales",
+        Dim forma = Tabla("CodMoneda,CodTipoPago,importe,importeMonedaPrincipal,DecimalMonedaPrincipal,cotizacion1,cotizacion2", {1L, 1L, 1500000D, 1500000D, 0, 1D, 1D})
+        Dim facturas = Tabla("CodCompra,Cuota,CODMONEDA,COTIZACIONDEBITO,Importe,SALDOMONEDAPRINCIPAL,CotizacionDia,CantidadDecimales",
                              {61801L, 1L, 1L, 1D, 1000000D, 1000000D, 1D, 0}, {61801L, 2L, 1L, 1D, 1000000D, 1000000D, 1D, 0})
-        Dim cheque = Tabla("numerocheque codmoneda codTipoFP codbanco Vencimiento importe cotizacion1 cotizacion2 Beneficiario",
+        Dim cheque = Tabla("numerocheque,codmoneda,codTipoFP,codbanco,Vencimiento,importe,cotizacion1,cotizacion2,Beneficiario",
                            {"5501", 1L, 2L, 61801L, #4/1/2090#, 1500000D, 1D, 0.00014D, "ANA GOMEZ"})
 
         Dim codigo = p.Insertar(7, 1, Empresa, 61801, "OP-1", "1", "15/03/2090", "0", 1, "1", "1", 61801, forma, facturas, cheque, 0, "0")
@@ -58,16 +48,16 @@ Public Class PaganzasTests
         Dim d = p.DsRecorrerDescripcion(codigo, Empresa).Tables(0).Rows(0)
         Assert.Equal("15/03/2090 GOMEZ, ANA 1500000", String.Join(" ", d("FECHAPAGO"), d("NOMBREPROVEEDOR"), CDec(d("SALDO")).ToString("0")))
 
-        Dim formaCobro = Tabla("CodMoneda CodTipoCobro importe cotizacion1 cotizacion2 cotizacion1hoy cotizacion2hoy cotizacion1recibohoy cotizacion2recibohoy CantidadDecimales SaldoFC DecimalMonedaPrincipal",
+        Dim formaCobro = Tabla("CodMoneda,CodTipoCobro,importe,cotizacion1,cotizacion2,cotizacion1hoy,cotizacion2hoy,cotizacion1recibohoy,cotizacion2recibohoy,CantidadDecimales,SaldoFC,DecimalMonedaPrincipal",
                                {1L, 1L, 500000D, 1D, 1D, 1D, 1D, 1D, 1D, 0, 500000D, 0})
-        Dim aplicar = Tabla("Codventa Cuota CodPagare CODMONEDA COTIZACIONDEBITO Importe SALDOMONEDAPRINCIPAL CotizacionDia CantidadDecimales",
+        Dim aplicar = Tabla("Codventa,Cuota,CodPagare,CODMONEDA,COTIZACIONDEBITO,Importe,SALDOMONEDAPRINCIPAL,CotizacionDia,CantidadDecimales",
                             {61801L, 2L, 1, 1L, 1D, 500000D, 500000D, 1D, 0})
         Assert.True(p.Modificar(codigo, 7, 1, Empresa, 61801, "OP-1", "1", "15/03/2090", 0D, 1, "1", "1", 61801, formaCobro, aplicar, Nothing, Nothing, Nothing, Nothing, 0, 0D))
         Assert.Equal({0D, 0D}, Saldos(61801))
         Assert.Equal(1000000D, CDec(Sql("SELECT SALDO FROM PAGANZAS WHERE CODPAGANZAS = @P0", codigo).Rows(0)(0)))
         Assert.Equal(500000D, CDec(Sql("SELECT IMPMONPAGO FROM APLICACIONRECIBOPAGO WHERE CODPAGANZAS = @P0 AND CODCOMPRA = 61801", codigo).Rows(0)(0)))
 
-        Dim anular = Tabla("CodCompra Cuota Importe CotizacionDebito", {61801L, 1L, 1000000D, 1D}, {61801L, 2L, 1000000D, 1D})
+        Dim anular = Tabla("CodCompra,Cuota,Importe,CotizacionDebito", {61801L, 1L, 1000000D, 1D}, {61801L, 2L, 1000000D, 1D})
         Assert.True(p.Eliminar(CStr(codigo), anular, 1, Empresa, 61801, 61801, "OP-1", 1, "1", "1", 7, "15/03/2090", "1500000"))
         Assert.Equal({1000000D, 1000000D}, Saldos(61801))
         Assert.Equal(0, Sql("SELECT CODPAGANZAS FROM PAGANZAS WHERE CODPAGANZAS = @P0 UNION ALL SELECT CODPAGANZAS FROM FACTURAPAGOAFECTADA WHERE CODPAGANZAS = @P0 " &
@@ -81,16 +71,16 @@ Public Class PaganzasTests
     Public Sub ReciboSeAplicaYSeDesaplica()
         Compra(61802, 1)
         Dim p As New SentPaganzas.Paganzas
-        Dim forma = Tabla("CodMoneda CodTipoPago importe DecimalMonedaPrincipal cotizacion1 cotizacion2", {1L, 1L, 800000D, 0, 1D, 1D})
+        Dim forma = Tabla("CodMoneda,CodTipoPago,importe,DecimalMonedaPrincipal,cotizacion1,cotizacion2", {1L, 1L, 800000D, 0, 1D, 1D})
 
         Dim codigo = p.Insertar_Recibo(7, 1, Empresa, 61801, "RC-1", "0", "20/03/2090", "0", 1, "1", "1", 61801, forma, New DataTable, New DataTable, 0, "0", "800000")
 
         Assert.NotEqual(0L, codigo)
         Assert.Equal({800000D, 800000D, 800000D}, Sql("SELECT SALDO, IMPORTERECIBO, SALDORECIBO FROM PAGANZAS WHERE CODPAGANZAS = @P0", codigo).Rows(0).ItemArray)
 
-        Dim formaCobro = Tabla("CodMoneda CodTipoCobro importe cotizacion1 cotizacion2 cotizacion1hoy cotizacion2hoy cotizacion1recibohoy cotizacion2recibohoy CantidadDecimales SaldoFC DecimalMonedaPrincipal",
+        Dim formaCobro = Tabla("CodMoneda,CodTipoCobro,importe,cotizacion1,cotizacion2,cotizacion1hoy,cotizacion2hoy,cotizacion1recibohoy,cotizacion2recibohoy,CantidadDecimales,SaldoFC,DecimalMonedaPrincipal",
                                {1L, 1L, 800000D, 1D, 1D, 1D, 0.00014D, 1D, 0.00015D, 0, 800000D, 0})
-        Dim aplicar = Tabla("Codventa Cuota CodPagare CODMONEDA COTIZACIONDEBITO Importe1 Importe impRecibo SALDOMONEDAPRINCIPAL CotizacionDia CantidadDecimales",
+        Dim aplicar = Tabla("Codventa,Cuota,CodPagare,CODMONEDA,COTIZACIONDEBITO,Importe1,Importe,impRecibo,SALDOMONEDAPRINCIPAL,CotizacionDia,CantidadDecimales",
                             {61802L, 1L, 1, 1L, 1D, 1000000D, 1000000D, 800000D, 1000000D, 1D, 0})
         Assert.True(p.Modificar_Recibo(codigo, 7, 1, Empresa, 61801, "RC-1", "0", "25/03/2090", 0D, 1, "1", "1", 61801, formaCobro, aplicar, Nothing, Nothing, Nothing, Nothing, 0, "0"))
         Assert.Equal({200000D}, Saldos(61802))
@@ -103,7 +93,7 @@ Public Class PaganzasTests
             aplicada = CLng(r("CODAPLICADA"))
             Assert.Equal({61802D, 1D, 800000D}, {r("CODVENTA"), r("CODNUMEROCUOTA"), r("IMPORTEDEBITO")})
         End Using
-        Dim desaplicar = Tabla("CodAplicada Codaplica Codventa Cuota Importe", {aplicada, aplicada, 61802L, 1L, 800000D})
+        Dim desaplicar = Tabla("CodAplicada,Codaplica,Codventa,Cuota,Importe", {aplicada, aplicada, 61802L, 1L, 800000D})
         Assert.True(p.EliminarAplicacionRecibo(CStr(codigo), desaplicar, Empresa, 7, 1, 61801, "RC-1", "0", "25/03/2090", 0D, 1, "1", "1", 61801, Nothing, Nothing, Nothing, Nothing, Nothing, 0, "0"))
         Assert.Equal({1000000D}, Saldos(61802))
         Assert.Equal(800000D, CDec(Sql("SELECT SALDORECIBO FROM PAGANZAS WHERE CODPAGANZAS = @P0", codigo).Rows(0)(0)))

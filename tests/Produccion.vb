@@ -7,15 +7,6 @@ Imports Xunit
 Public MustInherit Class Produccion
     Protected Const Dia = "15/03/2024", Ip = "127.0.0.1"
 
-    Protected Shared Function Tabla(columnas As String, ParamArray valores() As Object) As DataTable
-        Dim t As New DataTable
-        For Each c In columnas.Split(","c) : t.Columns.Add(c) : Next
-        For i = 0 To valores.Length - 1 Step t.Columns.Count
-            t.Rows.Add(valores.Skip(i).Take(t.Columns.Count).ToArray())
-        Next
-        Return t
-    End Function
-
     Protected Shared Function Columna(t As DataTable, nombre As String) As Object()
         Return t.Rows.Cast(Of DataRow)().Select(Function(r) r(nombre)).ToArray()
     End Function
@@ -37,7 +28,7 @@ Public MustInherit Class Produccion
 
     ' The audit trail of the branch: INSERTAR, ELIMINAR of each entry.
     Private Shared Function Auditoria(b As Long) As String
-        Return String.Join(" ", Sql("SELECT INSERTAR, ELIMINAR FROM AUDITORIA WHERE SUCURSAL = @P0 ORDER BY ELIMINAR", "SUC" & b).Rows.Cast(Of DataRow)().SelectMany(Function(r) r.ItemArray))
+        Return String.Join(" ", Filas(Sql("SELECT INSERTAR, ELIMINAR FROM AUDITORIA WHERE SUCURSAL = @P0 ORDER BY ELIMINAR", "SUC" & b)))
     End Function
 
     ' An active formula of b*10 (tables PREFIJOFORMULA, PREFIJOFORMULADETALLE): 0,4 of b*10+1, 0,1 of b*10+2.
@@ -53,8 +44,8 @@ Public MustInherit Class Produccion
         Maestros(e, b)
         Sql("INSERT INTO PRODUCTOSUCURSAL (CODPRODUCTO, CODSUCURSAL, CANTIDAD) VALUES (@P0 * 10 + 1, @P0, 1000), (@P0 * 10 + 2, @P0, 50)", b)
         Sql("INSERT INTO DETPC (CODCOMPROBANTE, CODEMPRESA, CODSUCURSAL, IP, ULTIMO) VALUES (@P0, @P1, @P0, @P2, 7)", b, e, Ip)
-        Dim productos = Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", b * 10, 1, "1.000", "2.500,5", b)
-        Dim materia = Tabla("CODPRODUCTO,CODSUCURSAL,LIN,CANTIDAD,COSTO", b * 10 + 1, b, 1, "400,5", "10", b * 10 + 2, b, 2, "100", "5")
+        Dim productos = Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", {b * 10, 1, "1.000", "2.500,5", b})
+        Dim materia = Tabla("CODPRODUCTO,CODSUCURSAL,LIN,CANTIDAD,COSTO", {b * 10 + 1, b, 1, "400,5", "10"}, {b * 10 + 2, b, 2, "100", "5"})
 
         Dim codigo As Long = orden.Insertar(b, b, b, b, Dia, "LOTE", b, "1", "1", productos, materia, Ip, 1, e)
 
@@ -89,7 +80,7 @@ Public MustInherit Class Produccion
         Assert.Equal(100D, CDec(ingreso.DevuelveCantidad(b, p)))
         Assert.Equal("La cantidad ingresada no puede ser mayor a la cantidad producida...", CStr(ingreso.VerificaCantidad(b, p, "100,5", estado)))
         Assert.Equal(1, estado)
-        Dim detalle = Tabla("LIN,CODPRODUCTO,Cantidad,Costo,CODORDEN", 1, p, "60", "1.250,5", b)
+        Dim detalle = Tabla("LIN,CODPRODUCTO,Cantidad,Costo,CODORDEN", {1, p, "60", "1.250,5", b})
 
         Dim codigo As Long = ingreso.Insertar(1, e, b, b, b, b, Dia, b, "1", "1", detalle, Ip)
 

@@ -67,7 +67,7 @@ Public Class ProductoTests
         Assert.True(p.Eliminar(ala, "B2", "", "ALA", "F9", "L2", "R1", 2, E))
         Assert.Equal(New Object() {CDec(pechuga)}, p.DsRecorrerCodigo(E, 0, 0).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
         Assert.Equal({"1 0 0", "1 0 0", "0 1 0", "0 0 1"},
-                     Sql("SELECT INSERTAR, MODIFICAR, ELIMINAR FROM AUDITORIA WHERE TABLA = 'Producto' AND CODEMPRESA = @P0", E).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
+                     Filas(Sql("SELECT INSERTAR, MODIFICAR, ELIMINAR FROM AUDITORIA WHERE TABLA = 'Producto' AND CODEMPRESA = @P0", E)))
         File.Delete(imagen)
     End Sub
 End Class

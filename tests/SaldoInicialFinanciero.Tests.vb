@@ -21,8 +21,7 @@ Public Class SaldoInicialFinancieroTests
         Assert.True(s.Eliminar(CStr(codigo), 8, Otra))
         Assert.Equal(0, s.DsRecorrerCodigo(Otra).Tables(0).Rows.Count)
         Assert.Equal({"Saldo: 1500000 1 0 7", "Eliminación de Saldo 0 1 8"},
-                     Sql("SELECT DESCRIPCION, INSERTAR, ELIMINAR, CODUSUARIO FROM AUDITORIA WHERE CODEMPRESA = @P0 ORDER BY INSERTAR DESC", Otra).Rows.Cast(Of DataRow)().
-                         Select(Function(r) String.Join(" ", r.ItemArray)))
+                     Filas(Sql("SELECT DESCRIPCION, INSERTAR, ELIMINAR, CODUSUARIO FROM AUDITORIA WHERE CODEMPRESA = @P0 ORDER BY INSERTAR DESC", Otra)))
     End Sub
 
     ' Opening balances from the ledger of the whole years of the period: debit less credit for

@@ -42,10 +42,7 @@ Public Class TipoFlujoCajaTests
         Assert.True(tipo.ModificarDet(e, "02", "COBRANZAS", 8, Emp, 4, "", "TITULO A"))
         Assert.True(tipo.ModificarMARCA("01", "VENTAS", 1, Emp))
         Assert.True(tipo.EliminarDet(e, "03", Emp))
-        Dim columnas As New DataTable
-        For Each c In {"Codigo", "Descripcion", "ORDEN2"} : columnas.Columns.Add(c) : Next
-        columnas.Rows.Add("10", "GASTOS", 9)
-        Assert.True(tipo.GrabarColumnas(CInt(e), 8, Emp, columnas))
+        Assert.True(tipo.GrabarColumnas(CInt(e), 8, Emp, Tabla("Codigo,Descripcion,ORDEN2", {"10", "GASTOS", 9})))
 
         Dim lineas = tipo.DsRecorrerCodigoDet(Emp, e).Tables(0)
         Assert.Equal(3, lineas.Rows.Count)
