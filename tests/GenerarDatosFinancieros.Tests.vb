@@ -59,6 +59,21 @@ Public Class GenerarDatosFinancierosTests
     End Sub
 
     <Fact>
+    Public Sub VentasStockConDosTasasCuadra()
+        Const e = 2812
+        Base(e)
+        Fila("IVA", "CODEMPRESA, CODIVA, PORCENTAJEIVA, COHEFICIENTE, CUENTADEBE, CUENTAHABER, NUMIVA", e, e * 10, 5, 1.05, 21, 22, "5")
+        ' A credit sale of 11000 at 10 % and 10500 at 5 %: the customer owes both taxes.
+        Fila("VENTAS", "CODVENTA, NUMVENTA, CODMONEDA, CODSUCURSAL, CODCLIENTE, CODCOMPROBANTE, FECHAVENTA, ESTADO, COTIZACION1, COTIZACION2, MODALIDADPAGO, CODEMPRESA",
+             e, "001", e, e, e, e, Dia, 0, 1, 1, 1, e)
+        For Each t In {10, 5}
+            Fila("VENTASDETALLE", "CODVENTA, CODPRODUCTO, CANTIDADVENTA, PRECIOVENTABRUTO, [DESC], IVA, CANTIDADMINIMA, CANTIDADENVASE", e, e, 1, 11000 - (10 - t) * 100, 0, t, 0, 1)
+        Next
+        Assert.Equal(" -Datos:  1", g.VentasStock(e, 1, 0, Marzo))
+        Assert.Equal("13 21500 0; 22 0 1500; 41 0 20000", Asiento(e))
+    End Sub
+
+    <Fact>
     Public Sub ComprasStock()
         Const e = 2802
         Base(e)

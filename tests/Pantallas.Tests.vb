@@ -28,9 +28,6 @@ Public Class PantallasTests
         reloj.Dispose()
         If Principal.Ver IsNot Nothing Then Principal.Ver.Close()
         madre.Close()
-        ' Under Mono a box whose bindings were cleared is still validated by them, and a screen
-        ' showing an amount of 1.000 or more may refuse to close: disposing ends it anyway.
-        madre.Dispose()
         Principal.EmpCodigo = empresa : Principal.SucCodigo = sucursal
     End Sub
 
@@ -57,8 +54,12 @@ Public Class PantallasTests
         Return madre.WinPopup1.WinPopupMensaje
     End Function
 
-    ' The user leaves a box (its Validated handlers run) or types a key in it.
+    ' The user leaves a box as a focus change does: Validating, which must let the focus go, then
+    ' Validated. Or types a key in it.
     Private Shared Sub Validar(c As Control)
+        Dim salir As New System.ComponentModel.CancelEventArgs
+        GetType(Control).GetMethod("OnValidating", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {salir})
+        Assert.False(salir.Cancel, c.Name & " keeps the focus")
         GetType(Control).GetMethod("OnValidated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 
@@ -84,14 +85,14 @@ Public Class PantallasTests
         Next
     End Sub
 
-    ' Amounts keep their decimals. Buscar then brings back another complement of the month, which
-    ' Modificar and Eliminar act on.
+    ' Amounts keep their decimals. Buscar then brings back the second of two complements of another
+    ' line (the one of 2013), which Modificar and Eliminar act on.
     <Fact>
     Public Sub ComplementoCreaModificaRecorreInformaBuscaYElimina()
         Sql("INSERT INTO TIPOFLUJODET (CODTIPOFLUJODET, NUMTIPOFLUJODET, DESTIPOFLUJODET, CODEMPRESA) VALUES (4801, 'C48', 'COMPLEMENTO 48', @P0), (4807, 'O48', 'OTRO 48', @P0)", Emp)
         Dim f = Abrir(Of Complemento)(madre.mnuComplemento)
         Dim fila = Function() Sql("SELECT TOTALCALCULADO FROM FLUJODEDATOS WHERE CODTIPOFLUJODET = 4801 AND ANIO = 2014 AND MES = 5 AND COMPLEMENTO = 1 AND CODEMPRESA = @P0", Emp)
-        Dim complementos = Function() Filas(Sql("SELECT CODTIPOFLUJODET, TOTALCALCULADO FROM FLUJODEDATOS WHERE ANIO = 2014 AND MES = 5 AND COMPLEMENTO = 1 AND CODEMPRESA = @P0 ORDER BY CODTIPOFLUJODET", Emp))
+        Dim complementos = Function() Filas(Sql("SELECT CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO FROM FLUJODEDATOS WHERE COMPLEMENTO = 1 AND CODEMPRESA = @P0 ORDER BY CODTIPOFLUJODET, ANIO DESC", Emp))
         f.cmdNuevo.PerformClick()
         f.numericUp.Value = 2014
         f.TextBox3.Text = "C48" : Validar(f.TextBox3)
@@ -112,22 +113,31 @@ Public Class PantallasTests
 
         f.cmdReporte.PerformClick()
         Assert.Equal(2000D, CDec(Informe("Complementos").Select("NUMTIPOFLUJODET = 'C48'").Single()("TOTALCALCULADO")))
-        Sql("INSERT INTO FLUJODEDATOS (CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, COMPLEMENTO, CODEMPRESA) VALUES (4807, 2014, 5, 700, 1, @P0)", Emp)
-        enBuscar = Sub(b) b.txtBuscar.Text = "OTRO 4"
+        Sql("INSERT INTO FLUJODEDATOS (CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, COMPLEMENTO, CODEMPRESA) VALUES (4807, 2014, 5, 700, 1, @P0), (4807, 2013, 3, 300, 1, @P0)", Emp)
+        enBuscar = Sub(b)
+                       b.txtBuscar.Text = "OTRO 4"
+                       GetType(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b.txtBuscar, {New KeyEventArgs(Keys.Down)})
+                   End Sub
         f.cmdBuscar.PerformClick()
-        Assert.Equal({"2014", "5", "O48", "700,00"}, {f.TextBox1.Text, f.TextBox2.Text, f.TextBox3.Text, f.TxtMoneda1.Text})
+        Assert.Equal({"2013", "3", "O48", "300,00"}, {f.TextBox1.Text, f.TextBox2.Text, f.TextBox3.Text, f.TxtMoneda1.Text})
         f.cmdModificar.PerformClick()
         f.TxtMoneda1.Text = "900"
         f.cmdGrabar.PerformClick()
-        Assert.Equal({"4801 2000,00000", "4807 900,00000"}, complementos())
+        Assert.Equal({"4801 2014 5 2000,00000", "4807 2014 5 700,00000", "4807 2013 3 900,00000"}, complementos())
         f.cmdEliminar.PerformClick()
         Assert.Equal("Registro Eliminado", Mensaje())
-        Assert.Equal({"4801 2000,00000"}, complementos())
+        Assert.Equal({"4801 2014 5 2000,00000", "4807 2014 5 700,00000"}, complementos())
+    End Sub
+
+    ' A click on an instalment's row of the contract's grid.
+    Private Shared Sub ClicEnCuota(f As ContratoAlquileresOtros, fila As Integer)
+        Dim celda = f.dgDetalle.GetCellBounds(fila, 1)
+        GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.dgDetalle, {New MouseEventArgs(MouseButtons.Left, 1, celda.X + 2, celda.Y + 2, 0)})
     End Sub
 
     ' 2000 in 3 instalments of 667 leaves 1 too many, taken off the last one. One instalment is then
     ' changed in the grid (a click on its row, a new due date, Enter). A US$ contract (2 decimals)
-    ' of 1.500,50 in 2 instalments is split 750,25 + 750,25.
+    ' of 1.500,50 in 2 instalments is split 750,25 + 750,25, and its second instalment is edited.
     <Fact>
     Public Sub ContratoCreaConSusCuotasModificaUnaCuotaYElimina()
         Sql("INSERT INTO SUCURSAL (CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODEMPRESA) VALUES (@P0, '48', 'SUCURSAL 48', @P0)", Emp)
@@ -154,8 +164,7 @@ Public Class PantallasTests
         f.cmdPrimero.PerformClick()
         Assert.Equal({"P48", "PEREZ ANA", "A48", "2.000"}, {f.TextBox3.Text, f.Label7.Text, f.TextBox5.Text, f.TxtMoneda2.Text})
         f.cmdmodificarCuotas.PerformClick()
-        Dim celda = f.dgDetalle.GetCellBounds(2, 1)
-        GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.dgDetalle, {New MouseEventArgs(MouseButtons.Left, 1, celda.X + 2, celda.Y + 2, 0)})
+        ClicEnCuota(f, 2)
         Assert.Equal("31/05/2013", f.Fecha3.Text)
         f.Fecha3.Text = "15/06/2013" : Tecla(f.Fecha3, ChrW(13))
         f.cmdGrabar.PerformClick()
@@ -177,6 +186,15 @@ Public Class PantallasTests
         Assert.Equal("Registro guardado correctamente", Mensaje())
         Assert.Equal(1500.5D, CDec(Sql("SELECT MONTO FROM CONTRATOS WHERE CODEMPRESA = @P0", Emp).Rows(0)(0)))
         Assert.Equal({"750,25 01/04/2013", "750,25 01/05/2013"}, cuotas())
+        f.cmdPrimero.PerformClick()
+        f.cmdmodificarCuotas.PerformClick()
+        ClicEnCuota(f, 1)
+        Assert.Equal("750,25", f.TxtMoneda15.Text)
+        f.TxtMoneda15.Text = "750,25" : Validar(f.TxtMoneda15)
+        f.Fecha3.Text = "15/05/2013" : Tecla(f.Fecha3, ChrW(13))
+        f.cmdGrabar.PerformClick()
+        Assert.Equal("Registro Modificado correctamente", Mensaje())
+        Assert.Equal({"750,25 01/04/2013", "750,25 15/05/2013"}, cuotas())
     End Sub
 
     ' January 2013: a cash sale (1000), a bank credit (300), and debits for the three outflow types
@@ -232,7 +250,7 @@ Public Class PantallasTests
         f.cmdPrimero.PerformClick()
         Assert.Equal({"2012", "10.000,00", "5,00"}, {f.TextBox1.Text, f.TxtMoneda1.Text, f.TxtMoneda2.Text})
         f.cmdModificar.PerformClick()
-        f.TxtMoneda1.Text = "12.000"
+        f.TxtMoneda1.Text = "12.000" : Validar(f.TxtMoneda1)
         f.cmdGrabar.PerformClick()
         Assert.Equal(12000D, CDec(fila().Rows(0)(0)))
 

@@ -488,6 +488,7 @@ Public Class Complemento
     Private Sub AsignarDataBindsBuscar(ByVal parametro As Long, ByVal parametro2 As String)
         LimpiarDatabinds()
         TextBox1.Text = parametro2.Substring(0, 4)
+        TextBox1.Tag = TextBox1.Text
         If parametro2.Trim.Length = 9 Then
             TextBox2.Text = parametro2.Substring(7, 2)
         Else

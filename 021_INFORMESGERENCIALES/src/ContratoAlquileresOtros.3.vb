@@ -333,6 +333,7 @@ Partial Public Class ContratoAlquileresOtros
         TxtMoneda4.TxtMonedaDecimales = canDecimales
         TxtMoneda6.TxtMonedaDecimales = canDecimales
         TxtMoneda8.TxtMonedaDecimales = canDecimales
+        TxtMoneda15.TxtMonedaDecimales = canDecimales
 
 
     End Sub

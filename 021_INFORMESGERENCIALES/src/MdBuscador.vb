@@ -48,8 +48,9 @@ Public Module MdBuscador
         End Try
 
         If frm.ShowDialog() = DialogResult.OK Then
-            ' The three lists hold one row each at the same index; the code list is the hidden one.
-            Dim i As Integer = frm.lstDetalle3.Items.IndexOf(frm.ResultadoBusqueda.CodBuscar)
+            ' The three lists hold one row each at the same index and keep the one picked selected
+            ' (a key can be listed more than once); the code list is the hidden one.
+            Dim i As Integer = frm.lstDetalle3.SelectedIndex
             If i >= 0 Then
                 Campo_clave_tablas = Val(frm.ResultadoBusqueda.CodBuscar)
                 Campo_numero_tablas = frm.lstDetalle2.Items(i)

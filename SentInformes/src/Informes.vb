@@ -406,18 +406,13 @@ Public Class Informes
 
     Private Const LibroPeriodo As String = "WHERE M.CODEMPRESA = @CODEMPRESA AND M.FECHAMOVI >= @DESDE AND M.FECHAMOVI < @HASTA "
 
-    ' Table "Detalle" of the accounts moved in the period, or of the accounts of NIVELCUENTA nivel
-    ' that group them by number (nivel 0: each account itself): Campo1 number, Campo2 name,
+    ' Table "Detalle" of the accounts of NIVELCUENTA nivel that group the accounts moved in the
+    ' period by number: Campo1 number, Campo2 name,
     ' Numero1 the opening balances (SALDOINICIALFINANCIERO) of periods that overlap this one,
     ' Numero2 debit, Numero3 credit, Numero4 debit minus credit.
     Private Function Cuentas(ByVal ds As DataSet, ByVal codEmpresa As Long, ByVal fechaDesde As String, ByVal fechaHasta As String, ByVal nivel As Integer) As DataTable
-        Dim grupo As String
-        If nivel = 0 Then
-            grupo = "INNER JOIN PLANCUENTAS G ON G.CODPLANCUENTA = P.CODPLANCUENTA "
-        Else
-            grupo = "INNER JOIN PLANCUENTAS G ON G.CODEMPRESA = P.CODEMPRESA AND G.NIVELCUENTA = @NIVEL " & _
-                    "AND LEFT(P.NUMPLANCUENTA, LEN(G.NUMPLANCUENTA)) = RTRIM(G.NUMPLANCUENTA) "
-        End If
+        Dim grupo As String = "INNER JOIN PLANCUENTAS G ON G.CODEMPRESA = P.CODEMPRESA AND G.NIVELCUENTA = @NIVEL " & _
+                              "AND LEFT(P.NUMPLANCUENTA, LEN(G.NUMPLANCUENTA)) = RTRIM(G.NUMPLANCUENTA) "
         Return Llenar(ds, "Detalle", _
                "SELECT RTRIM(G.NUMPLANCUENTA) AS Campo1, RTRIM(G.DESPLANCUENTA) AS Campo2, " & _
                "ISNULL((SELECT SUM(S.SALDOINICIAL) FROM SALDOINICIALFINANCIERO S INNER JOIN PLANCUENTAS C ON C.CODPLANCUENTA = S.CODPLANCUENTA " & _
@@ -449,11 +444,11 @@ Public Class Informes
         Return ds
     End Function
 
-    ' "Detalle" per account moved in the period (see Cuentas, nivel 0).
+    ' "Detalle" per account of level 1 of the plan, summing the accounts under it (see Cuentas).
     Public Function InfFinancieroCuenta1(ByVal codEmpresa As Long, ByVal empresa As String, ByVal fechaDesde As String, ByVal fechaHasta As String, _
                                          ByVal p1 As Integer, ByVal p2 As Integer, ByVal p3 As Integer, ByVal p4 As Integer, ByVal p5 As Integer) As DataSet
         Dim ds As DataSet = NuevoDsBalance()
-        Cuentas(ds, codEmpresa, fechaDesde, fechaHasta, 0)
+        Cuentas(ds, codEmpresa, fechaDesde, fechaHasta, 1)
         Cabecera(ds, empresa, fechaDesde, fechaHasta)
         Return ds
     End Function

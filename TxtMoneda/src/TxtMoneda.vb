@@ -45,6 +45,14 @@ Public Class TxtMoneda
         MyBase.OnValidated(e)
     End Sub
 
+    ' Under Mono a Binding on Text, even one the screens have cleared, stays on Validating and
+    ' reads the text back without thousands separators: "7.300" fails and cancels. An amount this
+    ' box reads lets the focus go.
+    Protected Overrides Sub OnValidating(ByVal e As CancelEventArgs)
+        MyBase.OnValidating(e)
+        If Leer(Text, New Decimal) Then e.Cancel = False
+    End Sub
+
     Private Shared Function Leer(ByVal texto As String, ByRef importe As Decimal) As Boolean
         Return Decimal.TryParse(texto, NumberStyles.Number Or NumberStyles.AllowExponent, CultureInfo.CurrentCulture, importe)
     End Function
