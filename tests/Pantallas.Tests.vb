@@ -85,8 +85,9 @@ Public Class PantallasTests
         Next
     End Sub
 
-    ' Amounts keep their decimals. Buscar then brings back the second of two complements of another
-    ' line (the one of 2013), which Modificar and Eliminar act on.
+    ' Amounts keep their decimals. In Buscar a click on the second of two complements of another
+    ' line (the one of 2013) brings it back, and Modificar and Eliminar act on it. (Enter closes
+    ' Form.ActiveForm, which no window manager sets here; Responder closes the dialog instead.)
     <Fact>
     Public Sub ComplementoCreaModificaRecorreInformaBuscaYElimina()
         Sql("INSERT INTO TIPOFLUJODET (CODTIPOFLUJODET, NUMTIPOFLUJODET, DESTIPOFLUJODET, CODEMPRESA) VALUES (4801, 'C48', 'COMPLEMENTO 48', @P0), (4807, 'O48', 'OTRO 48', @P0)", Emp)
@@ -115,8 +116,8 @@ Public Class PantallasTests
         Assert.Equal(2000D, CDec(Informe("Complementos").Select("NUMTIPOFLUJODET = 'C48'").Single()("TOTALCALCULADO")))
         Sql("INSERT INTO FLUJODEDATOS (CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, COMPLEMENTO, CODEMPRESA) VALUES (4807, 2014, 5, 700, 1, @P0), (4807, 2013, 3, 300, 1, @P0)", Emp)
         enBuscar = Sub(b)
-                       b.txtBuscar.Text = "OTRO 4"
-                       GetType(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b.txtBuscar, {New KeyEventArgs(Keys.Down)})
+                       b.lstDetalle1.SelectedIndex = b.lstDetalle2.FindStringExact("2013 - 3")
+                       GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b.lstDetalle1, {EventArgs.Empty})
                    End Sub
         f.cmdBuscar.PerformClick()
         Assert.Equal({"2013", "3", "O48", "300,00"}, {f.TextBox1.Text, f.TextBox2.Text, f.TextBox3.Text, f.TxtMoneda1.Text})

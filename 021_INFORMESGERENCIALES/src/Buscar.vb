@@ -413,11 +413,14 @@ Partial Friend Class Buscar
     End Sub
 
     ''' <summary>
-    ''' Copying the clicked entry into txtBuscar runs the search again. That search finds the same
-    ''' entry and sets encontrado, so Enter after a click returns OK.
+    ''' Copying the clicked entry into txtBuscar runs the search again, which sets encontrado and
+    ''' selects the first entry of that description; the clicked entry is selected again, so Enter
+    ''' after a click returns it.
     ''' </summary>
     Private Sub lstDetalle1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstDetalle1.Click
+        Dim indice As Integer = lstDetalle1.SelectedIndex
         txtBuscar.Text = Me.lstDetalle1.SelectedItem
+        lstDetalle1.SelectedIndex = indice
         txtBuscar.Focus()
     End Sub
 
