@@ -32,7 +32,7 @@ Public Class Envase
             sql = ""
             ' The new CODENVASE is one more than the highest in the whole table, not per company:
             ' with 41 as the highest it is 42, and an empty table gives 1.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODENVASE), 0) + 1 FROM ENVASE) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODENVASE), 0) + 1 FROM ENVASE WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO ENVASE(CODENVASE, NUMENVASE, DESENVASE, CODUSUARIO, CODEMPRESA, FECGRA, PESO, CONTROLARPESO, CONTROLARSTOCK) VALUES(@CODIGO, @NUMENVASE, " & _
                   "@DESENVASE, " & codUsuario & ", " & codEmpresa & ", GETDATE(), @PESO, " & controlarPeso & ", " & controlarStock & ")"
 
@@ -172,6 +172,7 @@ Public Class Envase
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
