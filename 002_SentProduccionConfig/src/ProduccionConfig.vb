@@ -32,9 +32,9 @@ Public Class ProduccionConfig
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarProduccionConfig")
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
-        ' The new key is one more than what Maximo returns: 41 gives 42.
-        Dim codConfig As Long = sentFuncion.Maximo("CODCONFIGURACION", "PRODUCCIONCONFIG") + 1
         Try
+            ' The new key is one more than what Maximo returns: 41 gives 42.
+            Dim codConfig As Long = sentFuncion.Maximo("CODCONFIGURACION", "PRODUCCIONCONFIG") + 1
             sql = ""
             sql = "INSERT INTO PRODUCCIONCONFIG(CODCONFIGURACION, CODUSUARIO, CODEMPRESA, CODPOLLITO, CODPOLLO, CODSUBPRODUCTO, FECGRA) " & _
                    "VALUES (" & codConfig & ", " & codUsuario & ", " & codEmpresa & ", " & codPollito & ", " & codPollo & ",  " & codSubProducto & ",  GETDATE())"
@@ -138,10 +138,11 @@ Public Class ProduccionConfig
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed here, so the caller gets whatever rows were loaded, possibly
-            ' none.
+            ' Errors are shown in a message box, and the caller gets whatever rows were loaded,
+            ' possibly none.
             da.Fill(dtCodigo)
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
