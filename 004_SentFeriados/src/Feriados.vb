@@ -35,7 +35,7 @@ Public Class Feriados
             sql = ""
             ' The new code is the table-wide MAX(CODFERIADO) plus one (1 when the table is empty),
             ' worked out in the same batch as the insert.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFERIADO), 0) + 1 FROM FERIADOSCUENTACORRIENTE) INSERT INTO FERIADOSCUENTACORRIENTE(CODFERIADO, FECHA, FECGRA,CODUSUARIO,CODEMPRESA,DESFERIADO) VALUES(@CODIGO, @FECHA, GETDATE(), " & CStr(codUsuario) & ", " & CStr(codEmpresa) & ", @MOTIVO)"
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFERIADO), 0) + 1 FROM FERIADOSCUENTACORRIENTE WITH (UPDLOCK, HOLDLOCK)) INSERT INTO FERIADOSCUENTACORRIENTE(CODFERIADO, FECHA, FECGRA,CODUSUARIO,CODEMPRESA,DESFERIADO) VALUES(@CODIGO, @FECHA, GETDATE(), " & CStr(codUsuario) & ", " & CStr(codEmpresa) & ", @MOTIVO)"
             cmd.CommandText = sql
             ' The shared command may still hold parameters from an earlier call.
             cmd.Parameters.Clear()
