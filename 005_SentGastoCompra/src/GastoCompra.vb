@@ -29,7 +29,7 @@ Public Class GastoCompra
             ' The new CODGASTO is MAX+1 over the whole table, not per company, and is computed in
             ' the same batch as the insert. An empty table gives 1; a highest key of 41 gives 42.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODGASTO), 0) + 1 FROM GASTOCOMPRA) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODGASTO), 0) + 1 FROM GASTOCOMPRA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO GASTOCOMPRA(" & _
                                                     "CODGASTO, " & _
                                                     "NUMGASTO, " & _
