@@ -80,9 +80,9 @@ Public Class SentComplemento
         cms.Transaction = myTrans
         Try
             sql = ""
-            ' CODEMPRESA is not in the filter, so this deletes complement rows of every company
+            ' CODEMPRESA is in the filter, so this deletes only the complement rows of this company
             ' with this flow line, year and month.
-            Me.sql = "DELETE FROM FLUJODEDATOS WHERE codTipoflujodet = " & codTipoflujodet & "  and ANIO = " & Anio & " AND  MES = @mes  AND COMPLEMENTO = 1 "
+            Me.sql = "DELETE FROM FLUJODEDATOS WHERE codTipoflujodet = " & codTipoflujodet & "  and ANIO = " & Anio & " AND  MES = @mes  AND COMPLEMENTO = 1 AND CODEMPRESA = " & empcodigo
             cms.CommandText = sql
             cms.Parameters.AddWithValue("@mes", mes)
             cms.ExecuteNonQuery()
@@ -107,8 +107,8 @@ Public Class SentComplemento
     End Function
 
     ''' <summary>
-    ''' No audit row is written here. ANIO and MES are set to the values they are matched on, so
-    ''' only the total, user, company and FECGRA change.
+    ''' No audit row is written here. ANIO, MES and CODEMPRESA are set to the values they are matched on, so
+    ''' only the total, user and FECGRA change.
     ''' </summary>
     Public Function Modificar(ByVal codTipoflujodet As Integer, ByVal Anio As Integer, ByVal mes As String, _
                                    ByVal totalsaldo As String, ByVal usugra As Integer, ByVal codempresa As Integer) As Boolean
@@ -124,7 +124,7 @@ Public Class SentComplemento
             sql = ""
             Me.sql = "UPDATE FLUJODEDATOS SET ANIO = " & Anio & ", MES = @mes,  TOTALCALCULADO = @totalsaldo , " & _
                  " CODUSUARIO = " & usugra & " ,  CODEMPRESA = " & codempresa & " , " & _
-                 " FECGRA = GETDATE()  WHERE codTipoflujodet = " & codTipoflujodet & "  and ANIO = " & Anio & " AND  MES = @mes AND COMPLEMENTO = 1 "
+                 " FECGRA = GETDATE()  WHERE codTipoflujodet = " & codTipoflujodet & "  and ANIO = " & Anio & " AND  MES = @mes AND COMPLEMENTO = 1 AND CODEMPRESA = " & codempresa
             cms.CommandText = sql
             cms.Parameters.AddWithValue("@mes", mes)
             cms.Parameters.AddWithValue("@totalsaldo", totalsaldo.Replace(".", "").Replace(",", "."))
@@ -155,9 +155,11 @@ Public Class SentComplemento
 
         ds = New DataSet
 
-        da.Fill(ds)
-
-        cnn.Close()
+        Try
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
     End Function
 
@@ -179,9 +181,11 @@ Public Class SentComplemento
         da.SelectCommand.Parameters.AddWithValue("@mes", mes)
         ds = New DataSet
 
-        da.Fill(ds)
-
-        cnn.Close()
+        Try
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
     End Function
 
