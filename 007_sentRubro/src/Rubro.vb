@@ -27,7 +27,7 @@ Public Class Rubro
             sql = ""
             ' The new CODRUBRO is the highest one in the whole table plus one, across all
             ' companies. An empty table gives 1, and a highest value of 41 gives 42.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODRUBRO), 0) + 1 FROM RUBRO) INSERT INTO RUBRO(CODRUBRO, NUMRUBRO, DESRUBRO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMRUBRO, @DESRUBRO, " & codUsuario & ", " & codEmpresa & ", GETDATE())"
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODRUBRO), 0) + 1 FROM RUBRO WITH (UPDLOCK, HOLDLOCK)) INSERT INTO RUBRO(CODRUBRO, NUMRUBRO, DESRUBRO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMRUBRO, @DESRUBRO, " & codUsuario & ", " & codEmpresa & ", GETDATE())"
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@NUMRUBRO", If(codigo, ""))
@@ -157,6 +157,7 @@ Public Class Rubro
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
