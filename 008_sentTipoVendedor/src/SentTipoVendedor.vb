@@ -39,7 +39,7 @@ Public Class SentTipoVendedor
             ' The new key is computed in the same batch and transaction as the insert: ISNULL
             ' turns an empty table into 0, so the first type gets 1; with a highest existing key
             ' of 7 the new row gets 8.
-            sql = "" : sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODTIPOVENDEDOR), 0) + 1 FROM TIPOVENDEDOR) " & _
+            sql = "" : sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODTIPOVENDEDOR), 0) + 1 FROM TIPOVENDEDOR WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO TIPOVENDEDOR(CODTIPOVENDEDOR, NUMTIPOVENDEDOR, DESTIPOVENDEDOR, CODUSUARIO, CODEMPRESA, FECGRA) " & _
                   "VALUES(@CODIGO, @NUMTIPOVENDEDOR, @DESTIPOVENDEDOR, " & codUsuario & ", " & codEmpresa & ", GETDATE())"
 
@@ -174,6 +174,7 @@ Public Class SentTipoVendedor
             da = New SqlDataAdapter(cmd) : da.Fill(dtDescripcion)
 
         Catch ex As Exception
+            Throw
         Finally : ser.Cerrar(sqlc)
         End Try
         Return dtDescripcion
