@@ -31,6 +31,10 @@ Public Class IngresoProductoFabricaTests
         Dim stock = Sql("SELECT CODPRODUCTO, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = 1 AND CODPRODUCTO IN (90201, 90202) ORDER BY CODPRODUCTO")
         Assert.Equal({90201D, 15.5D, 10D, DBNull.Value}, stock.Rows(0).ItemArray)
         Assert.Equal({90202D, 3D, 0D, #12/31/2023#}, stock.Rows(1).ItemArray)
+
+        ' A workstation with no counter row for the voucher type starts from 1.
+        codigo = New SentIngresoProductoFabrica.IngresoProductoFabrica().Insertar(1, Empresa, 1, 1, 0, Comprobante, "16/03/2024", 1, "1", "1", detalle, "127.0.0.2")
+        Assert.Equal("1", Sql("SELECT NUMCOMPROBANTE FROM PRODUCCIONINGRESOPRODUCTOFABRICA WHERE CODINGRESOPROTER = @P0", codigo).Rows(0)(0))
     End Sub
 
     ' Against a factory order (see Produccion.vb), and the order's products with its voucher type and number.

@@ -62,11 +62,11 @@ Public Class IngresoProductoFabrica
                 "       @CODIGO AS NUMERIC(18) " & vbCrLf & _
                 "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONINGRESOPRODUCTOFABRICA) " & vbCrLf & _
                 "       SET @CONDICION = 10 " & vbCrLf & _
-                "       SET @NUMERO = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
+                "       SET @NUMERO = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
                 "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _
                 "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & vbCrLf & _
                 "       AND D.IP = @IP " & vbCrLf & _
-                "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & vbCrLf & _
+                "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & vbCrLf & _
                 "       WHILE @CONDICION = 10 " & vbCrLf & _
                 "	    BEGIN " & vbCrLf & _
                 "		    SELECT @EXISTE=ISNULL(MAX(CODINGRESOPROTER),0) " & vbCrLf & _
@@ -411,7 +411,7 @@ Public Class IngresoProductoFabrica
             MsgBox(ex.ToString)
         Finally
             cmd.Parameters.Clear()
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return mensaje
