@@ -112,7 +112,7 @@ Public Class sentSucursalLimiteProd
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
-            auditoria.InsertarTabla("Limite de Producto por Surcursal", "Sucursal =  " & dessucursal & " Producto = " & desproducto & " ", "Cantidad Maxima = " & cantidadmaxima & " ", 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Limite de Producto por Sucursal", "Sucursal =  " & dessucursal & " Producto = " & desproducto & " ", "Cantidad Maxima = " & cantidadmaxima & " ", 0, 0, 1, codUsuario, codEmpresa, cmd)
 
             myTrans.Commit()
             Return True
@@ -172,6 +172,7 @@ Public Class sentSucursalLimiteProd
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
