@@ -89,7 +89,7 @@ Public Class Sucursal
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadUncommitted, "ModificarSucursal")
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
-        If codzona Is Nothing Then codzona = "NULL"
+        If codzona Is Nothing OrElse codzona = "0" Then codzona = "NULL"
         If codSucursalPertenece = "0" Then codSucursalPertenece = "NULL"
 
         Try
@@ -174,10 +174,11 @@ Public Class Sucursal
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' On error the exception is swallowed and the cleared, empty table is returned.
+            ' On error the exception is passed on to the caller.
             da.Fill(dtCodigo)
             Return dtCodigo
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -225,6 +226,8 @@ Public Class Sucursal
             da.Fill(dtZona)
         Catch ex As Exception
             MsgBox(ex.ToString)
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return dtZona
     End Function
@@ -247,6 +250,7 @@ Public Class Sucursal
             da.Fill(dt)
             Return dt
         Catch
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
