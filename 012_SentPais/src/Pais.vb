@@ -40,7 +40,7 @@ Public Class Pais
             ' The new CODPAIS is the highest existing one plus 1, computed in the same
             ' statement as the insert; an empty table gives 1, and a highest of 7 gives 8.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
-                "SET @CODIGO = (SELECT ISNULL(MAX(CODPAIS), 0) + 1 FROM PAIS) " & _
+                "SET @CODIGO = (SELECT ISNULL(MAX(CODPAIS), 0) + 1 FROM PAIS WITH (UPDLOCK, HOLDLOCK)) " & _
                 "INSERT INTO PAIS(CODPAIS, NUMPAIS, DESPAIS, CODUSUARIO, CODEMPRESA, FECGRA) " & _
                 "VALUES(@CODIGO, @NUMPAIS, @DESPAIS, " & codUsuario & ", " & codEmpresa & ", GETDATE() )"
             cmd.CommandText = sql
