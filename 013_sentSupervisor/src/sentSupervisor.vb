@@ -42,7 +42,7 @@ Public Class sentSupervisor
             ' The new key is MAX(CODSUPERVISOR) + 1, computed in the same statement as the insert.
             ' An empty table gives 1; if the highest key is 41, the new row gets 42.
             sql = "DECLARE @CODIGO AS NUMERIC(18)" & _
-                " SET @CODIGO = (SELECT ISNULL(MAX(CODSUPERVISOR), 0) + 1 FROM SUPERVISORVENTA)" & _
+                " SET @CODIGO = (SELECT ISNULL(MAX(CODSUPERVISOR), 0) + 1 FROM SUPERVISORVENTA WITH (UPDLOCK, HOLDLOCK))" & _
           " INSERT INTO SUPERVISORVENTA(CODSUPERVISOR, NUMSUPERVISOR, DESCRIPCION, " & _
           " TELEFONO, CELULAR, CODSUCURSAL, CODZONA, CODUSUARIO, CODEMPRESA,MAXIMO,MINIMO, FECGRA)" & _
           " VALUES(@CODIGO, @NUMSUPERVISOR, @DESCRIPCION, @TELEFONO,  @CELULAR, " & _
@@ -197,6 +197,8 @@ Public Class sentSupervisor
             da.Fill(dtZona)
 
         Catch e As Exception
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return dtZona
     End Function
