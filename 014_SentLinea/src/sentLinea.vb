@@ -32,7 +32,7 @@ Public Class sentLinea
             sql = ""
             ' The new key is MAX(CODLINEA)+1 across the whole table, not per company. An empty
             ' table gives 1, and a highest key of 41 gives 42.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODLINEA), 0) + 1 FROM LINEA) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODLINEA), 0) + 1 FROM LINEA WITH (UPDLOCK, HOLDLOCK)) " & _
                     "INSERT INTO LINEA(CODLINEA, NUMLINEA, DESLINEA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMLINEA, @DESLINEA, " & codUsuario & ", " & codEmpresa & ", GETDATE())"
             cmd.CommandText = sql
             cmd.Parameters.Clear()
@@ -164,6 +164,7 @@ Public Class sentLinea
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
