@@ -45,7 +45,7 @@ Public Class Vehiculos
             sql = ""
 
             'Insertamos los datos en la tabla VEHICULOS
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODVEHICULO), 0) + 1 FROM VEHICULOS) INSERT INTO VEHICULOS(CODVEHICULO, NUMVEHICULO, DESVEHICULO, PROPIEDAD, CODCHOFER, CHAPANRO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMVEHICULO, @DESVEHICULO, @PROPIEDAD, " & codChofer & ", @CHAPANRO,  " & codUsuario & ", " & codEmpresa & ", GETDATE() )"
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODVEHICULO), 0) + 1 FROM VEHICULOS WITH (UPDLOCK, HOLDLOCK)) INSERT INTO VEHICULOS(CODVEHICULO, NUMVEHICULO, DESVEHICULO, PROPIEDAD, CODCHOFER, CHAPANRO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMVEHICULO, @DESVEHICULO, @PROPIEDAD, " & codChofer & ", @CHAPANRO,  " & codUsuario & ", " & codEmpresa & ", GETDATE() )"
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             ' Nothing is sent as an empty string, so each named parameter always carries a
@@ -211,6 +211,7 @@ Public Class Vehiculos
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
