@@ -42,7 +42,8 @@ Public Class Paganzas
         cmd.Connection = cnn
         cmd.Transaction = myTrans
 
-        Dim CodPaganzas As Long = sentfuncion.Maximo("CODPAGANZAS", "PAGANZAS") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODPAGANZAS),0) FROM PAGANZAS WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodPaganzas As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodPaganzas = 0 Then
             CodPaganzas = 1
         End If
@@ -804,7 +805,7 @@ Public Class Paganzas
             " FROM PAGANZAS CO  " & _
             " WHERE CO.CODPAGANZAS =  " & CODPAGANZAS & "  AND CO.CODEMPRESA = @EMPRE  "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
 
     End Function
@@ -1676,6 +1677,7 @@ Public Class Paganzas
             dr = cmd.ExecuteReader
         Catch ex As Exception
             MsgBox(ex.ToString)
+            dr = Nothing
         End Try
         Return dr
     End Function
