@@ -72,8 +72,8 @@ Public Class OrdenCompra
                   "@CODIGO AS NUMERIC(18) " & _
                   "SET @CODIGO = (SELECT ISNULL(MAX(CODORDENCOMPRA), 0) + 1 FROM ORDENCOMPRA) " & _
                   "SET  @CONDICION = 10 " & _
-                  "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO " & _
-                  "FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & ") " & _
+                  "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO " & _
+                  "FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & _
                   "WHILE @CONDICION = 10 " & _
                   "	BEGIN " & _
                   "		SELECT @EXISTE=ISNULL(MAX(CODORDENCOMPRA),0) FROM ORDENCOMPRA " & _
@@ -361,6 +361,7 @@ Public Class OrdenCompra
             da.Fill(dtCodigo)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -424,6 +425,7 @@ Public Class OrdenCompra
             da.Fill(dtDetalle)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -449,6 +451,7 @@ Public Class OrdenCompra
             da.Fill(dtProducto)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
