@@ -115,7 +115,7 @@ Public Class ProduccionPollo
 
     Public Function DsProduccionActual(ByVal codProduccion As Long) As DataTable
         ser.Abrir(sqlc)
-        dtProduccionActual.Rows.Clear()
+        Dim dtProduccionActual As New DataTable("PRODUCCCIONACTUAL")
 
         sql = ""
         sql = " SELECT P.CANTIDADCOMPRADA, P.CANTIDADDEVUELTA, P.CANTIDADTRANSFERIDA, " & _
@@ -137,7 +137,7 @@ Public Class ProduccionPollo
 
     Public Function DsProduccionActualDetalle(ByVal codProduccion As Long, ByVal CODPOLLITO As Long, ByVal CODPOLLO As Long) As DataTable
         ser.Abrir(sqlc)
-        dtProduccionActual.Rows.Clear()
+        Dim dtProduccionActual As New DataTable("PRODUCCCIONACTUAL")
 
         sql = ""
         sql = "/*COMPRA DE POLLITOS*/ SELECT ISNULL(PD.CODCOMPRA, 0) AS CODCOMPRA, " & _
@@ -350,13 +350,20 @@ Public Class ProduccionPollo
             da.Fill(dtLineas)
 
             If dtLineas.Rows.Count > 0 Then
-                Dim sucursalDestino As Long = funcion.Validar_Tabla("SUCURSALDESTINO", "TRANFERENCIA", "CODTRANSFERENCIA", _
+                Dim destinos(dtLineas.Rows.Count - 1) As Long
+                For i = 0 To dtLineas.Rows.Count - 1
+                    destinos(i) = funcion.Validar_Tabla("SUCURSALDESTINO", "TRANFERENCIA", "CODTRANSFERENCIA", _
                                                                      dtLineas.Rows.Item(i).Item("CODTRANSFERENCIA"), codEmpresa)
-                If Not EliminarTransferencias(codProduccion, codSucursal, sucursalDestino, dtLineas, CODPOLLITO) Then
-                    myTrans.Rollback("EliminarProduccion")
-                    ser.Cerrar(sqlc)
-                    Return False
-                End If
+                Next
+                For i = 0 To dtLineas.Rows.Count - 1
+                    Dim dtFila As DataTable = dtLineas.Clone()
+                    dtFila.ImportRow(dtLineas.Rows.Item(i))
+                    If Not EliminarTransferencias(codProduccion, codSucursal, destinos(i), dtFila, CODPOLLITO) Then
+                        myTrans.Rollback("EliminarProduccion")
+                        ser.Cerrar(sqlc)
+                        Return False
+                    End If
+                Next
             End If
 
             sql = ""
@@ -369,15 +376,19 @@ Public Class ProduccionPollo
             da.Fill(dtLineas)
 
             If dtLineas.Rows.Count > 0 Then
-                Dim sucursalDestino As Long = funcion.Validar_Tabla("SUCURSALDESTINO", "TRANFERENCIA", "CODTRANSFERENCIA", _
-                                                                    dtLineas.Rows.Item(i).Item("CODTRANSFERENCIA"), codEmpresa)
+                For i = 0 To dtLineas.Rows.Count - 1
+                    Dim sucursalDestino As Long = funcion.Validar_Tabla("SUCURSALDESTINO", "TRANFERENCIA", "CODTRANSFERENCIA", _
+                                                                        dtLineas.Rows.Item(i).Item("CODTRANSFERENCIA"), codEmpresa)
+                    Dim dtFila As DataTable = dtLineas.Clone()
+                    dtFila.ImportRow(dtLineas.Rows.Item(i))
 
-                If Not ActualizarTransferencias(sucursalDestino, dtLineas) Then
-                    myTrans.Rollback("EliminarProduccion")
-                    ser.Cerrar(sqlc)
+                    If Not ActualizarTransferencias(sucursalDestino, dtFila) Then
+                        myTrans.Rollback("EliminarProduccion")
+                        ser.Cerrar(sqlc)
 
-                    Return False
-                End If
+                        Return False
+                    End If
+                Next
             End If
 
             sql = ""
