@@ -83,10 +83,10 @@ Partial Public Class ContratoAlquileresOtros
                     End If
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = System.Drawing.Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = System.Drawing.Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next
@@ -125,8 +125,8 @@ Partial Public Class ContratoAlquileresOtros
                     End If
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    ' Color1 and Color2 hold Color.Name from ColorChanged, so named colours
-                    ' round-trip through Color.FromName in Configuraciones.
+                    ' Color1 and Color2 hold Color.Name from ColorChanged, which ColorDesdeNombre
+                    ' turns back into the colour in Configuraciones.
                     nodo.Attributes.GetNamedItem("value").Value = Me.Color1
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
@@ -508,6 +508,9 @@ Partial Public Class ContratoAlquileresOtros
             End If
 
         Catch ex As Exception
+            Dim x As WinPopup.WinPopup
+
+            Mensaje("No se pudo obtener la cotización para la fecha " & Fecha1.Text & ": " & ex.Message, x)
 
         Finally
             ' The table is disposed whether or not the lookup succeeded.
@@ -537,7 +540,7 @@ Partial Public Class ContratoAlquileresOtros
         ElseIf TxtMoneda4.Text.Trim = "" Then
             Mensaje("Ingresa el Periodo", x)
             TxtMoneda4.Focus()
-        ElseIf dtDetalle.Rows.Count <> TextBox2.Text Then
+        ElseIf Not IsNumeric(TextBox2.Text) OrElse dtDetalle.Rows.Count <> Val(TextBox2.Text) Then
             Mensaje("La cantidad de cuotas debe ser igual a las Generadas. Verifique", x)
             TextBox2.Focus()
 

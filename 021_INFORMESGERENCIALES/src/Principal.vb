@@ -126,4 +126,16 @@ Public Module Principal
             abd.Cerrar(cnn)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A colour saved by its Color.Name: a known colour by that name, a custom one by the
+    ''' hexadecimal ARGB value that Color.Name gives it.
+    ''' </summary>
+    Public Function ColorDesdeNombre(ByVal nombre As String) As Color
+        Dim argb As Integer
+        If Not Color.FromName(nombre).IsKnownColor AndAlso Integer.TryParse(nombre, Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, argb) Then
+            Return Color.FromArgb(argb)
+        End If
+        Return Color.FromName(nombre)
+    End Function
 End Module
