@@ -465,7 +465,7 @@ Partial Public Class ContratoAlquileresOtros
         Mensaje(Fecha1.Mensaje)
 
         If Fecha1.Text.Trim() <> "" Then
-            If Year(CDate(Fecha1.FechaCadena)) = 2011 Then
+            If Year(CDate(Fecha1.FechaCadena)) <= 2011 Then
                 Mensaje("Los contratos deben ser posteriores al año 2011")
                 Fecha1.Focus()
             Else
@@ -477,9 +477,9 @@ Partial Public Class ContratoAlquileresOtros
     Private Sub Fecha2_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Fecha2.Validated
         Mensaje(Fecha2.Mensaje)
 
-        ' An empty first due date skips the check. A date equal to the contract date passes,
-        ' because only a strictly earlier date is rejected.
-        If (Fecha2.FechaCadena <> "") Then
+        ' An empty first due date or contract date skips the check. A date equal to the contract
+        ' date passes, because only a strictly earlier date is rejected.
+        If (Fecha2.FechaCadena <> "") And Fecha1.FechaCadena <> "" Then
             If CDate(Fecha2.FechaCadena) < CDate(Fecha1.FechaCadena) Then
                 Mensaje("La Fecha de Vencimiento debe ser mayor a la Fecha del Contrato")
                 Fecha2.Focus()
