@@ -63,8 +63,8 @@ Partial Public Class ContratoAlquileresOtros
         Else
             ' The test runs before the key is inserted, so the slash goes in after the day and the
             ' month. Typing 1, 5, 0 gives "15/0", and then 3, 2, 4 gives "15/03/24". Backspace
-            ' never adds a slash.
-            If Not lngKey = 8 And (TextBox13.Text.Length = 2 Or TextBox13.Text.Length = 5) Then
+            ' and Enter never add a slash.
+            If Not lngKey = 8 And Not lngKey = System.Windows.Forms.Keys.Enter And (TextBox13.Text.Length = 2 Or TextBox13.Text.Length = 5) Then
                 TextBox13.AppendText("/")
             End If
             If lngKey = System.Windows.Forms.Keys.Enter Then
@@ -338,8 +338,8 @@ Partial Public Class ContratoAlquileresOtros
     End Sub
 
     Private Sub TxtMoneda4_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxtMoneda4.Validated
-        ' Only empty text is rejected here. Any value the control accepts passes this check.
-        If TxtMoneda4.Text = "" Then
+        ' Empty text and values below 1 are rejected here.
+        If TxtMoneda4.Text = "" OrElse Val(TxtMoneda4.Text) < 1 Then
             Mensaje("El periodo no puede ser menor a 1", Nothing)
             TxtMoneda4.Focus()
         End If
@@ -620,9 +620,9 @@ Partial Public Class ContratoAlquileresOtros
     End Sub
 
     Private Sub MonthCalendar2_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MonthCalendar2.Validated
-        If Fecha2.FechaCadena <> "" Then
-            ' A due date equal to the contract date passes. Fecha1 must also hold a date, or CDate
-            ' throws.
+        If Fecha2.FechaCadena <> "" And Fecha1.FechaCadena <> "" Then
+            ' A due date equal to the contract date passes. The comparison is skipped while Fecha1
+            ' is empty.
             If CDate(Fecha2.FechaCadena) < CDate(Fecha1.FechaCadena) Then
                 Mensaje("La Fecha de Vencimiento debe ser mayor a la Fecha del Contrato", Nothing)
                 Fecha2.Focus()
