@@ -136,6 +136,7 @@ Public Class GenerarDatosFujoCaja
                 While sqlDatareader.Read
                     TextBox1.Text = TextBox1.Text & sqlDatareader.Item("Descripcion") & vbNewLine
                 End While
+                sqlDatareader.Close()
                 If funcionFlujo.ActualizarEntradasExepcionales(condiciones, EmpCodigo, UsuCodigo, iTipoEntradaExepcional, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
                     Me.Enabled = True
@@ -175,6 +176,7 @@ Public Class GenerarDatosFujoCaja
                 While SqlDatareader2.Read
                     TextBox1.Text = TextBox1.Text & SqlDatareader2.Item("Descripcion") & vbNewLine
                 End While
+                SqlDatareader2.Close()
                 If funcionFlujo.ActualizarSalidasNormalesUltimo(condiciones, EmpCodigo, UsuCodigo, iTipoSalidaNormal, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
                     Me.Enabled = True
@@ -212,6 +214,7 @@ Public Class GenerarDatosFujoCaja
                 While SqlDatareader4.Read
                     TextBox1.Text = TextBox1.Text & SqlDatareader4.Item("Descripcion") & vbNewLine
                 End While
+                SqlDatareader4.Close()
 
                 If funcionFlujo.ActualizarGastosOperativos(condiciones, EmpCodigo, UsuCodigo, iTipoGastoOperativo, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
@@ -250,6 +253,7 @@ Public Class GenerarDatosFujoCaja
                 While SqlDatareader3.Read
                     TextBox1.Text = TextBox1.Text & SqlDatareader3.Item("Descripcion") & vbNewLine
                 End While
+                SqlDatareader3.Close()
 
                 If funcionFlujo.ActualizarSalidasExepcionales(condiciones, EmpCodigo, UsuCodigo, iTipoSalidaExepcional, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
@@ -295,7 +299,11 @@ Public Class GenerarDatosFujoCaja
         End If
     End Sub
     Private Sub cmdProcesar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdProcesar.Click
-        Procesar()
+        Try
+            Procesar()
+        Finally
+            Me.Enabled = True
+        End Try
     End Sub
     Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
         'Auto scroll
