@@ -90,9 +90,9 @@ Public Class Informes
     ' Campo8 the total it belongs to ("TOTAL DISPONIBLE" or "TOTAL SALIDAS");
     ' Numero1-12 the months of FLUJODEDATOS (calculated and complements), Numero13 the year;
     ' Numero25, 27 .. 47 the inflows of each month and Numero26, 28 .. 48 the outflows (the same
-    ' on every row); Numero49 the year's opening balance and Numero50-60 how much each of January
-    ' to November moved it, so that their running sums give each month's opening balance, as the
-    ' screens' Excel exports add them up (the openings are SALDOINICIAL, then MES2 to MES12 of
+    ' on every row); Numero49 the year's opening balance and Numero50-61 how much each of January
+    ' to December moved it, so that their running sums give each month's opening and closing balance,
+    ' as the screens' Excel exports add them up (the openings are SALDOINICIAL, then MES2 to MES12 of
     ' FLUJOCAJAINICIAL, as TipoFlujoCaja.ProcesarSaldos leaves them).
     ' The projection takes the previous year's amounts times (1 + PROYECTA / 100) of the year's
     ' FLUJOCAJAINICIAL row, and its month openings follow from SALDOINICIAL and the projected
@@ -134,7 +134,7 @@ Public Class Informes
                "WHERE TF.CODEMPRESA = @CODEMPRESA GROUP BY " & grupo & " ORDER BY Campo5"
         detalle = Llenar(ds, "Detalle", sql, "@FACTOR", factor, "@ANIO", If(proyectado, anioInforme - 1, anioInforme), "@CODEMPRESA", codEmpresa)
 
-        For i As Integer = 25 To 60
+        For i As Integer = 25 To 61
             detalle.Columns.Add("Numero" & i, GetType(Decimal))
         Next
         For Each fila As DataRow In detalle.Rows
@@ -160,6 +160,7 @@ Public Class Informes
                 fila("Numero" & (24 + 2 * mes)) = salidas(mes)
                 fila("Numero" & (48 + mes)) = saldos(mes) - If(mes > 1, saldos(mes - 1), 0)
             Next
+            fila("Numero61") = entradas(12) - salidas(12)
         Next
 
         Cabecera(ds, If(proyectado, "FLUJO DE CAJA PROYECTADO", "FLUJO DE CAJA"), anioInforme, titulo)
