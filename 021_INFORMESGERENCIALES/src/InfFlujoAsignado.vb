@@ -40,7 +40,7 @@ Public Class InfFlujoAsignado
         Refresh()
 
         ' These names are what _Closing writes to the settings file, and Configuraciones reads
-        ' them back with Color.FromName.
+        ' them back with ColorDesdeNombre.
         Color1 = TopLeftColor.Color.Name.ToString()
         Color2 = BottomRightColor.Color.Name.ToString()
     End Sub
@@ -108,10 +108,10 @@ Public Class InfFlujoAsignado
 
                 End If
                 If xNode.Attributes.GetNamedItem("key").Value = Name.ToString & "Color1" Then
-                    Me.TopLeftColor.Color = Color.FromName(xNode.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(xNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If xNode.Attributes.GetNamedItem("key").Value = Name.ToString & "Color2" Then
-                    Me.BottomRightColor.Color = Color.FromName(xNode.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(xNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next
