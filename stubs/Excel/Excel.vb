@@ -11,6 +11,11 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class Application
         Public ReadOnly Property Workbooks() As Workbooks
         Public Property Visible() As Boolean
+        Public Property DisplayAlerts() As Boolean
+
+        ' Nothing runs behind the stand-in, so there is nothing to close.
+        Public Sub Quit()
+        End Sub
 
         Public Sub New()
             Workbooks = New Workbooks(Me)
