@@ -76,10 +76,10 @@ Public Class InfTipoFlujo
                 End If
 
                 If configElement.Attributes.GetNamedItem("key").Value = Name.ToString + "Color1" Then
-                    Me.TopLeftColor.Color = Color.FromName(configElement.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(configElement.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If configElement.Attributes.GetNamedItem("key").Value = Name.ToString + "Color2" Then
-                    Me.BottomRightColor.Color = Color.FromName(configElement.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(configElement.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next
@@ -219,7 +219,7 @@ Public Class InfTipoFlujo
     Public Function Validaciones() As Boolean
 
         ' The order check runs only when both codes are filled. A one-sided range always passes.
-        If TextBox3.Text.Length <> 0 And TextBox4.Text.Length <> 0 Then
+        If TextBox3.Text.Trim.Length <> 0 And TextBox4.Text.Trim.Length <> 0 Then
             ' This compares text, not numbers, in character-code order. For example, "10" sorts
             ' before "9", so Desde 9 with Hasta 10 is rejected. The SQL range built in
             ' ArmarConsulta also compares quoted strings.
