@@ -350,7 +350,7 @@ Public Class InformeDetalladoFujoCaja
 
     Private Sub TextBox2_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox2.LostFocus
         If TextBox2.Text <> "" Then
-            TextBox2.Text = CInt(TextBox2.Text.Trim)
+            TextBox2.Text = CInt(Val(TextBox2.Text.Trim))
             MostrarMes()
         Else
             Label3.Text = ""
@@ -361,11 +361,11 @@ Public Class InformeDetalladoFujoCaja
         If TextBox2.Text <> "" Then
             Dim Ms As WinPopup.WinPopup
 
-            If CInt(TextBox2.Text.Trim) > 12 Then
+            If CInt(Val(TextBox2.Text.Trim)) > 12 Then
                 Call Mensaje("Numero de mes incorrecto. Verifique!", Ms)
                 TextBox2.Text = ""
                 Exit Sub
-            ElseIf CInt(TextBox2.Text.Trim) = 0 Then
+            ElseIf CInt(Val(TextBox2.Text.Trim)) = 0 Then
                 Call Mensaje("Numero de mes incorrecto. Verifique!", Ms)
                 TextBox2.Text = ""
                 Exit Sub
@@ -384,15 +384,15 @@ Public Class InformeDetalladoFujoCaja
         If TextBox3.Text <> "" Then
             Dim Ms As WinPopup.WinPopup
 
-            If CInt(TextBox3.Text.Trim) < 1990 Then
+            If CInt(Val(TextBox3.Text.Trim)) < 1990 Then
                 Call Mensaje("Año incorrecto. Verifique!", Ms)
                 TextBox3.Text = ""
                 Exit Sub
-            ElseIf CInt(TextBox3.Text.Trim) > Now.Year Then
+            ElseIf CInt(Val(TextBox3.Text.Trim)) > Now.Year Then
                 Call Mensaje("Año No valido.", Ms)
                 TextBox3.Text = ""
                 Exit Sub
-            ElseIf CInt(TextBox3.Text.Trim) = 2011 Then
+            ElseIf CInt(Val(TextBox3.Text.Trim)) = 2011 Then
                 Call Mensaje("Año 2011 no puede ser procesado.Por favor verifique!", Ms)
                 TextBox3.Text = ""
                 Exit Sub
@@ -415,7 +415,7 @@ Public Class InformeDetalladoFujoCaja
             KeyAscii = 0
         ElseIf KeyAscii = 13 Then 'Enter se pulso
             If TextBox2.Text <> "" Then
-                TextBox2.Text = CInt(TextBox2.Text)
+                TextBox2.Text = CInt(Val(TextBox2.Text))
             End If
             TextBox3.Focus()
         End If
@@ -432,7 +432,7 @@ Public Class InformeDetalladoFujoCaja
             KeyAscii = 0
         ElseIf KeyAscii = 13 Then 'Enter se pulso
             If TextBox3.Text <> "" Then
-                TextBox3.Text = CInt(TextBox3.Text)
+                TextBox3.Text = CInt(Val(TextBox3.Text))
             End If
             cmdProcesar.Focus()
         End If
