@@ -289,8 +289,8 @@ Public Class RangoProduccionMatadero
 
     Private Sub TextBox4_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox4.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        ' Only digits, Enter and Backspace pass; any other key is swallowed.
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        ' Only digits, '*', Enter and Backspace pass; any other key is swallowed.
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         Else
             If KeyAscii = 13 Then TextBox5.Focus()
@@ -310,7 +310,7 @@ Public Class RangoProduccionMatadero
 
     Private Sub TextBox5_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox5.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         Else
             If KeyAscii = 13 Then TextBox3.Focus()
