@@ -274,8 +274,8 @@ Public Class RangoProduccionMataderoSubProducto
 
     Private Sub TextBox4_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox4.KeyPress
         Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
-        ' Only digits, Enter and Backspace get through for batch numbers.
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        ' Only digits, '*', Enter and Backspace get through for batch numbers.
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         ElseIf KeyAscii = System.Windows.Forms.Keys.Enter Then
             TextBox5.Focus()
@@ -294,7 +294,7 @@ Public Class RangoProduccionMataderoSubProducto
 
     Private Sub TextBox5_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox5.KeyPress
         Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         ElseIf KeyAscii = System.Windows.Forms.Keys.Enter Then
             TextBox3.Focus()
