@@ -260,6 +260,16 @@ Public Class PantallasTests
         f.cmdEliminar.PerformClick()
         Assert.Equal("Registro Eliminado", Mensaje())
         Assert.Equal(0, fila().Rows.Count)
+
+        ' Saved and modified at once, with no move through the records: the update reaches the new row.
+        f.cmdNuevo.PerformClick()
+        f.numericUp.Value = 2012
+        f.TxtMoneda1.Text = "7.000" : f.TxtMoneda2.Text = "5"
+        f.cmdGrabar.PerformClick()
+        f.cmdModificar.PerformClick()
+        f.TxtMoneda1.Text = "8.000" : Validar(f.TxtMoneda1)
+        f.cmdGrabar.PerformClick()
+        Assert.Equal(8000D, CDec(fila().Rows(0)(0)))
     End Sub
 
     <Fact>

@@ -275,14 +275,15 @@ Public Class SaldoInicial
             ' On failure Exit Sub leaves the form in edit mode with the typed values, so the user
             ' can retry or cancel.
             If SaldoInicialFlujo.Insertar(TextBox1.Text, TxtMoneda1.TxtMonedaBase, UsuCodigo, EmpCodigo, TxtMoneda2.TxtMonedaBase) = True Then
+                TextBox1.Tag = funcion.Descripcion_Tabla("CODFLUJOINICIAL", "FLUJOCAJAINICIAL", "ANIO", CStr(codigo), EmpCodigo)
                 Mensaje("Registro guardado correctamente", Nothing)
             Else
                 Mensaje("El registro no se ha guardado", Nothing)
                 Exit Sub
             End If
         Else 'Modificar
-            ' The update key is TextBox1.Tag, set either by the CODFLUJOINICIAL binding or by
-            ' Buscar.
+            ' The update key is TextBox1.Tag, set by the CODFLUJOINICIAL binding, by Buscar or
+            ' after an insert.
             If SaldoInicialFlujo.Modificar(Val(TextBox1.Tag), TextBox1.Text, TxtMoneda1.TxtMonedaBase, UsuCodigo, EmpCodigo, TxtMoneda2.TxtMonedaBase) = True Then
                 Mensaje("Registro Modificado", Nothing)
             Else
