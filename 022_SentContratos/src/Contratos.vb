@@ -279,6 +279,7 @@ Public Class Contratos
             da.Fill(dtDetalle)
 
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -390,6 +391,7 @@ Public Class Contratos
             da.Fill(dtDetalle)
 
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
