@@ -73,11 +73,11 @@ Public Class OrdenProduccionFabrica
                   "       @CODIGO AS NUMERIC(18) " & ControlChars.NewLine & _
                   "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCIONFABRICA) " & ControlChars.NewLine & _
                   "       SET @CONDICION = 10 " & ControlChars.NewLine & _
-                  "       SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1, 1) AS ULTIMO FROM DETPC D " & ControlChars.NewLine & _
+                  "       SET @NUMORDEN = ISNULL((SELECT D.ULTIMO+1 AS ULTIMO FROM DETPC D " & ControlChars.NewLine & _
                   "       WHERE D.CODEMPRESA = " & codEmpresa & " " & ControlChars.NewLine & _
                   "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & ControlChars.NewLine & _
                   "       AND D.IP = @IP " & ControlChars.NewLine & _
-                  "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & ControlChars.NewLine & _
+                  "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & ControlChars.NewLine & _
                   "       WHILE @CONDICION = 10 " & ControlChars.NewLine & _
                   "	    BEGIN " & ControlChars.NewLine & _
                   "		    SELECT @EXISTE=ISNULL(MAX(CODORDENPRODUCCION),0) FROM ORDENPRODUCCIONFABRICA " & ControlChars.NewLine & _
@@ -282,7 +282,7 @@ Public Class OrdenProduccionFabrica
         Catch ex As Exception
             Try
                 Me.myTrans.Rollback("EliminarOrden")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 If Me.myTrans.Connection IsNot Nothing Then
                     Return False
                 End If
