@@ -50,13 +50,13 @@ Public Class IngresoProductosTerminados
                   "       @NUMEROCOMPROBANTE INTEGER, " & vbCrLf & _
                   "       @NUMERO INTEGER, " & vbCrLf & _
                   "       @CODIGO AS NUMERIC(18) " & vbCrLf & _
-                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONINGRESOPRODUCTO) " & vbCrLf & _
+                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONINGRESOPRODUCTO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
                   "       SET @CONDICION = 10 " & vbCrLf & _
-                  "       SET @NUMERO = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
+                  "       SET @NUMERO = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
                   "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _
                   "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & vbCrLf & _
                   "       AND D.IP = @IPEQUIPO " & vbCrLf & _
-                  "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & vbCrLf & _
+                  "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & vbCrLf & _
                   "       WHILE @CONDICION = 10 " & vbCrLf & _
                   "	    BEGIN " & vbCrLf & _
                   "		    SELECT @EXISTE=ISNULL(MAX(CODINGRESOPROTER),0) " & vbCrLf & _
@@ -454,7 +454,7 @@ Public Class IngresoProductosTerminados
         Finally
             cmd.Parameters.Clear()
             ' The reader must be closed before the shared connection is reused by the next call.
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return sMensaje
