@@ -40,6 +40,8 @@ Public Class FormulaTests
         Assert.Equal(uno & " " & producto & " B1 BALANCEADO 17/03/2024 1 " & e & " GS GUARANI 3,00000 4,00000",
                      Campos(cabecera, "CODFORMULA,CODPRODUCTO,CODIGOBARRA,DESPRODUCTO,FECHA,ESTADO,CODMONEDA,NUMMONEDA,DESMONEDA,COTIZACION1,COTIZACION2"))
         detalle = f.DsRecorrerDetalle(uno)
+        ' The lines come in a table of their own: the header read before keeps its row.
+        Assert.Equal(uno & " " & producto, Campos(cabecera.Table.Rows(0), "CODFORMULA,CODPRODUCTO"))
         Assert.Equal({"1 2,50000"}, detalle.Rows.Cast(Of DataRow)().Select(Function(r) Campos(r, "CODLINEA,CANTIDAD")))
         Assert.Equal("MAIZ 90,00000 100,00000 0,00000", Campos(CType(f.ProductoDatos(producto + 1), DataTable).Rows(0), "DESPRODUCTO,COSTOANTERIOR,ULTIMOCOSTO,COSTOPP"))
 

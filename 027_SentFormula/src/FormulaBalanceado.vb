@@ -17,6 +17,7 @@ Public Class FormulaBalanceado
     Private dtCodigo As New DataTable("CODIGO")
     Private dtDescripcion As New DataTable("DESCRIPCION")
     Private dtProducto As New DataTable("PRODUCTO")
+    Private dtDetalle As New DataTable("DETALLE")
     'Datareaders
     Private dr As SqlDataReader
     Private da As SqlDataAdapter
@@ -41,7 +42,7 @@ Public Class FormulaBalanceado
             ' use it.
             sql = ""
             'Inserta la formula 
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULA)" & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULA WITH (UPDLOCK, HOLDLOCK))" & _
                   " INSERT INTO PRODUCCIONFORMULA(CODFORMULA, CODUSUARIO, CODEMPRESA, CODPRODUCTO, FECHAFORMULA, RENDIMIENTO, ESTADO, FECGRA, CODMONEDA, COTIZACION1, COTIZACION2) VALUES(@CODIGO, " & _
                   codUsuario & ", " & codEmpresa & ", " & codProducto & ", @FECHAFORMULA, @RENDIMIENTO, " & estado & ", GETDATE(), " & codMoneda & ", @COTIZACION1, @COTIZACION2)" & _
                   "SELECT @CODIGO AS CODFORMULA"
@@ -178,7 +179,7 @@ Public Class FormulaBalanceado
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
-            Call auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            Call auditoria.InsertarTabla("Fórmula de Balanceados", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
 
             myTrans.Commit()
             Eliminar = True
@@ -209,6 +210,7 @@ Public Class FormulaBalanceado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             Call ser.Cerrar(sqlc)
@@ -236,6 +238,7 @@ Public Class FormulaBalanceado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             Call ser.Cerrar(sqlc)
@@ -245,7 +248,7 @@ Public Class FormulaBalanceado
 
     Public Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
         'consulta de dataset para Recorrer
-        dtDescripcion.Rows.Clear()
+        dtDetalle.Rows.Clear()
         Call ser.Abrir(sqlc)
         sql = ""
         sql = "SELECT PFD.CODLINEA, " & _
@@ -259,13 +262,14 @@ Public Class FormulaBalanceado
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
 
         Finally
             Call ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtDetalle
     End Function
 
     Public Function ProductoDatos(ByVal codigoProducto As Long) As DataTable
