@@ -23,6 +23,7 @@ Public Class FormulaDerivado
     ''' </summary>
     Private dtCodigo As New DataTable("CODIGO")
     Private dtDescripcion As New DataTable("DESCRIPCION")
+    Private dtDetalle As New DataTable("DETALLE")
     Private dtProducto As New DataTable("PRODUCTO")
     Private dr As SqlDataReader
     Private da As SqlDataAdapter
@@ -45,7 +46,7 @@ Public Class FormulaDerivado
             sql = ""
             ' The new key is MAX + 1 inside this transaction, or 1 when the table is empty.
             ' The trailing SELECT hands it back so the detail lines can use it.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONDERIVADOFORMULA) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONDERIVADOFORMULA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO PRODUCCIONDERIVADOFORMULA(CODFORMULA, CODUSUARIO, CODEMPRESA, CODPRODUCTO, FECHAFORMULA, RENDIMIENTO, ESTADO, FECGRA, CODMONEDA, COTIZACION1, COTIZACION2) " & _
                   "VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", " & codProducto & ", @FECHAFORMULA, @RENDIMIENTO, " & estado & ", GETDATE(), " & codMoneda & ", @COTIZACION1, @COTIZACION2)" & _
                   "SELECT @CODIGO AS CODFORMULA"
@@ -257,7 +258,7 @@ Public Class FormulaDerivado
     End Function
 
     Public Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDetalle.Rows.Clear()
 
         ser.Abrir(sqlc)
 
@@ -274,13 +275,13 @@ Public Class FormulaDerivado
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtDetalle)
         Catch ex As Exception
         Finally
             ser.Cerrar(sqlc)
         End Try
 
-        Return dtDescripcion
+        Return dtDetalle
     End Function
 
     Public Function ProductoDatos(ByVal codigoProducto As Long) As DataTable
