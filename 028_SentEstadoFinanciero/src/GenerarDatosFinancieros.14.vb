@@ -63,7 +63,7 @@ Partial Public Class GenerarDatosFinancieros
                 " AND ISNULL((SELECT (M.CODORDENPRODUCCIONDERIVADO) FROM MOVIFINANCIEROMOVI M WHERE M.CODORDENPRODUCCIONDERIVADO = (OP.CODORDENPRODUCCION)),0) = 0 " & vbCrLf & _
                 " AND (SELECT COUNT(MP.CODPRODUCTO) FROM ORDENPRODUCCIONDERIVADOMATERIAPRIMA MP INNER JOIN PRODUCTOS PP ON MP.CODPRODUCTOMATERIAPRIMA = PP.CODPRODUCTO " & vbCrLf & _
                 " WHERE PP.CUENTAMERCADERIA IS NULL AND MP.CODORDENPRODUCCION = OP.CODORDENPRODUCCION) = 0 " & vbCrLf & _
-                " GROUP BY MONTH(OP.FECHAOP), OP.CODSUCURSAL " & vbCrLf & _
+                " GROUP BY YEAR(OP.FECHAOP), MONTH(OP.FECHAOP), OP.CODSUCURSAL " & vbCrLf & _
                 " ORDER BY ORDENFECHA, NUMSUCURSALOP " & vbCrLf & _
                 " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbCrLf & _
                 " OPEN CURSORORDENPRODUCCION " & vbCrLf & _
@@ -71,6 +71,7 @@ Partial Public Class GenerarDatosFinancieros
                 " WHILE @@FETCH_STATUS = 0 " & vbCrLf & _
                 " BEGIN " & vbCrLf & _
                 " SET @CONTADOR = @CONTADOR + 1 " & vbCrLf & _
+                " SET @ANO = YEAR(@FECHAOP) " & vbCrLf & _
                 " SET @ULTIMODIA = DBO.FNULTIMODIAMES(MONTH(@FECHAOP),YEAR(@FECHAOP)) " & vbCrLf & _
                 " SET @FECHAMOVI = CONVERT(VARCHAR, @ULTIMODIA) + '/' + CONVERT(VARCHAR, MONTH(@FECHAOP)) + '/' + CONVERT(VARCHAR, YEAR(@FECHAOP)) " & vbCrLf & _
                 " /*MOVIFINANCIERO*/ " & vbCrLf & _
@@ -175,6 +176,8 @@ Partial Public Class GenerarDatosFinancieros
                 " AND OP.CODSUCURSAL = @CODSUCURSALOP " & vbCrLf & _
                 " " & condiciones.Replace("FECHA", "OP.FECHAOP") & _
                 " AND (SELECT COUNT(CODORDENPRODUCCIONDERIVADO) FROM MOVIFINANCIEROMOVI M WHERE M.CODORDENPRODUCCIONDERIVADO = OP.CODORDENPRODUCCION) = 0 " & vbCrLf & _
+                " AND (SELECT COUNT(MPX.CODPRODUCTO) FROM ORDENPRODUCCIONDERIVADOMATERIAPRIMA MPX INNER JOIN PRODUCTOS PPX ON MPX.CODPRODUCTOMATERIAPRIMA = PPX.CODPRODUCTO " & vbCrLf & _
+                " WHERE PPX.CUENTAMERCADERIA IS NULL AND MPX.CODORDENPRODUCCION = OP.CODORDENPRODUCCION) = 0 " & vbCrLf & _
                 " OPEN CURSORMOVIFINANCIEROMOVI " & vbCrLf & _
                 " FETCH NEXT FROM CURSORMOVIFINANCIEROMOVI INTO @CODORDENPRODUCCION " & vbCrLf & _
                 " WHILE @@FETCH_STATUS = 0 " & vbCrLf & _
@@ -196,6 +199,7 @@ Partial Public Class GenerarDatosFinancieros
         Dim Resultado As String = ""
         Dim Contador As Long
         Try
+            myTrans = Nothing
             ser = New ABD
             cnn = New SqlClient.SqlConnection
             cnn = ser.Abrir
@@ -212,7 +216,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 Contador = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -226,8 +230,8 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionOrdenProd")
-            Catch ex2 As SqlClient.SqlException
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionOrdenProd.")
+            Catch ex2 As Exception
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"
                 End If
