@@ -69,7 +69,7 @@ Partial Public Class GenerarDatosFinancieros
               " AND ISNULL((SELECT (M.CODORDENPRODUCCIONFABRICA) FROM MOVIFINANCIEROMOVI M WHERE M.CODORDENPRODUCCIONFABRICA = (OP.CODORDENPRODUCCION)),0) = 0 " & vbCrLf & _
               " AND (SELECT COUNT(MP.CODPRODUCTOMATERIAPRIMA) FROM ORDENPRODUCCIONMATERIAPRIMAFABRICA MP INNER JOIN PRODUCTOS PP ON MP.CODPRODUCTOMATERIAPRIMA = PP.CODPRODUCTO " & vbCrLf & _
               " WHERE PP.CUENTAMERCADERIA IS NULL AND MP.CODORDENPRODUCCION = OP.CODORDENPRODUCCION) = 0 " & vbCrLf & _
-              " GROUP BY MONTH(OP.FECHAOP), OP.CODSUCURSAL " & vbCrLf & _
+              " GROUP BY YEAR(OP.FECHAOP), MONTH(OP.FECHAOP), OP.CODSUCURSAL " & vbCrLf & _
               " ORDER BY ORDENFECHA, NUMSUCURSALOP " & vbCrLf & _
               " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbCrLf & _
               " OPEN CURSORORDENPRODUCCION " & vbCrLf & _
@@ -99,7 +99,7 @@ Partial Public Class GenerarDatosFinancieros
               " INNER JOIN SUCURSAL S ON  OP.CODSUCURSAL = S.CODSUCURSAL " & vbCrLf & _
               " WHERE OP.CODEMPRESA = @CODEMPRESA " & vbCrLf & _
               " AND MONTH(OP.FECHAOP) = MONTH(@FECHAOP) " & vbCrLf & _
-              " AND YEAR(OP.FECHAOP) = @ANO " & vbCrLf & _
+              " AND YEAR(OP.FECHAOP) = YEAR(@FECHAOP) " & vbCrLf & _
               " AND OP.CODSUCURSAL = @CODSUCURSALOP " & vbCrLf & _
               " " & condiciones.Replace("FECHA", "OP.FECHAOP") & _
               " AND P.CUENTAMERCADERIA IS NOT NULL " & vbCrLf & _
@@ -116,7 +116,7 @@ Partial Public Class GenerarDatosFinancieros
               " INNER JOIN SUCURSAL S ON  OP.CODSUCURSAL = S.CODSUCURSAL " & vbCrLf & _
               " WHERE OP.CODEMPRESA = @CODEMPRESA " & vbCrLf & _
               " AND MONTH(OP.FECHAOP) = MONTH(@FECHAOP) " & vbCrLf & _
-              " AND YEAR(OP.FECHAOP) = @ANO " & vbCrLf & _
+              " AND YEAR(OP.FECHAOP) = YEAR(@FECHAOP) " & vbCrLf & _
               " AND OP.CODSUCURSAL = @CODSUCURSALOP " & vbCrLf & _
               " " & condiciones.Replace("FECHA", "OP.FECHAOP") & _
               " AND P.CUENTAMERCADERIA IS NOT NULL " & vbCrLf & _
@@ -177,7 +177,7 @@ Partial Public Class GenerarDatosFinancieros
               " AND P.CUENTAMERCADERIA IS NOT NULL " & vbCrLf & _
               " AND PP.CUENTAMERCADERIA IS NOT NULL " & vbCrLf & _
               " AND MONTH(OP.FECHAOP) = MONTH(@FECHAOP) " & vbCrLf & _
-              " AND YEAR(OP.FECHAOP) = @ANO " & vbCrLf & _
+              " AND YEAR(OP.FECHAOP) = YEAR(@FECHAOP) " & vbCrLf & _
               " AND OP.CODSUCURSAL = @CODSUCURSALOP " & vbCrLf & _
               " " & condiciones.Replace("FECHA", "OP.FECHAOP") & _
               " AND (SELECT COUNT(CODORDENPRODUCCIONFABRICA) FROM MOVIFINANCIEROMOVI M WHERE M.CODORDENPRODUCCIONFABRICA = OP.CODORDENPRODUCCION) = 0 " & vbCrLf & _
@@ -202,6 +202,7 @@ Partial Public Class GenerarDatosFinancieros
         Try
 
 
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir()
@@ -216,7 +217,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 contador = dr("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -231,7 +232,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionOrdenProd.")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionOrdenProd.")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     OrdenProduccionFabrica = "Ha ocurrido un error al iniciar la integración. Verifique los parametros!"
