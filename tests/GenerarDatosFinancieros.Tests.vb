@@ -88,6 +88,18 @@ Public Class GenerarDatosFinancierosTests
         Assert.Equal(" -OK", g.ComprasStock(e, 1, CStr(e), 0, Marzo))
         Assert.Equal("11 0 2200; 21 200 0; 51 2000 0; 21 200 0; 31 0 2200; 51 2000 0", Asiento(e))
         Assert.Equal($"{e * 10 + 1} {e * 10 + 2}", Movi(e, "CODCOMPRA"))
+
+        ' Credit purchases from two suppliers in one run: each is owed on its own account.
+        Const e2 = 2813
+        Base(e2)
+        Fila("PROVEEDOR", "CODPROVEEDOR, NUMPROVEEDOR, APELLIDO, NOMBRE, CODPLANCUENTA, CODEMPRESA", e2 * 10, "P2", "ROJAS", "EVA", 32, e2)
+        For Each p In {e2, e2 * 10}
+            Fila("COMPRAS", "CODCOMPRA, NUMCOMPRA, FECHACOMPRA, CODPROVEEDOR, MODALIDADPAGO, CODMONEDA, COTIZACION1, COTIZACION2, CODSUCURSAL, CODCOMPROBANTE, IMPORTACION, TOTALIVA, BASEIMPONIBLE, TOTALCOMPRA, CODEMPRESA",
+                 p + 1, CStr(p), Dia, p, 1, e2, 1, 1, e2, e2, 0, 200, 2000, 2200, e2)
+            Fila("COMPRASDETALLE", "CODCOMPRA, CODPRODUCTO, COSTOBRUTO, CANTIDADCOMPRA, IVA, FACTORPROMEDIO", p + 1, e2, 1100, 2, 10, 0)
+        Next
+        Assert.Equal(" -OK", g.ComprasStock(e2, 1, CStr(e2), 0, Marzo))
+        Assert.Equal("21 200 0; 31 0 2200; 51 2000 0; 21 200 0; 32 0 2200; 51 2000 0", Asiento(e2))
     End Sub
 
     <Fact>

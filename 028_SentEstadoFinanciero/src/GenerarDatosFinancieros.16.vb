@@ -323,9 +323,10 @@ Partial Public Class GenerarDatosFinancieros
         " /* debe EN LUGAR DE MAGIC IVA */ " & vbCrLf & _
         " /*MOVIFINANCIERODET*/ " & vbCrLf & _
         " SET @CODDETFINANCIERO = @CODDETFINANCIERO + 1 " & vbCrLf & _
+        " SET @CODIVA = (SELECT MAX(CUENTADEBE) FROM IVA WHERE CODIVA = @CODIVAIMPORT) " & vbCrLf & _
         " INSERT INTO MOVIFINANCIERODET(CODDETFINANCIERO, CODFINANCIERO, CODPLANCUENTA, " & vbCrLf & _
         " COMENTARIO, IMPORTEDEBE, IMPORTEHABER, TIPOMOV) " & vbCrLf & _
-        " VALUES (@CODDETFINANCIERO, @CODFINANCIERO, @CODIVA, @COMENTARIOD, ROUND(@IMPUESTO, @CANDECIMALES) , 0, 1) " & vbCrLf & _
+        " VALUES (@CODDETFINANCIERO, @CODFINANCIERO, @CODIVA, @COMENTARIOD, ROUND(@TIVA, @CANDECIMALES) , 0, 1) " & vbCrLf & _
         " SET  @TOTALIVA =  @TOTALIVA + ROUND(@TIVA, @CANDECIMALES) " & vbCrLf & _
         " SET  @TOTALDEBE = @TOTALDEBE + ROUND(@TIVA, @CANDECIMALES) " & vbCrLf & _
         " END " & vbCrLf & _
@@ -415,7 +416,7 @@ Partial Public Class GenerarDatosFinancieros
         " SET @CODDETFINANCIERO = @CODDETFINANCIERO + 1 " & vbCrLf & _
         " INSERT INTO MOVIFINANCIERODET(CODDETFINANCIERO, CODFINANCIERO, CODPLANCUENTA, " & vbCrLf & _
         " COMENTARIO, IMPORTEDEBE, IMPORTEHABER, TIPOMOV) " & vbCrLf & _
-        " VALUES (@CODDETFINANCIERO, @CODFINANCIERO, @HABERCREDITO, @COMENTARIOH, 0, @TOTALEXE +@TOTALHABER , 1) " & vbCrLf & _
+        " VALUES (@CODDETFINANCIERO, @CODFINANCIERO, @CUENTAHABERCREDITO, @COMENTARIOH, 0, @TOTALEXE +@TOTALHABER , 1) " & vbCrLf & _
         " END " & vbCrLf & _
         " ELSE " & vbCrLf & _
         " BEGIN " & vbCrLf & _
@@ -497,6 +498,7 @@ Partial Public Class GenerarDatosFinancieros
         " DEALLOCATE CURSORCOMPRAS " & vbCrLf & _
         " SELECT @CONTADOR AS CONTADOR "
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlClient.SqlConnection
             cnn = ser.Abrir
@@ -529,7 +531,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionContableCompras")
+                If myTrans IsNot Nothing Then myTrans.Rollback("IntegracionContableCompras")
             Catch ex2 As SqlException
                 If myTrans.Connection IsNot Nothing Then
                     ComprasStock = "-Ha ocurrido un error!"
