@@ -118,6 +118,14 @@ Public Class GenerarDatosFinancierosTests
         Assert.Equal(" -OK.", g.DevolucionesDeVentas(e, 1, 0, e, Marzo))
         Assert.Equal("22 0 200; 31 2200 0; 51 0 2000; 13 0 2200; 21 200 0; 41 2000 0; 51 1400 0; 61 0 1400", Asiento(e))
         Assert.Equal($"{e} {e}", Movi(e, "CODDEVOLUCION"))
+
+        ' Returns on two days in one run: each is linked once to its sales posting and once to its cost posting.
+        For d = 1 To 2
+            Fila("DEVOLUCION", "CODDEVOLUCION, NUMDEVOLUCION, CODSUCURSAL, FECHADEVOLUCION, CODCLIENTE, CODCOMPROBANTE, CODEMPRESA, COTIZACION1", e * 10 + d, CStr(d + 1), e, Dia.AddDays(d), e, e, e, 1)
+            Fila("DEVOLUCIONDETALLE", "CODDEVOLUCION, CODPRODUCTO, PRECIOBRUTO, CANTIDADDEVUELTA, [DESC], IVA, COSTOPROMEDIO", e * 10 + d, e, 1100, 1, 0, 10, 700)
+        Next
+        Assert.Equal(" -OK.", g.DevolucionesDeVentas(e, 1, 0, e, Marzo))
+        Assert.Equal($"{e} {e} {e * 10 + 1} {e * 10 + 1} {e * 10 + 2} {e * 10 + 2}", Movi(e, "CODDEVOLUCION"))
     End Sub
 
     <Fact>

@@ -147,6 +147,7 @@ Partial Public Class GenerarDatosFinancieros
                          " SET @IMPORTEDEBE = @IMPORTEEXENTA + @IMPORTEGRAVADA " & vbNewLine & _
                          " SET @COMENTARIOD = 'Devoluciones del ' + CONVERT(VARCHAR(10),@FECHADEVOLUCION,103) " & vbNewLine & _
                          " SET @CODDETFINANCIERO = @CODDETFINANCIERO + 1 " & vbNewLine & _
+                         " SET @ULTDEBE = @CODDETFINANCIERO " & vbNewLine & _
                          " SET @SUMADEBE = @SUMADEBE + @IMPORTEDEBE " & vbNewLine & _
                          " /*MOVIFINANCIERODET*/ " & vbNewLine & _
                          " INSERT INTO MOVIFINANCIERODET(CODDETFINANCIERO, CODFINANCIERO, CODPLANCUENTA, COMENTARIO, IMPORTEDEBE, IMPORTEHABER, TIPOMOV) " & vbNewLine & _
@@ -266,6 +267,7 @@ Partial Public Class GenerarDatosFinancieros
                          " WHERE CODDETFINANCIERO = @ULTDEBE AND CODFINANCIERO = @CODFINANCIERO " & vbNewLine & _
                          " END " & vbNewLine & _
                          " DECLARE @MOVI TABLE(CODDEVOLUCION NUMERIC(18), CODFINANCIERO NUMERIC(18)) " & vbNewLine & _
+                         " DELETE FROM @MOVI " & vbNewLine & _
                          " /* TABLA PARA MOVIFINANCIEROMOVI*/ " & vbNewLine & _
                          " INSERT INTO @MOVI " & vbNewLine & _
                          " SELECT D.CODDEVOLUCION, @CODFINANCIERO " & vbNewLine & _
