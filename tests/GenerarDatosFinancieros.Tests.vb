@@ -168,6 +168,14 @@ Public Class GenerarDatosFinancierosTests
         Assert.Equal("51 0 300; 51 200 0; 61 0 200; 71 300 0", Asiento(e))
         Assert.Equal("31/03", Fechas(e))
         Assert.Equal($"{e * 10 + 1} {e * 10 + 2}", Movi(e, "CODAJUSTE"))
+
+        ' A count of December 2023 in a run from December to March: posted on its own month and year.
+        Fila("AJUSTE", "CODAJUSTE, CODSUCURSAL, FECHAAJUSTE, CODCOMPROBANTE, CODCONCEPTO, TIPOAJUSTE, ESTADO, COTIZACION1, CODEMPRESA",
+             e * 10 + 3, e, New Date(2023, 12, 15), e, e, 1, 1, 1, e)
+        Fila("AJUSTEDETALLE", "CODAJUSTE, CODPRODUCTO, CANTIDADAJUSTE, COSTOPROMEDIO", e * 10 + 3, e, 1, 100)
+        Assert.Equal(" -OK.", g.Ajustes(e, 1, 0, e, " AND FECHA BETWEEN '01/12/2023' AND '31/03/2024'", Hasta))
+        Assert.Equal("51 0 300; 51 200 0; 61 0 200; 71 300 0; 51 100 0; 61 0 100", Asiento(e))
+        Assert.Equal($"{e * 10 + 1} {e * 10 + 2} {e * 10 + 3}", Movi(e, "CODAJUSTE"))
     End Sub
 
     <Fact>

@@ -97,7 +97,7 @@ Partial Public Class GenerarDatosFinancieros
         sql = sql & " AND (SELECT COUNT(D.CODPRODUCTO) FROM AJUSTEDETALLE D INNER JOIN PRODUCTOS PP ON D.CODPRODUCTO = PP.CODPRODUCTO " & vbCrLf
         sql = sql & " WHERE (PP.CUENTAMERCADERIA IS NULL OR PP.CUENTACOSTO IS NULL) AND D.CODAJUSTE = AJ.CODAJUSTE) = 0 " & vbCrLf
         '/*group by para que traiga agrupado*/
-        sql = sql & " GROUP BY MONTH(AJ.FECHAAJUSTE), S.CODSUCURSALPERTENECE " & vbCrLf
+        sql = sql & " GROUP BY YEAR(AJ.FECHAAJUSTE), MONTH(AJ.FECHAAJUSTE), S.CODSUCURSALPERTENECE " & vbCrLf
         sql = sql & " ORDER BY FECHAAJUSTE, NUMSUCURSAL " & vbCrLf
         sql = sql & "  " & vbCrLf
 
@@ -177,7 +177,7 @@ Partial Public Class GenerarDatosFinancieros
         '/*No se toman en cuenta los registros con productos sin cuenta*/
         sql = sql & " AND (SELECT COUNT(D.CODPRODUCTO) FROM AJUSTEDETALLE D INNER JOIN PRODUCTOS PP ON D.CODPRODUCTO = PP.CODPRODUCTO " & vbCrLf
         sql = sql & " WHERE (PP.CUENTAMERCADERIA IS NULL OR PP.CUENTACOSTO IS NULL) AND D.CODAJUSTE = AJ.CODAJUSTE) = 0 " & vbCrLf
-        sql = sql & " AND MONTH(AJ.FECHAAJUSTE) = @MES " & " AND YEAR(AJ.FECHAAJUSTE) = @ANO AND S.CODSUCURSALPERTENECE = @CODSUCURSAL " & vbCrLf
+        sql = sql & " AND MONTH(AJ.FECHAAJUSTE) = @MES " & " AND YEAR(AJ.FECHAAJUSTE) = YEAR(@FECHAAJUSTE) AND S.CODSUCURSALPERTENECE = @CODSUCURSAL " & vbCrLf
         sql = sql & "  " & vbCrLf
         sql = sql & " OPEN CURSORMOVIFINANCIEROMOVI " & vbCrLf
         sql = sql & " FETCH NEXT FROM CURSORMOVIFINANCIEROMOVI INTO @CODAJUSTE " & vbCrLf
@@ -701,7 +701,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception 'Para la transaccion, si hubo problemas 
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("AJUSTES")
+                myTrans.Rollback("IntegracionAjustes")
                 Ajustes = "Ha ocurrido un error"
                 Exit Function
             Catch ex2 As SqlException
