@@ -383,7 +383,7 @@ Partial Public Class GenerarDatosFinancieros
         " END " & vbCrLf & _
         " FETCH NEXT FROM CURSORMOVIFINANCIERO INTO @ORDEN, @COLUMNA, @IMPORTE, @CUENTACONTABLE, @CODPAGANZA, " & vbCrLf & _
         " @NUMCOMPROBANTE, @FECHA, @CODSUCURSAL, @PROV, @COMENTAINFORME, @RETNRO " & vbCrLf & _
-        " IF  @CODANTERIOR <> @CODPAGANZA " & vbCrLf & _
+        " IF  @@FETCH_STATUS <> 0 OR @CODANTERIOR <> @CODPAGANZA " & vbCrLf & _
         " BEGIN " & vbCrLf & _
         " SET @DIFERENCIA = ABS(@SUMADEBE - @SUMAHABER) " & vbCrLf & _
         " IF @SUMADEBE > @SUMAHABER " & vbCrLf & _
@@ -424,7 +424,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 contador = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
