@@ -170,7 +170,7 @@ Partial Public Class GenerarDatosFinancieros
         sql = sql & " " & condiciones.Replace("FECHA", "C.FECHACOMPRA")
         sql = sql & " AND C.ESTADO = 5 AND PR.CODPLANCUENTA IS NOT NULL  AND TG.CODPLANCUENTA IS NOT NULL  " & vbCrLf
         sql = sql & " AND T.NUMTIPOCOMPRO = 'DC' AND C.CODCOMPRADIF IS NOT NULL AND C.CODPAGODIF IS NOT NULL " & vbCrLf
-        sql = sql & " AND MONTH( C.FECHACOMPRA) = @MES  " & vbCrLf
+        sql = sql & " AND MONTH( C.FECHACOMPRA) = MONTH(@FECHACOMPRA)  " & vbCrLf
         sql = sql & " AND ISNULL((SELECT (M.CODCOMPRA) FROM MOVIFINANCIEROMOVI M WHERE M.CODCOMPRA = C.CODCOMPRA),0) = 0 " & vbCrLf
         sql = sql & " OPEN CURSORMOVIFINANCIEROMOVI " & vbCrLf
         sql = sql & " FETCH NEXT FROM CURSORMOVIFINANCIEROMOVI INTO @CODCOM " & vbCrLf
@@ -249,6 +249,7 @@ Partial Public Class GenerarDatosFinancieros
         sql = sql & " END " & vbCrLf
         sql = sql & " SELECT @CONTADOR AS CONTADOR "
 
+        myTrans = Nothing
         Try
             ser = New ABD
             cnn = New SqlConnection
@@ -268,7 +269,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 largo = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -287,7 +288,7 @@ Partial Public Class GenerarDatosFinancieros
             MsgBox(ex.ToString)
 
             Try
-                myTrans.Rollback("IntegracionDifCambioMes")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionDifCambioMes")
 
             Catch ex2 As SqlException
 
