@@ -94,7 +94,7 @@ Partial Public Class GenerarDatosFinancieros
             + " " & condiciones.Replace("FECHA", "PR.FECHAEMISION") _
             & " AND ISNULL((SELECT (M.CODRETENCION) FROM MOVIFINANCIEROMOVI M WHERE M.CODRETENCION = (PR.CODRETEN)),0) = 0 " + vbCrLf _
             + " AND MONTH(PR.FECHAEMISION) = @MES " _
-            + " AND YEAR(PR.FECHAEMISION) = @ANO AND S.CODSUCURSAL = @CODSUCURSAL " + vbCrLf _
+            + " AND YEAR(PR.FECHAEMISION) = YEAR(@FECHARETEN) AND S.CODSUCURSAL = @CODSUCURSAL " + vbCrLf _
             + "  " + vbCrLf _
             + " OPEN CURSORMOVIFINANCIEROMOVI " + vbCrLf _
             + " FETCH NEXT FROM CURSORMOVIFINANCIEROMOVI INTO @CODRETENCION " + vbCrLf _
