@@ -430,7 +430,7 @@ Public Class SaldoInicialFinanciero
                             GoTo Siguiente
                         End If
 
-                        RepeticionCampoOrdenPlanCta = Val(numplancta.Substring(0, Len(VEgreso)))
+                        RepeticionCampoOrdenPlanCta = Val(numplancta.Substring(0, Len(VRea)))
                         If RepeticionCampoOrdenPlanCta = Val(VRea) Then
                             ingre = ingre - acti
                             result = ingre + VTotalImporteH - VTotalImporteD
@@ -505,6 +505,9 @@ Siguiente:
 
             End Try
         Finally
+            cnn.Close()
+            cnn2.Close()
+            cnn3.Close()
         End Try
 
         Return 1
