@@ -49,10 +49,13 @@ Partial Public Class TipoFlujoCaja
         Try
 
             cmd = New SqlCommand(sql, cnn)
-            ' The connection stays open for the reader, so the caller must close the reader and
-            ' its connection.
-            dr = cmd.ExecuteReader()
+            ' The connection stays open for the reader, so the caller must close the reader, which
+            ' also closes its connection.
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
+        Catch
+            conexion.Cerrar(cnn)
+            Throw
         Finally
         End Try
 
