@@ -133,6 +133,17 @@ Public Class TipoFlujoCajaTests
         Assert.True(tipo.ActualizarSalidasNormalesUltimo(Mes(7, 2044), Emp, 1, c(0), "7", "2044"))
 
         Assert.Equal("1=1500 2=500 3=400", Totales(c, 2044, 7))
+
+        ' A payment with cents keeps them; one for goods of a short fixed-asset account (1220001) stays out.
+        Sql("INSERT INTO ORDENPAGO (NROORDEN, CODEMPRESA, CODPROVEEDOR, CODCOMPRA) VALUES (29405, @P0, 29401, 29404)", Emp)
+        Sql("INSERT INTO COMPRASDETALLE (CODCOMPRA, CODPRODUCTO) VALUES (29404, 29404)")
+        Sql("INSERT INTO PRODUCTOS (CODPRODUCTO, CUENTAMERCADERIA) VALUES (29404, 29404)")
+        Sql("INSERT INTO PLANCUENTAS (CODPLANCUENTA, NUMPLANCUENTAANT, SUBCUENTA) VALUES (29404, 1220001, NULL)")
+        Sql("INSERT INTO DEBITOS (CODDEBITO, NUMBOLETA, CODEMPRESA, CODTIPODEBITO, FECHA, IMPORTE, COTIZACION1, ANULADO) VALUES " &
+            "(29408, 29408, @P0, 29402, '20440803', 100.25, 1, 0), (29409, 29409, @P0, 29402, '20440804', 700, 1, 0)", Emp)
+        Sql("INSERT INTO ORDENPAGOCHEQUE (CODDEBITO, NROORDEN, CODEMPRESA) VALUES (29408, 29402, @P0), (29409, 29405, @P0)", Emp)
+        Assert.True(tipo.ActualizarSalidasNormalesUltimo(Mes(8, 2044), Emp, 1, c(0), "8", "2044"))
+        Assert.Equal("1=100.25", Totales(c, 2044, 8))
     End Sub
 
     ' As the normal outflows, plus payments of goods whose debit type has no line (by the cheque's

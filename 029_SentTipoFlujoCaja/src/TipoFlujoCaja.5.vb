@@ -13,7 +13,7 @@ Partial Public Class TipoFlujoCaja
         Dim anio As Integer = 0
         Dim mes As Integer = 0
         Dim codFlujoActual As Integer = 0
-        Dim total As Long = 0
+        Dim total As Decimal = 0
         'Variables String
         Dim salida As String
         Me.myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "SalidasNormales")
@@ -49,7 +49,7 @@ Partial Public Class TipoFlujoCaja
 " LEFT OUTER JOIN PRODUCTOS Pr ON Pr.CODPRODUCTO = CD.CODPRODUCTO   " & vbCrLf & _
 " LEFT OUTER JOIN PLANCUENTAS PL ON Pr.CUENTAMERCADERIA = PL.CODPLANCUENTA  " & vbCrLf & _
 " WHERE ISNULL(D.ANULADO, 0) = 0  " & vbCrLf & _
-" AND isnull(STR(PL.NUMPLANCUENTAANT),'') NOT  LIKE '1220%' " & vbCrLf & _
+" AND isnull(LTRIM(STR(PL.NUMPLANCUENTAANT)),'') NOT  LIKE '1220%' " & vbCrLf & _
 " AND D.CODEMPRESA =  " & empCodigo & condiciones.Replace("FECHA", "D.FECHA") & " AND FD.CODTIPOFLUJO =  " & CODFLUJO & _
 "  GROUP BY D.CODDEBITO, FD.CODTIPOFLUJODET  ORDER BY FD.CODTIPOFLUJODET "
             cmd.Connection = cnn
@@ -184,7 +184,7 @@ Partial Public Class TipoFlujoCaja
 " LEFT OUTER JOIN PLANCUENTAS PL ON Pr.CUENTAMERCADERIA = PL.CODPLANCUENTA  " & vbCrLf & _
 " INNER JOIN TIPOFLUJODET FD ON fd.CODTIPOFLUJODET = PL.SUBCUENTA  " & vbCrLf & _
 " WHERE ISNULL(D.ANULADO, 0) = 0  " & vbCrLf & _
-" AND isnull(STR(PL.NUMPLANCUENTAANT),'') NOT  LIKE '1220%' " & vbCrLf & _
+" AND isnull(LTRIM(STR(PL.NUMPLANCUENTAANT)),'') NOT  LIKE '1220%' " & vbCrLf & _
 " AND D.CODEMPRESA =  " & empCodigo & condiciones.Replace("FECHA", "D.FECHA") & "  AND FD.CODTIPOFLUJO =  " & CODFLUJO & _
 "  AND PRO.CODTIPOFLUJODET IS NULL  AND TD.CODTIPOFLUJODET IS NULL   GROUP BY D.CODDEBITO, FD.CODTIPOFLUJODET  ORDER BY FD.CODTIPOFLUJODET "
             cmd.Connection = cnn
