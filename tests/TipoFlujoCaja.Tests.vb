@@ -174,6 +174,15 @@ Public Class TipoFlujoCajaTests
         Assert.True(tipo.ActualizarGastosOperativos(Mes(8, 2045), Emp, 1, c(0), "8", "2045"))
 
         Assert.Equal("1=800 2=150 3=140 4=105", Totales(c, 2045, 8))
+
+        ' A supplier's cheque and another debit on the same line and month add up.
+        Sql("INSERT INTO PROVEEDOR (CODPROVEEDOR, CODTIPOFLUJODET) VALUES (29503, @P0)", c(2))
+        Sql("INSERT INTO ORDENPAGO (NROORDEN, CODEMPRESA, CODPROVEEDOR, CODCOMPRA) VALUES (29503, @P0, 29503, NULL)", Emp)
+        Sql("INSERT INTO DEBITOS (CODDEBITO, NUMBOLETA, CODEMPRESA, CODTIPODEBITO, FECHA, IMPORTE, COTIZACION1, ANULADO) VALUES " &
+            "(29505, 29505, @P0, 29502, '20450901', 30, 1, 0), (29506, 29506, @P0, 29501, '20450902', 100, 1, 0)", Emp)
+        Sql("INSERT INTO ORDENPAGOCHEQUE (CODDEBITO, NROORDEN, CODEMPRESA, IMPORTE, COTIZACION1) VALUES (29505, 29503, @P0, 30, 1)", Emp)
+        Assert.True(tipo.ActualizarGastosOperativos(Mes(9, 2045), Emp, 1, c(0), "9", "2045"))
+        Assert.Equal("2=130", Totales(c, 2045, 9))
     End Sub
 
     ' Supplier cheques (added up), other debits by type, debits by the goods' account, purchases of

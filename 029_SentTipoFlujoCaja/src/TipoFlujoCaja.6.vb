@@ -132,7 +132,7 @@ Partial Public Class TipoFlujoCaja
 
                 id_Flujo = dtMovimientos.Rows.Item(i)("CODIGOFLUJO")
                 If total2 = id_Flujo Then
-                    totalImporte = totalImporte + dtMovimientos.Rows.Item(i)("IMPORTE")
+                    totalImporte = dtMovimientos.Rows.Item(i)("IMPORTE")
                 Else
                     totalImporte = dtMovimientos.Rows.Item(i)("IMPORTE")
                     total2 = id_Flujo
@@ -159,7 +159,7 @@ Partial Public Class TipoFlujoCaja
                           " ANIO = " & aniio & " AND MES = " & mes & " AND COMPLEMENTO = 0) " & vbCrLf & _
                           " BEGIN " & vbCrLf & _
                           "   UPDATE FLUJODEDATOS SET " & vbCrLf & _
-                          "      ANIO =  " & aniio & ", MES = " & mes & ", TOTALCALCULADO =  " & TOTALCOMP & ", " & vbCrLf & _
+                          "      ANIO =  " & aniio & ", MES = " & mes & ", TOTALCALCULADO =  TOTALCALCULADO + " & TOTALCOMP & ", " & vbCrLf & _
                           "      CODUSUARIO = " & usucodigo & ", CODEMPRESA = " & empCodigo & " , FECGRA = GETDATE() " & vbCrLf & _
                           "   WHERE CODTIPOFLUJODET = " & id_Flujo & " " & vbCrLf & _
                           "   AND ANIO = " & aniio & " AND MES = " & mes & " AND COMPLEMENTO = 0 " & vbCrLf & _
