@@ -196,7 +196,7 @@ Partial Public Class TipoFlujoCaja
                    " ANIO = " & ANIO & " AND MES = " & MES & " AND COMPLEMENTO = 0) " & vbCrLf & _
                    " BEGIN " & vbCrLf & _
                    "   UPDATE FLUJODEDATOS SET " & vbCrLf & _
-                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =   " & cturcadimx0 & ", " & vbCrLf & _
+                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & cturcadimx0 & ", " & vbCrLf & _
                    "      CODUSUARIO = " & usucodigo & ", CODEMPRESA = " & empCodigo & " , FECGRA = GETDATE() " & vbCrLf & _
                    "   WHERE CODTIPOFLUJODET = " & codigoFlujo & " " & vbCrLf & _
                    "   AND ANIO = " & ANIO & " AND MES = " & MES & "  AND COMPLEMENTO = 0 " & vbCrLf & _
