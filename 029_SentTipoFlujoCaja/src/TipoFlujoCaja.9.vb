@@ -26,7 +26,7 @@ Partial Public Class TipoFlujoCaja
 
         Catch ex As Exception
             Try
-                myTrans.Rollback("ModificarMARCA")
+                myTrans.Rollback("ModificarMarca")
             Catch ex2 As Exception
                 If Not myTrans.Connection Is Nothing Then
                     ModificarMARCA = False
