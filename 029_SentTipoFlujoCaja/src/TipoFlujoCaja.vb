@@ -119,7 +119,7 @@ Partial Public Class TipoFlujoCaja
             ' company gets the same values.
             sql = "UPDATE TIPOFLUJO SET DESTIPOFLUJO = @DESTIPOFLUJO, CODUSUARIO = " & CodUsuario & ", CODEMPRESA = " & CodEmpresa & _
             ", " & vbCrLf & _
-            "ORDEN1 = " & ORDEN1 & ", FECGRA = GETDATE () " & vbCrLf & _
+            "TIPOFLUJO = " & TIPOFLUJO & ", ORDEN1 = " & ORDEN1 & ", FECGRA = GETDATE () " & vbCrLf & _
             "WHERE NUMTIPOFLUJO = @NUMTIPOFLUJO AND CODEMPRESA = " & CodEmpresa & ""
             cmd.CommandText = sql
             cmd.Parameters.AddWithValue("@DESTIPOFLUJO", If(DesTipoFLUJO, ""))
@@ -149,8 +149,11 @@ Partial Public Class TipoFlujoCaja
         da = New SqlDataAdapter
         da = New SqlDataAdapter("SELECT CODTIPOFLUJO FROM TIPOFLUJO WHERE CODEMPRESA = " & CodEmpresa & "", cnn)
         ds = New DataSet
-        da.Fill(ds)
-        BD.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            BD.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 
@@ -167,8 +170,11 @@ Partial Public Class TipoFlujoCaja
         "ORDER BY ORDEN1"
         da = New SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        BD.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            BD.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 
@@ -288,7 +294,7 @@ Partial Public Class TipoFlujoCaja
                 Try
                     cmd2 = New SqlCommand(sql, cnn)
                     cmd2.Transaction = myTrans
-                    cmd2.Parameters.AddWithValue("@NUMTIPOFLUJODET", Detalle.Rows(i).Item("Descripcion"))
+                    cmd2.Parameters.AddWithValue("@NUMTIPOFLUJODET", Detalle.Rows(i).Item("Codigo"))
                     ' MAX always yields one row. When no row matches it is NULL, CLng fails on it,
                     ' and maxi becomes 0, which leads to the insert branch.
                     dr = cmd2.ExecuteReader
