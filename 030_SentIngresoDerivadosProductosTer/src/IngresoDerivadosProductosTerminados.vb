@@ -55,11 +55,11 @@ Public Class IngresoDerivadosProductosTerminados
                   "       @CODIGO AS NUMERIC(18) " & _
                   "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONDERIVADOINGRESOPRODUCTO) " & _
                   "       SET @CONDICION = 10 " & _
-                  "       SET @NUMERO = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & _
+                  "       SET @NUMERO = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & _
                   "       WHERE D.CODEMPRESA = " & codEmpresa & " " & _
                   "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & _
                   "       AND D.IP = @IP " & _
-                  "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & _
+                  "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & _
                   "       WHILE @CONDICION = 10 " & _
                   "	    BEGIN " & _
                   "		    SELECT @EXISTE=ISNULL(MAX(CODINGRESOPROTER),0) " & _
@@ -404,7 +404,9 @@ Public Class IngresoDerivadosProductosTerminados
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then
+                dr.Close()
+            End If
             ser.Cerrar(sqlc)
         End Try
         Return mensaje
