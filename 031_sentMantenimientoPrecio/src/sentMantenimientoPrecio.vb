@@ -219,6 +219,7 @@ Public Class sentMantenimientoPrecio
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch e As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -262,11 +263,10 @@ Public Class sentMantenimientoPrecio
                 ' comparison throws. In that case the function ends without Return and yields
                 ' False.
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
 
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
 
@@ -303,11 +303,10 @@ Public Class sentMantenimientoPrecio
             Catch
             Finally
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
 
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
 
