@@ -47,7 +47,7 @@ Public Class OrdenProduccion
                      & "       @NUMEROCOMPROBANTE INTEGER, " & vbCrLf _
                      & "       @NUMORDEN INTEGER, " & vbCrLf _
                      & "       @CODIGO AS NUMERIC(18) " & vbCrLf
-            sql = sql & "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCION) " & vbCrLf
+            sql = sql & "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCION WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf
             sql = sql & "       SET @CONDICION = 10 " & vbCrLf
             sql = sql & "       SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1, 1) AS ULTIMO FROM DETPC D " & vbCrLf _
                     & "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf _
@@ -176,6 +176,7 @@ Public Class OrdenProduccion
                 myTrans.Rollback("InsertarOrden")
             Catch ex2 As Exception
                 If Not myTrans.Connection Is Nothing Then
+                    MsgBox(ex.ToString & vbCrLf & ex2.ToString)
                     Insertar = 0
                     Exit Function
                 End If
