@@ -308,6 +308,8 @@ Public Class Proveedor
             ' Errors are swallowed, and the caller gets an empty table.
             da.Fill(dtZona)
         Catch ex As Exception
+        Finally
+            ser.Cerrar(sqlc)
         End Try
 
         Return dtZona
@@ -336,7 +338,7 @@ Public Class Proveedor
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
 
