@@ -241,6 +241,7 @@ Partial Public Class GenerarDatosFinancieros
               " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -255,7 +256,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 cantidad = dr("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -269,7 +270,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionProduccionMatadero")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionProduccionMatadero")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"

@@ -191,6 +191,7 @@ Partial Public Class GenerarDatosFinancieros
               " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -210,7 +211,7 @@ Partial Public Class GenerarDatosFinancieros
                 contador = dr("CONTADOR")
 
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -226,7 +227,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionProduccionGraseria")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionProduccionGraseria")
             Catch ex2 As SqlException
                 If myTrans.Connection IsNot Nothing Then
                     Return "Ha ocurrido un error!"

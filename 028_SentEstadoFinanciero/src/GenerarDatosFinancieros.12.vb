@@ -152,6 +152,7 @@ Partial Public Class GenerarDatosFinancieros
 
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -172,7 +173,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 cont = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -188,7 +189,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("Depositos")
+                If Not myTrans Is Nothing Then myTrans.Rollback("Depositos")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"
@@ -376,7 +377,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 cont = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -390,7 +391,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("Cheques")
+                If Not myTrans Is Nothing Then myTrans.Rollback("Cheques")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"

@@ -189,6 +189,7 @@ Partial Public Class GenerarDatosFinancieros
 
 
         Try
+            myTrans = Nothing
             Dim TieneDatos As Boolean
             ser = New BD.ABD
             cnn = New SqlConnection
@@ -207,7 +208,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 ordenProduccion = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -223,7 +224,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionOrdenProd.")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionOrdenProd.")
             Catch exRoll As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"

@@ -278,6 +278,7 @@ Partial Public Class GenerarDatosFinancieros
         " DEALLOCATE CURSORTABLAMOVI " + vbCrLf + _
         " SELECT @CONTADOR AS CONTADOR "
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir()
@@ -292,6 +293,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 RegistrosAfectados = dr.Item("CONTADOR")
             Catch ex As Exception
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -305,7 +307,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch e As Exception
             MsgBox(e.ToString)
             Try
-                myTrans.Rollback("IntegracionContableVentas")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionContableVentas")
             Catch ex As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     RetornaValor = "Ha ocurrido un error!"

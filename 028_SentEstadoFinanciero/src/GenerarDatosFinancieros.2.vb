@@ -302,6 +302,7 @@ Partial Public Class GenerarDatosFinancieros
         End With
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -318,7 +319,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 reg = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -336,7 +337,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionDevolCompra")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionDevolCompra")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "-Ha ocurrido un error!"

@@ -316,6 +316,7 @@ Partial Public Class GenerarDatosFinancieros
               " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlClient.SqlConnection
             cnn = ser.Abrir
@@ -331,7 +332,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 nRegistros = CLng(dr("CONTADOR"))
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -348,7 +349,7 @@ Partial Public Class GenerarDatosFinancieros
 
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionCobros")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionCobros")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"

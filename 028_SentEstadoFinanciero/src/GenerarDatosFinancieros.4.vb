@@ -481,6 +481,7 @@ Partial Public Class GenerarDatosFinancieros
                          " SELECT @CONTADOR AS CONTADOR "
 
             Try
+                myTrans = Nothing
                 ser = New BD.ABD
                 cnn = New SqlConnection
                 cnn = ser.Abrir()
@@ -497,7 +498,7 @@ Partial Public Class GenerarDatosFinancieros
                     dr.Read()
                     Cont = dr("CONTADOR")
                 Catch ex As Exception
-                    MsgBox(ex.ToString)
+                    Throw
                 Finally
                     dr.Close()
                 End Try
@@ -511,7 +512,7 @@ Partial Public Class GenerarDatosFinancieros
             Catch ex As Exception
                 MsgBox(ex.ToString)
                 Try
-                    myTrans.Rollback("IntegracionDevolucion")
+                    If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionDevolucion")
                 Catch ex2 As SqlClient.SqlException
                     If Not myTrans.Connection Is Nothing Then
                         Return "Ha ocurrido un error!"

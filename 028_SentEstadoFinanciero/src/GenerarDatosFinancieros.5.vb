@@ -667,6 +667,7 @@ Partial Public Class GenerarDatosFinancieros
 
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -684,7 +685,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 contador = dr("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -701,7 +702,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception 'Para la transaccion, si hubo problemas 
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionAjustes")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionAjustes")
                 Ajustes = "Ha ocurrido un error"
                 Exit Function
             Catch ex2 As SqlException

@@ -298,6 +298,7 @@ Partial Public Class GenerarDatosFinancieros
                     " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -315,7 +316,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 contador = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -329,7 +330,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionTransferencias")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionTransferencias")
             Catch ex1 As SqlException
                 If myTrans.Connection IsNot Nothing Then
                     Return "Ha ocurrido un error al iniciar la integración. Verifique los parametros!"

@@ -407,6 +407,7 @@ Partial Public Class GenerarDatosFinancieros
         Dim mensaje As String
 
         Try
+            myTrans = Nothing
             ser = New ABD
             cnn = New SqlClient.SqlConnection
 
@@ -440,7 +441,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionPagos")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionPagos")
             Catch ex2 As SqlClient.SqlException
                 If Not myTrans.Connection Is Nothing Then
                     resultado = "Ha ocurrido un error!"

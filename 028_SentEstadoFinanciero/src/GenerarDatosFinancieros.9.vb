@@ -196,6 +196,7 @@ Partial Public Class GenerarDatosFinancieros
             + " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -212,7 +213,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 codFinanciero = dr("CONTADOR")
             Catch s As Exception
-                MsgBox(s.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -229,7 +230,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch t As Exception
             MsgBox(t.ToString)
             Try
-                myTrans.Rollback("IntegracionRetencion")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionRetencion")
             Catch ex As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return ("Ha ocurrido un error!")

@@ -151,7 +151,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.Message)
             Try
-                myTrans.Rollback("INGRESOS")
+                If Not myTrans Is Nothing Then myTrans.Rollback("INGRESOS")
             Catch ex1 As SqlException
                 If Not (myTrans.Connection Is Nothing) Then
 
@@ -195,6 +195,7 @@ Partial Public Class GenerarDatosFinancieros
             & " DELETE FROM MOVIFINANCIERO WHERE CODFINANCIERO IN(SELECT CODFINANCIERO FROM @TABLAPROPUESTA) " & vbNewLine _
             & " SELECT COUNT(CODFINANCIERO) AS CONTADOR FROM @TABLAPROPUESTA "
         Try
+            myTrans = Nothing
 
             cmd = New SqlCommand()
             myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "EliminarPropuestaAsiento")
@@ -233,7 +234,7 @@ Partial Public Class GenerarDatosFinancieros
             MsgBox(ex.ToString)
 
             Try
-                myTrans.Rollback("EliminarPropuestaAsiento")
+                If Not myTrans Is Nothing Then myTrans.Rollback("EliminarPropuestaAsiento")
             Catch ex1 As SqlException
                 If Not (myTrans.Connection Is Nothing) Then
                     mensaje = "Registros no fueron eliminados!"
