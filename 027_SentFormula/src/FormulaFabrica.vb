@@ -319,7 +319,7 @@ Public Class FormulaFabrica
             sql = "DELETE FROM PRODUCCIONFORMULA WHERE CODFORMULA = " & codFormula & " "
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
-            auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Fórmula de Balanceados", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
             myTrans.Commit()
             Return True
         Catch ex As Exception
@@ -359,7 +359,7 @@ Public Class FormulaFabrica
             sql = "DELETE FROM PRODUCCIONFORMULAFABRICA WHERE CODFORMULA = " & codFormula & " "
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
-            auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Fórmula de Balanceados", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
             myTrans.Commit()
             Return True
         Catch ex As Exception
