@@ -79,10 +79,10 @@ Public Class AnalisisFinanciero
                     End If
                 End If
                 If Nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = System.Drawing.Color.FromName(Nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(Nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If Nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = System.Drawing.Color.FromName(Nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(Nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If 'IF Nodo.Name
         Next

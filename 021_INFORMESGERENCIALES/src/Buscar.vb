@@ -244,7 +244,7 @@ Partial Friend Class Buscar
 
     ''' <summary>
     ''' The names stored here are what the closing handler writes back, and Configuraciones reads
-    ''' them back with Color.FromName.
+    ''' them back with ColorDesdeNombre.
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BottomRightColor.ColorChanged, TopLeftColor.ColorChanged
         Me.Refresh()
@@ -520,10 +520,10 @@ Partial Friend Class Buscar
                     End If
                 End If
                 If xnSalir.Attributes.GetNamedItem("key").Value = "BuscarColor1" Then
-                    TopLeftColor.Color = Color.FromName(xnSalir.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(xnSalir.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If xnSalir.Attributes.GetNamedItem("key").Value = "BuscarColor2" Then
-                    BottomRightColor.Color = Color.FromName(xnSalir.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(xnSalir.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

@@ -47,7 +47,7 @@ Public Class Complemento
     Private Sub ColorChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TopLeftColor.ColorChanged, BottomRightColor.ColorChanged
         Me.Refresh()
         ' Colour names are kept for _Closing, which writes them back. Configuraciones turns them
-        ' into colours again with Color.FromName.
+        ' into colours again with ColorDesdeNombre.
         Color1 = TopLeftColor.Color.Name.ToString
         Color2 = BottomRightColor.Color.Name.ToString
     End Sub
@@ -82,11 +82,11 @@ Public Class Complemento
                     End If
                 End If
                 If n.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = Color.FromName( _
+                    TopLeftColor.Color = ColorDesdeNombre( _
                                          n.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If n.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Color.FromName( _
+                    BottomRightColor.Color = ColorDesdeNombre( _
                                            n.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If

@@ -17,7 +17,7 @@ Public Class ControlMovimiento
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TopLeftColor.ColorChanged, BottomRightColor.ColorChanged
         Me.Refresh()
         ' Color.Name gives a known name such as "Control" for SystemColors.Control, which
-        ' Color.FromName turns back into the same colour when the settings are read.
+        ' ColorDesdeNombre turns back into the same colour when the settings are read.
         Me.Color1 = Me.TopLeftColor.Color.Name.ToString
         Me.Color2 = Me.BottomRightColor.Color.Name.ToString
     End Sub
@@ -74,10 +74,10 @@ Public Class ControlMovimiento
                     End If
                 End If
                 If node.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color1" Then
-                    Me.TopLeftColor.Color = Color.FromName(node.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(node.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If node.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color2" Then
-                    Me.BottomRightColor.Color = Color.FromName(node.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(node.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

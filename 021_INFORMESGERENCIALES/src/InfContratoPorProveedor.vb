@@ -102,13 +102,13 @@ Public Class InfContratoPorProveedor
 
                 If element.Attributes.GetNamedItem("key").Value = Me.Name.ToString() & "Color1" Then
 
-                    TopLeftColor.Color = Color.FromName(element.Attributes.GetNamedItem("value").Value.ToString())
+                    TopLeftColor.Color = ColorDesdeNombre(element.Attributes.GetNamedItem("value").Value.ToString())
 
                 End If
 
                 If element.Attributes.GetNamedItem("key").Value = Me.Name.ToString() & "Color2" Then
 
-                    BottomRightColor.Color = Color.FromName(element.Attributes.GetNamedItem("value").Value.ToString())
+                    BottomRightColor.Color = ColorDesdeNombre(element.Attributes.GetNamedItem("value").Value.ToString())
 
                 End If
             End If

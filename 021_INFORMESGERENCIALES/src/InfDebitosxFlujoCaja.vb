@@ -21,7 +21,7 @@ Public Class InfDebitosxFlujoCaja
 
     ''' <summary>
     ''' Keeps the colour names so _Closing can save them. Configuraciones reads them back with
-    ''' Color.FromName.
+    ''' ColorDesdeNombre.
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TopLeftColor.ColorChanged, BottomRightColor.ColorChanged
         Me.Refresh()
@@ -86,10 +86,10 @@ Public Class InfDebitosxFlujoCaja
                     End If
                 End If
                 If xmlNodoHijo.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color1" Then
-                    TopLeftColor.Color = Color.FromName(xmlNodoHijo.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(xmlNodoHijo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If xmlNodoHijo.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color2" Then
-                    BottomRightColor.Color = Color.FromName(xmlNodoHijo.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(xmlNodoHijo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

@@ -31,7 +31,7 @@ Partial Public Class InfEstadoFCtaContable
 
     ''' <summary>
     ''' Color.Name gives a known-colour name such as Control. Configuraciones turns that name back
-    ''' into a colour with Color.FromName.
+    ''' into a colour with ColorDesdeNombre.
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TopLeftColor.ColorChanged, BottomRightColor.ColorChanged
         Me.Refresh()
@@ -101,10 +101,10 @@ Partial Public Class InfEstadoFCtaContable
                 End If
                 ' Colours are read from the keys _Closing writes: the form name and Color1 or Color2.
                 If nod.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color1" Then
-                    Me.TopLeftColor.Color = Color.FromName(nod.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(nod.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If nod.Attributes.GetNamedItem("key").Value = Me.Name.ToString + "Color2" Then
-                    Me.BottomRightColor.Color = Color.FromName(nod.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(nod.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

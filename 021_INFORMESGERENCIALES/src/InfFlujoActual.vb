@@ -77,8 +77,8 @@ Public Class InfFlujoActual
                 ' maximizes and any other value restores Normal. Other keys leave the window state
                 ' untouched.
                 If a.Attributes.GetNamedItem("key").Value = Name.ToString Then If a.Attributes.GetNamedItem("value").Value = "1" Then WindowState = FormWindowState.Maximized Else WindowState = FormWindowState.Normal
-                If a.Attributes.GetNamedItem("key").Value = Name.ToString & "Color1" Then TopLeftColor.Color = Color.FromName(a.Attributes.GetNamedItem("value").Value.ToString)
-                If a.Attributes.GetNamedItem("key").Value = Name.ToString & "Color2" Then BottomRightColor.Color = Color.FromName(a.Attributes.GetNamedItem("value").Value.ToString)
+                If a.Attributes.GetNamedItem("key").Value = Name.ToString & "Color1" Then TopLeftColor.Color = ColorDesdeNombre(a.Attributes.GetNamedItem("value").Value.ToString)
+                If a.Attributes.GetNamedItem("key").Value = Name.ToString & "Color2" Then BottomRightColor.Color = ColorDesdeNombre(a.Attributes.GetNamedItem("value").Value.ToString)
             End If
         Next
     End Sub

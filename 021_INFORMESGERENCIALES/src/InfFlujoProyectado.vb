@@ -26,7 +26,7 @@ Partial Public Class InfFlujoProyectado
         Me.Refresh()
 
         ' Colour names are kept as text so they can be written to the settings file when the form
-        ' closes and rebuilt with Color.FromName.
+        ' closes and rebuilt with ColorDesdeNombre.
         Color1 = Me.TopLeftColor.Color.Name.ToString
         Color2 = Me.BottomRightColor.Color.Name.ToString
     End Sub
@@ -84,10 +84,10 @@ Partial Public Class InfFlujoProyectado
                     End If
                 End If
                 If (N.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1") Then
-                    TopLeftColor.Color = System.Drawing.Color.FromName(N.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(N.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If (N.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2") Then
-                    BottomRightColor.Color = System.Drawing.Color.FromName(N.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(N.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next N

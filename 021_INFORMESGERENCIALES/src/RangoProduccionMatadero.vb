@@ -18,7 +18,7 @@ Public Class RangoProduccionMatadero
 #Region "Configuraciones de la pantalla"
     ''' <summary>
     ''' The colour names are stored rather than the Color values because Configuraciones restores
-    ''' them with Color.FromName. Refresh repaints the gradient with the new colour.
+    ''' them with ColorDesdeNombre. Refresh repaints the gradient with the new colour.
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BottomRightColor.ColorChanged, TopLeftColor.ColorChanged
         Refresh()
@@ -93,11 +93,11 @@ Public Class RangoProduccionMatadero
                 End If
 
                 If lee.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor1" Then
-                    TopLeftColor.Color = Color.FromName(lee.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(lee.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 
                 If lee.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor2" Then
-                    BottomRightColor.Color = Color.FromName(lee.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(lee.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

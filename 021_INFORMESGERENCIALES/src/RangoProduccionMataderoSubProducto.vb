@@ -87,10 +87,10 @@ Public Class RangoProduccionMataderoSubProducto
                     End If
                 End If
                 If reader.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor1" Then
-                    Me.TopLeftColor.Color = Color.FromName(reader.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(reader.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If reader.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor2" Then
-                    Me.BottomRightColor.Color = Color.FromName(reader.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(reader.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

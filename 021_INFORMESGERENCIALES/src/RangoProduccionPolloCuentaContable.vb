@@ -7,8 +7,8 @@ Public Class RangoProduccionPolloCuentaContable
     Dim condiciones As String = ""
     Dim condicionesMovimiento As String = ""
     ''' <summary>
-    ''' Colour names come from Color.Name and are read back with Color.FromName, so only named
-    ''' colours round-trip between sessions.
+    ''' Colour names come from Color.Name and are read back with ColorDesdeNombre, so they
+    ''' round-trip between sessions.
     ''' </summary>
     Dim Color1 As String
     Dim Color2 As String
@@ -98,11 +98,11 @@ Public Class RangoProduccionPolloCuentaContable
                 End If
 
                 If (nodo.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor1") Then
-                    Me.TopLeftColor.Color = Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 
                 If (nodo.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor2") Then
-                    Me.BottomRightColor.Color = Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 
 

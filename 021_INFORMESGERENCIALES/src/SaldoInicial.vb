@@ -64,7 +64,7 @@ Public Class SaldoInicial
 
         ' Every "add" node under configuration/Usuario needs both key and value attributes. Keys
         ' are the form Name (value "1" means maximized) and the Name plus Color1 or Color2 (a
-        ' colour name for Color.FromName).
+        ' colour name for ColorDesdeNombre).
         For Each nodo As Xml.XmlNode In archivo.Item("configuration").Item("Usuario")
             If nodo.Name = "add" Then
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString Then
@@ -75,10 +75,10 @@ Public Class SaldoInicial
                     End If
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    TopLeftColor.Color = Drawing.Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If nodo.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Drawing.Color.FromName(nodo.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(nodo.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next

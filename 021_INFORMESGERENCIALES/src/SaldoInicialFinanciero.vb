@@ -90,12 +90,12 @@ Public Class SaldoInicialFinanciero
                     End If
                 End If
                 If xNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
-                    ' Colors are stored by Color.Name and restored with Color.FromName, so each
-                    ' name written on close must round-trip through FromName.
-                    TopLeftColor.Color = Color.FromName(xNode.Attributes.GetNamedItem("value").Value.ToString())
+                    ' Colors are stored by Color.Name and restored with ColorDesdeNombre, so each
+                    ' name written on close must round-trip through it.
+                    TopLeftColor.Color = ColorDesdeNombre(xNode.Attributes.GetNamedItem("value").Value.ToString())
                 End If
                 If xNode.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
-                    BottomRightColor.Color = Color.FromName(xNode.Attributes.GetNamedItem("value").Value.ToString())
+                    BottomRightColor.Color = ColorDesdeNombre(xNode.Attributes.GetNamedItem("value").Value.ToString())
                 End If
             End If
         Next
