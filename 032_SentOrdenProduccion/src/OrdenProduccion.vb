@@ -49,11 +49,11 @@ Public Class OrdenProduccion
                      & "       @CODIGO AS NUMERIC(18) " & vbCrLf
             sql = sql & "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCION WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf
             sql = sql & "       SET @CONDICION = 10 " & vbCrLf
-            sql = sql & "       SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1, 1) AS ULTIMO FROM DETPC D " & vbCrLf _
+            sql = sql & "       SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1, 1) AS ULTIMO FROM DETPC D " & vbCrLf _
                     & "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf _
                     & "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & vbCrLf _
                     & "       AND D.IP = @CODIGOIP " & vbCrLf _
-                    & "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & vbCrLf
+                    & "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & vbCrLf
 
             sql = sql & "       WHILE @CONDICION = 10 " & vbCrLf _
                 & vbTab & "    BEGIN " & vbCrLf _
