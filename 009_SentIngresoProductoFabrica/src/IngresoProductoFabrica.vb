@@ -469,7 +469,7 @@ Public Class IngresoProductoFabrica
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0

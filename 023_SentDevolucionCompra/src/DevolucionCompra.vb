@@ -480,7 +480,7 @@ Public Class DevolucionCompra
 
         Catch
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0
@@ -507,7 +507,7 @@ Public Class DevolucionCompra
         Catch ex As Exception
             Return (0)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0

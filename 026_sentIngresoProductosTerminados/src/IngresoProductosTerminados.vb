@@ -513,7 +513,7 @@ Public Class IngresoProductosTerminados
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0

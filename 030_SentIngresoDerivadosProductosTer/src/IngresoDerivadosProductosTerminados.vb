@@ -463,7 +463,7 @@ Public Class IngresoDerivadosProductosTerminados
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0
