@@ -835,7 +835,7 @@ Public Class Paganzas
             " WHERE FA.CODPAGANZAS  = @CODPAGANZAS    " & _
             " GROUP BY CODPAGANZAS, CODCOMPRA, NUMEROCUOTA "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
     End Function
 
@@ -953,7 +953,7 @@ Public Class Paganzas
             " AND C.CODMONEDA = " & MonedaRecibo & " " & _
             " AND C.CODPROVEEDOR = @CODPROVEEDOR AND C.CODEMPRESA = @EMPRE  ORDER BY FECHA "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
     End Function
 
@@ -986,7 +986,7 @@ Public Class Paganzas
              " AND FA.CODEMPRESA = @EMPRE" & _
              " GROUP BY AP.CODAPLICACION, FA.CODCOMPRA, FA.NUMEROCUOTA "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
     End Function
 
@@ -1674,7 +1674,7 @@ Public Class Paganzas
              "AND FP.SALDOCUOTA <> 0 AND FP.CODCOMPRA = @CODCOMPRA AND C.CODEMPRESA = @EMPRE ORDER BY FECHA"
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             MsgBox(ex.ToString)
             dr = Nothing
