@@ -387,7 +387,8 @@ Public Class Paganzas
         myTrans = cnn.BeginTransaction(System.Data.IsolationLevel.ReadUncommitted, "GeneraCobro")
         cmd.Connection = cnn
         cmd.Transaction = myTrans
-        Dim CodAplicacion As Long = sentfuncion.Maximo("CODAPLICACION", "APLICACIONRECIBOPAGO") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODAPLICACION),0) FROM APLICACIONRECIBOPAGO WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodAplicacion As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodAplicacion = 0 Then
             CodAplicacion = 1
         End If
@@ -1000,7 +1001,8 @@ Public Class Paganzas
         cmd.Connection = cnn
         cmd.Transaction = myTrans
 
-        Dim CodPaganzas As Long = sentfuncion.Maximo("CODPAGANZAS", "PAGANZAS") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODPAGANZAS),0) FROM PAGANZAS WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodPaganzas As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodPaganzas = 0 Then
             CodPaganzas = 1
         End If
@@ -1258,7 +1260,8 @@ Public Class Paganzas
         myTrans = cnn.BeginTransaction(System.Data.IsolationLevel.ReadUncommitted, "GeneraCobro")
         cmd.Connection = cnn
         cmd.Transaction = myTrans
-        Dim CodAplicacion As Long = sentfuncion.Maximo("CODAPLICACION", "APLICACIONRECIBOPAGO") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODAPLICACION),0) FROM APLICACIONRECIBOPAGO WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodAplicacion As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodAplicacion = 0 Then
             CodAplicacion = 1
         End If
