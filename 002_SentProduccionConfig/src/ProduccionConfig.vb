@@ -11,7 +11,6 @@ Public Class ProduccionConfig
 
     Dim ser As New BD.ABD
 
-    Dim sentFuncion As New Funcion.Funcion
     Dim sentAuditoria As New SentAuditoria.Auditoria
 
     Dim cmd As New SqlCommand
@@ -33,8 +32,9 @@ Public Class ProduccionConfig
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
         Try
-            ' The new key is one more than what Maximo returns: 41 gives 42.
-            Dim codConfig As Long = sentFuncion.Maximo("CODCONFIGURACION", "PRODUCCIONCONFIG") + 1
+            ' The new key is one more than the highest, read with an update lock: 41 gives 42.
+            cmd.CommandText = "SELECT ISNULL(MAX(CODCONFIGURACION),0) FROM PRODUCCIONCONFIG WITH (UPDLOCK, HOLDLOCK)"
+            Dim codConfig As Long = CLng(cmd.ExecuteScalar()) + 1
             sql = ""
             sql = "INSERT INTO PRODUCCIONCONFIG(CODCONFIGURACION, CODUSUARIO, CODEMPRESA, CODPOLLITO, CODPOLLO, CODSUBPRODUCTO, FECGRA) " & _
                    "VALUES (" & codConfig & ", " & codUsuario & ", " & codEmpresa & ", " & codPollito & ", " & codPollo & ",  " & codSubProducto & ",  GETDATE())"

@@ -60,7 +60,7 @@ Public Class IngresoProductoFabrica
                 "       @NUMEROCOMPROBANTE INTEGER, " & vbCrLf & _
                 "       @NUMERO INTEGER, " & vbCrLf & _
                 "       @CODIGO AS NUMERIC(18) " & vbCrLf & _
-                "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONINGRESOPRODUCTOFABRICA) " & vbCrLf & _
+                "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONINGRESOPRODUCTOFABRICA WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
                 "       SET @CONDICION = 10 " & vbCrLf & _
                 "       SET @NUMERO = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
                 "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _

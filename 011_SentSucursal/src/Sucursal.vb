@@ -46,7 +46,7 @@ Public Class Sucursal
             sql = ""
             ' The new key is one more than the highest CODSUCURSAL in the whole table, not per
             ' company. For example, a max of 7 gives 8, and an empty table gives 1.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUCURSAL), 0) + 1 FROM SUCURSAL) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUCURSAL), 0) + 1 FROM SUCURSAL WITH (UPDLOCK, HOLDLOCK)) " & _
                     "INSERT INTO SUCURSAL(CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODZONA, DIRECCION, TELEFONO, CODUSUARIO, CODEMPRESA, FECGRA, CODSUCURSALPERTENECE, ESTADO) " & _
                     "VALUES(@CODIGO, @NUMSUCURSAL, @DESSUCURSAL, @CODZONA, @DIRECCION, @TELEFONO, " & codUsuario & ", " & codEmpresa & ", GETDATE(), @CODSUCURSALPERTENECE, 0 )"
             cmd.CommandText = sql

@@ -54,7 +54,7 @@ Public Class OrdenProduccionDerivado
                   "       @NUMEROCOMPROBANTE INTEGER, " & vbCrLf & _
                   "       @NUMORDEN INTEGER, " & vbCrLf & _
                   "       @CODIGO AS NUMERIC(18) " & vbCrLf & _
-                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCIONDERIVADO) " & vbCrLf & _
+                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCIONDERIVADO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
                   "       SET @CONDICION = 10 " & vbCrLf & _
                   "       SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1, 1) AS ULTIMO FROM DETPC D " & vbCrLf & _
                   "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _

@@ -211,7 +211,7 @@ Public Class Paganzas
 
                                     Dim afectada As Long
                                     sql = ""
-                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA "
+                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK) "
                                     cmd.CommandText = sql
                                     dr = cmd.ExecuteReader
                                     Try
@@ -511,7 +511,7 @@ Public Class Paganzas
 
                                     sql = ""
                                     Dim afectada As Long
-                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA"
+                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK)"
                                     cmd.CommandText = sql
                                     dr = cmd.ExecuteReader
                                     Try
@@ -1153,7 +1153,7 @@ Public Class Paganzas
 
                                 Dim afectada As Long
                                 sql = ""
-                                sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA "
+                                sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK) "
                                 cmd.CommandText = sql
                                 dr = cmd.ExecuteReader
                                 Try
@@ -1449,7 +1449,7 @@ Public Class Paganzas
 
                             sql = ""
                             Dim afectada As Long
-                            sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA"
+                            sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK)"
                             cmd.CommandText = sql
                             dr = cmd.ExecuteReader
                             Try

@@ -70,7 +70,7 @@ Public Class OrdenCompra
             ' comprobante type and IP.
             sql = "DECLARE @EXISTE INTEGER, @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, " & _
                   "@CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODORDENCOMPRA), 0) + 1 FROM ORDENCOMPRA) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODORDENCOMPRA), 0) + 1 FROM ORDENCOMPRA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "SET  @CONDICION = 10 " & _
                   "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO " & _
                   "FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & _

@@ -81,7 +81,7 @@ Public Class Contratos
             ' number of any company and moves up until no contract of codEmpresa holds it; @EXISTE
             ' is 0 only when no row matches.
             sql = " DECLARE @CODIGO AS NUMERIC(25), @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, @EXISTE NUMERIC(18) " & _
-                  " SET @CODIGO = (SELECT ISNULL(MAX(CODCONTRATO), 0) + 1 FROM CONTRATOS)" & _
+                  " SET @CODIGO = (SELECT ISNULL(MAX(CODCONTRATO), 0) + 1 FROM CONTRATOS WITH (UPDLOCK, HOLDLOCK))" & _
                   " SET @CONDICION = 10 " & _
                   " SET @NUMORDEN = (SELECT ISNULL(MAX(NUMCONTRATO) + 1,1) AS ULTIMO FROM CONTRATOS) " & _
                   " WHILE @CONDICION = 10 " & _

@@ -67,7 +67,7 @@ Public Class DevolucionCompra
             ' DETPC row for this terminal IP, company, branch and voucher type gets its ULTIMO set
             ' to the return number.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " &
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODDEVOLUCION), 0) + 1 FROM DEVOLUCIONCOMPRA) " &
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODDEVOLUCION), 0) + 1 FROM DEVOLUCIONCOMPRA WITH (UPDLOCK, HOLDLOCK)) " &
                   "INSERT INTO DEVOLUCIONCOMPRA(" &
                   "CODDEVOLUCION, CODMONEDA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODPROVEEDOR, " &
                   "CODCOMPROBANTE, NUMDEVOLUCION, FECHADEVOLUCION, CODCOMPRA, COTIZACION1, COTIZACION2, " &

@@ -71,7 +71,7 @@ Public Class OrdenProduccionFabrica
                   "       @NUMEROCOMPROBANTE INTEGER, " & ControlChars.NewLine & _
                   "       @NUMORDEN INTEGER, " & ControlChars.NewLine & _
                   "       @CODIGO AS NUMERIC(18) " & ControlChars.NewLine & _
-                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCIONFABRICA) " & ControlChars.NewLine & _
+                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPRODUCCION), 0) + 1 FROM ORDENPRODUCCIONFABRICA WITH (UPDLOCK, HOLDLOCK)) " & ControlChars.NewLine & _
                   "       SET @CONDICION = 10 " & ControlChars.NewLine & _
                   "       SET @NUMORDEN = ISNULL((SELECT D.ULTIMO+1 AS ULTIMO FROM DETPC D " & ControlChars.NewLine & _
                   "       WHERE D.CODEMPRESA = " & codEmpresa & " " & ControlChars.NewLine & _

@@ -60,8 +60,8 @@ Public Class ProduccionMataderoSub
             ' the audit entry.
             sql = " DECLARE @CODIGO AS NUMERIC(18), " & vbCrLf & _
                   "               @NUMERO AS NUMERIC(18) " & vbCrLf & _
-                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCCIONSUB), 0) + 1 FROM PRODUCCIONMATADEROSUB) " & vbCrLf & _
-                  "       SET @NUMERO = (SELECT ISNULL(MAX(NUMPRODUCCIONSUB), 0) + 1 FROM PRODUCCIONMATADEROSUB) " & vbCrLf & _
+                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCCIONSUB), 0) + 1 FROM PRODUCCIONMATADEROSUB WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
+                  "       SET @NUMERO = (SELECT ISNULL(MAX(NUMPRODUCCIONSUB), 0) + 1 FROM PRODUCCIONMATADEROSUB WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
                   " INSERT INTO PRODUCCIONMATADEROSUB(CODPRODUCCIONSUB, CODUSUARIO, CODEMPRESA, " & vbCrLf & _
                   " CODSUCURSAL, CODMONEDA, NUMPRODUCCIONSUB, FECHAPRODSUB, COTIZACION1, COTIZACION2, FECGRA) " & vbCrLf & _
                   " VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", " & codSucursal & ", " & vbCrLf & _

@@ -60,7 +60,7 @@ Public Class FormulaFabrica
             ' The new code is the highest existing CODFORMULA plus one, or 1 on an empty table.
             ' The batch ends with a SELECT so the code can be read back and used for the lines
             ' below.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULAFABRICA) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULAFABRICA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO PRODUCCIONFORMULAFABRICA(CODFORMULA, CODUSUARIO, CODEMPRESA, DESFORMULA, FECHAFORMULA, RENDIMIENTO, ESTADO, FECGRA, CODMONEDA, COTIZACION1, COTIZACION2) " & _
                   "VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", @DESFORMULA, @FECHAFORMULA, @RENDIMIENTO, " & estado & ", GETDATE(), " & codMoneda & ", @COTIZACION1, @COTIZACION2)" & _
                   "SELECT @CODIGO AS CODFORMULA"

@@ -46,7 +46,7 @@ Partial Public Class GenerarDatosFinancieros
         " ORDER BY ORDENFECHA " & vbCrLf & _
         " OPEN CURSORMOVIFINANCIERO " & vbCrLf & _
         " /*MOVIFINANCIERO*/ " & vbCrLf & _
-        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO) " & vbCrLf & _
+        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
         " FETCH NEXT FROM CURSORMOVIFINANCIERO INTO @FECHADEPOSITO, @FECHA " & vbCrLf & _
         " WHILE @@FETCH_STATUS = 0 " & vbCrLf & _
         " BEGIN " & vbCrLf & _
@@ -259,7 +259,7 @@ Partial Public Class GenerarDatosFinancieros
         " ORDER BY ORDENFECHA " & vbCrLf & _
         " OPEN CURSORMOVIFINANCIERO " & vbCrLf & _
         " /*MOVIFINANCIERO*/ " & vbCrLf & _
-        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO) " & vbCrLf & _
+        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
         " FETCH NEXT FROM CURSORMOVIFINANCIERO INTO @FECHACHEQUE, @FECHA " & vbCrLf & _
         " WHILE @@FETCH_STATUS = 0 " & vbCrLf & _
         " BEGIN " & vbCrLf & _

@@ -65,7 +65,7 @@ Partial Public Class GenerarDatosFinancieros
         " SET @CANDECIMALESIMPORTE =  " & candecimalesimporte & " " & vbCrLf & _
         " SET @CONLINEA = 0 " & vbCrLf & _
         " SET @CODIVAEXENTO = ISNULL((SELECT MAX(CODIVA) FROM IVA WHERE PORCENTAJEIVA = 0 AND COHEFICIENTE = 1 AND CODEMPRESA = @EMPRESA),0) " & vbCrLf & _
-        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0)FROM MOVIFINANCIERO)  " & vbCrLf & _
+        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0)FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK))  " & vbCrLf & _
         " /*Para agrupar los comprobantes que fueron divididos*/ " & vbCrLf & _
         " DECLARE CURSORGRUPO CURSOR STATIC FOR " & vbCrLf & _
         " SELECT C.CODCOMPRA AS CODCOMPRA, " & vbCrLf & _

@@ -69,7 +69,7 @@ Partial Public Class GenerarDatosFinancieros
                          " " & condiciones.Replace("FECHA", "D.FECHADEVOLUCION") & _
                          " GROUP BY D.FECHADEVOLUCION " & vbNewLine & _
                          " ORDER BY FECHADEVOLUCION, NUMDEVOLUCION " & vbNewLine & _
-                         " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbNewLine & _
+                         " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbNewLine & _
                          " OPEN CURSORDEVOLUCION " & vbNewLine & _
                          " FETCH NEXT FROM CURSORDEVOLUCION INTO @CODDEVOLUCION,@NUMDEVOLUCION,@CODSUCURSAL, @FECHADEVOLUCION, " & vbNewLine & _
                          " @CUENTAHABERVENTA, @CUENTADEBEVENTA,@CUENTAVENTA,@IMPORTEEXENTA,@IMPORTEGRAVADA,@IMPORTEIVA " & vbNewLine & _

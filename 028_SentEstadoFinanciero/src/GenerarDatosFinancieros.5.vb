@@ -101,7 +101,7 @@ Partial Public Class GenerarDatosFinancieros
         sql = sql & " ORDER BY FECHAAJUSTE, NUMSUCURSAL " & vbCrLf
         sql = sql & "  " & vbCrLf
 
-        sql = sql & " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbCrLf
+        sql = sql & " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf
         sql = sql & "  " & vbCrLf
         sql = sql & " OPEN CURSORAJUSTES " & vbCrLf
         sql = sql & " FETCH NEXT FROM CURSORAJUSTES INTO @CODSUCURSAL, @FECHAAJUSTE, @MES, @NUMSUCURSAL, @DESSUCURSALPERTENECE " & vbCrLf

@@ -118,7 +118,7 @@ Partial Public Class GenerarDatosFinancieros
         sql = sql & "  AND TG.NUMTIPOGASTODET = 'DCN'    " & condiciones.Replace("FECHA", "C.FECHACOMPRA") _
                   & "  GROUP BY MONTH(C.FECHACOMPRA), TG.CODPLANCUENTA " & vbCrLf
         sql = sql & "  ORDER BY MES , COLUMNA , CODPLANCUENTA   " & vbCrLf
-        sql = sql & " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO) " & vbCrLf
+        sql = sql & " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf
         sql = sql & " OPEN CURSORDIFCAMBIO " & vbCrLf
         sql = sql & " FETCH NEXT FROM CURSORDIFCAMBIO INTO @COLUMNA, @CODCOMPRA, @NUMCOMPROBANTE, @ORDENMES, @FECHACOMPRA, @CODMONEDA, @IMPORTE, @CODPLANCUENTA, @PROVEEDOR   " & vbCrLf
         sql = sql & " SET @PRIMERO = 0 " & vbCrLf

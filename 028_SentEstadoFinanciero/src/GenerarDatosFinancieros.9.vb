@@ -61,7 +61,7 @@ Partial Public Class GenerarDatosFinancieros
             + " GROUP BY MONTH(PR.FECHAEMISION), S.CODSUCURSAL " + vbCrLf _
             + " ORDER BY FECHARETEN, NUMSUCURSAL " + vbCrLf _
             + "  " + vbCrLf _
-            + " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " + vbCrLf _
+            + " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " + vbCrLf _
             + " OPEN CURSORRETENCION " + vbCrLf _
             + " FETCH NEXT FROM CURSORRETENCION INTO @CODSUCURSAL, @FECHARETEN, @MES, @NUMSUCURSAL, @DESSUCURSAL " + vbCrLf _
             + " WHILE @@FETCH_STATUS = 0 " + vbCrLf _

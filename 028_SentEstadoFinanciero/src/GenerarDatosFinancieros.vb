@@ -133,7 +133,7 @@ Partial Public Class GenerarDatosFinancieros
                         & " ELSE " & vbNewLine _
                         & " BEGIN " & vbNewLine _
                         & " DECLARE @CODIGO NUMERIC(18) " & vbNewLine _
-                        & " SET @CODIGO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM DATOSFINANCIEROS) + 1 " & vbNewLine _
+                        & " SET @CODIGO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM DATOSFINANCIEROS WITH (UPDLOCK, HOLDLOCK)) + 1 " & vbNewLine _
                         & "  INSERT INTO DATOSFINANCIEROS(CODFINANCIERO, CODPLANCUENTA, ANIO, MES, TOTALCALCULADO, CODUSUARIO, CODEMPRESA, FECGRA)" & vbNewLine _
                         & "   VALUES( @CODIGO, " & codigoCtaContable & ", " & anioMovimiento & ", " & vbNewLine _
                         & "   " & mesMovimiento & ", " & importeDbe & ", " & usucodigo & ", " & empCodigo & ", GETDATE()) " & vbNewLine _

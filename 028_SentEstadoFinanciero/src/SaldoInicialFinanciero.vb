@@ -452,7 +452,7 @@ Siguiente:
                         ' in the table. resu is a whole number because D and H are rounded, so no
                         ' decimal separator reaches the SQL text.
                         sql = "DECLARE @CODIGO AS NUMERIC " & _
-                            "SET @CODIGO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM SALDOINICIALFINANCIERO) " & _
+                            "SET @CODIGO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM SALDOINICIALFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & _
                          "INSERT INTO SALDOINICIALFINANCIERO" & _
                             "(CODFINANCIERO, CODPLANCUENTA,CODUSUARIO, CODEMPRESA,INICIOPERIODO, FINPERIODO,  SALDOINICIAL, FECGRA) " & _
                             " VALUES ( @CODIGO, " & VCodPlanCta & ", " & CodUsuario & ", " & EmpCodigo & ", " & _
@@ -469,7 +469,7 @@ Siguiente:
                     If Not result = 0 Then
                         sql = ""
                         sql = "DECLARE @CODIGO AS NUMERIC " & _
-                            "SET @CODIGO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM SALDOINICIALFINANCIERO) " & _
+                            "SET @CODIGO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM SALDOINICIALFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & _
                         "INSERT INTO SALDOINICIALFINANCIERO" & _
                             "(CODFINANCIERO, CODPLANCUENTA,CODUSUARIO, CODEMPRESA,INICIOPERIODO, FINPERIODO,  SALDOINICIAL, FECGRA) " & _
                             " VALUES ( @CODIGO, " & VCodPlanCta & ", " & CodUsuario & ", " & EmpCodigo & ", " & _

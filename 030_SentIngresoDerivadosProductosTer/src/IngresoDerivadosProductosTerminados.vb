@@ -53,7 +53,7 @@ Public Class IngresoDerivadosProductosTerminados
                   "       @NUMEROCOMPROBANTE INTEGER, " & _
                   "       @NUMERO INTEGER, " & _
                   "       @CODIGO AS NUMERIC(18) " & _
-                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONDERIVADOINGRESOPRODUCTO) " & _
+                  "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONDERIVADOINGRESOPRODUCTO WITH (UPDLOCK, HOLDLOCK)) " & _
                   "       SET @CONDICION = 10 " & _
                   "       SET @NUMERO = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & _
                   "       WHERE D.CODEMPRESA = " & codEmpresa & " " & _

@@ -51,8 +51,8 @@ Public Class ProduccionMatadero
             sql = ""
             sql = " DECLARE @CODIGO AS NUMERIC(18), " & vbCrLf & _
             "               @NUMERO AS NUMERIC(18) " & vbCrLf & _
-            "       SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO) " & vbCrLf & _
-            "       SET @NUMERO = (SELECT ISNULL(MAX(NUMPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO) " & vbCrLf & _
+            "       SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
+            "       SET @NUMERO = (SELECT ISNULL(MAX(NUMPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
             " INSERT INTO PRODUCCIONMATADERO(CODPRODUCCION, CODUSUARIO, CODEMPRESA, " & vbCrLf & _
             " CODSUCURSAL, CODMONEDA, NUMPRODUCCION, FECHAPRODUCCION, COTIZACION1, COTIZACION2, FECGRA) " & vbCrLf & _
             " VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", " & codSucursal & ", " & vbCrLf & _
