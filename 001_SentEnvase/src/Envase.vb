@@ -141,7 +141,7 @@ Public Class Envase
     End Function
     Public Function DsRecorrerCodigo(ByVal codigo As Int64) As DataTable
         ' The same DataTable instance is cleared and returned on every call, so earlier references
-        ' see the new rows. On an error it comes back empty.
+        ' see the new rows. Errors are passed on to the caller.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -154,6 +154,7 @@ Public Class Envase
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

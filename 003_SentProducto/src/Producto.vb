@@ -449,6 +449,7 @@ Public Class Producto
             Me.da = New SqlDataAdapter(cmd)
             da.Fill(Me.dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             Me.ser.Cerrar(Me.sqlc)
@@ -940,6 +941,7 @@ Public Class Producto
             Me.da = New SqlDataAdapter(cmd)
             Me.da.Fill(Me.dt)
         Catch ex As Exception
+            Throw
 
         Finally
             Me.ser.Cerrar(Me.sqlc)

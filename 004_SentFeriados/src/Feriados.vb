@@ -135,8 +135,8 @@ Public Class Feriados
     End Function
 
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
-        ' The same table instance comes back on every call, so earlier results are overwritten,
-        ' and on a failed query it comes back empty.
+        ' The same table instance comes back on every call, so earlier results are overwritten.
+        ' Errors are passed on to the caller.
         dtCodigo.Rows.Clear()
 
         ser.Abrir(sqlc)
@@ -150,6 +150,7 @@ Public Class Feriados
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -169,6 +170,7 @@ Public Class Feriados
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

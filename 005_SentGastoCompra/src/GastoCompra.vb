@@ -153,9 +153,10 @@ Public Class GastoCompra
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, so a failed query returns an empty table.
+            ' Errors are passed on to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -176,6 +177,7 @@ Public Class GastoCompra
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

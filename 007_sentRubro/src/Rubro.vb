@@ -133,10 +133,10 @@ Public Class Rubro
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlClient.SqlDataAdapter(cmd)
-            ' If the query fails, no exception reaches the caller and the table may come back
-            ' empty.
+            ' If the query fails, the error is passed on to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

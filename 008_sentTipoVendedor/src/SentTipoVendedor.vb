@@ -155,10 +155,11 @@ Public Class SentTipoVendedor
                                            "WHERE CODEMPRESA  = " & codigo & ""
         Try
             cmd.Connection = sqlc : cmd.CommandText = sql
-            ' Errors are swallowed, so a failed query returns an empty table.
+            ' Errors are passed on to the caller.
             da = New SqlDataAdapter(cmd) : da.Fill(dtCodigo)
 
         Catch ex As Exception
+            Throw
         Finally : ser.Cerrar(sqlc)
         End Try
         Return dtCodigo

@@ -141,10 +141,11 @@ Public Class sentSucursalLimiteProd
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlClient.SqlDataAdapter(cmd)
-            ' A failed query is not reported. The caller gets whatever rows were filled, usually
-            ' none.
+            ' A failed query is shown in a message box. The caller gets whatever rows were filled,
+            ' usually none.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)

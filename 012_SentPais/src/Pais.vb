@@ -160,9 +160,10 @@ Public Class Pais
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' A failure is swallowed, so an empty table also stands for a failed query.
+            ' A failure is passed on to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -184,6 +185,7 @@ Public Class Pais
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)

@@ -189,7 +189,7 @@ Public Class sentSupervisor
                   " INNER JOIN PAIS P ON D.CODPAIS = P.CODPAIS" & _
                   " WHERE Z.CODEMPRESA = " & codEmpresa & "" & _
                   " ORDER BY Z.DESZONA"
-        ' If the query fails, the error is swallowed and the table comes back empty.
+        ' If the query fails, the error is passed on to the caller.
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
@@ -197,6 +197,7 @@ Public Class sentSupervisor
             da.Fill(dtZona)
 
         Catch e As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -224,6 +225,7 @@ Public Class sentSupervisor
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

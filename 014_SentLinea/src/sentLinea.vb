@@ -141,9 +141,10 @@ Public Class sentLinea
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, so a failed query returns an empty table.
+            ' Errors are passed on to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)

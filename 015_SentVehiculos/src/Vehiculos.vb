@@ -177,14 +177,14 @@ Public Class Vehiculos
         sql = ""
         ' Here codigo filters by CODEMPRESA, so this lists all vehicle codes of one company.
         sql = "SELECT CODVEHICULO FROM VEHICULOS WHERE CODEMPRESA = " & codigo & ""
-        ' Errors are swallowed, and the caller gets the table empty or as far as it was
-        ' filled.
+        ' Errors are passed on to the caller.
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -171,10 +171,10 @@ Public Class Talle
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, so a failed query returns an empty table, the same result as a
-            ' company with no sizes.
+            ' Errors are passed on to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -195,6 +195,7 @@ Public Class Talle
             da.Fill(dtDescripcion)
             cmd.Parameters.Clear()
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

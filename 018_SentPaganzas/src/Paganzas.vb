@@ -1586,6 +1586,7 @@ Public Class Paganzas
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtFacAfectadas)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(cnn)
         End Try
@@ -1613,6 +1614,7 @@ Public Class Paganzas
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtCuotas)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(cnn)
         End Try
@@ -1651,6 +1653,7 @@ Public Class Paganzas
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDatosFacturas)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(cnn)
         End Try

@@ -395,10 +395,11 @@ Public Class OrdenCompra
             cmd.CommandText = sql
             cmd.Connection = sqlc
             da = New SqlClient.SqlDataAdapter(cmd)
-            ' Errors are not raised to the caller. The table was cleared first, so a failed query
-            ' leaves it empty.
+            ' Errors are shown in a message box, not raised to the caller. The table was cleared
+            ' first, so a failed query leaves it empty.
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -364,6 +364,7 @@ Public Class DevolucionCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -452,6 +453,7 @@ Public Class DevolucionCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

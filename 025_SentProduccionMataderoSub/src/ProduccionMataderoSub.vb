@@ -578,8 +578,8 @@ Public Class ProduccionMataderoSub
 
 #Region "Recorrer Codigo"
     ''' <summary>
-    ''' Returns the codes of every run of the company passed as codigo. Query errors are swallowed
-    ''' and the table comes back as filled so far.
+    ''' Returns the codes of every run of the company passed as codigo. Query errors are passed on
+    ''' to the caller.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         dtCodigo.Rows.Clear()
@@ -596,6 +596,7 @@ Public Class ProduccionMataderoSub
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -606,7 +607,7 @@ Public Class ProduccionMataderoSub
 #Region "Recorrer Descripcion"
     ''' <summary>
     ''' Header of one run with its branch and currency. Style 103 formats the date as dd/mm/yyyy.
-    ''' Query errors are swallowed.
+    ''' Query errors are passed on to the caller.
     ''' </summary>
     Public Function DsRecorrerDescripcion(ByVal codigo As Long) As DataTable
         dtDescripcion.Rows.Clear()
@@ -626,6 +627,7 @@ Public Class ProduccionMataderoSub
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -714,6 +716,7 @@ Public Class ProduccionMataderoSub
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtOrigenCosto)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -723,7 +726,7 @@ Public Class ProduccionMataderoSub
 
 #Region "Recorrer Detalle"
     ''' <summary>
-    ''' Output lines of a run, sorted by bar code. Query errors are swallowed.
+    ''' Output lines of a run, sorted by bar code. Query errors are passed on to the caller.
     ''' </summary>
     Public Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
         dtDetalle.Rows.Clear()
@@ -742,6 +745,7 @@ Public Class ProduccionMataderoSub
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -274,8 +274,8 @@ Public Class FormulaBalanceado
 
     Public Function ProductoDatos(ByVal codigoProducto As Long) As DataTable
         Call ser.Abrir(sqlc)
-        ' The product table is cleared before filling, so an unknown code or an error returns an
-        ' empty table.
+        ' The product table is cleared before filling, so an unknown code returns an empty table.
+        ' Errors are passed on to the caller.
         dtProducto.Rows.Clear()
         sql = ""
         sql = "SELECT RTRIM(DESPRODUCTO) AS DESPRODUCTO, CODMONEDA, COSTOANTERIOR, ULTIMOCOSTO, ISNULL(COSTOPP, 0) AS COSTOPP " & _
@@ -287,6 +287,7 @@ Public Class FormulaBalanceado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            Throw
 
         Finally
             Call ser.Cerrar(sqlc)

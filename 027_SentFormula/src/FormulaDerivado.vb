@@ -207,7 +207,7 @@ Public Class FormulaDerivado
 
     ''' <summary>
     ''' codigo is matched against CODEMPRESA here and not against a formula key. Errors are
-    ''' swallowed, so a failed query returns an empty table.
+    ''' passed on to the caller.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         dtCodigo.Rows.Clear()
@@ -221,6 +221,7 @@ Public Class FormulaDerivado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -250,6 +251,7 @@ Public Class FormulaDerivado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -277,6 +279,7 @@ Public Class FormulaDerivado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -296,6 +299,7 @@ Public Class FormulaDerivado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)

@@ -378,8 +378,8 @@ Public Class FormulaFabrica
     End Function
 
     ''' <summary>
-    ''' Lists the formula codes of one company in ascending order. Errors are swallowed, so on
-    ''' failure the returned table is empty.
+    ''' Lists the formula codes of one company in ascending order. Errors are passed on to
+    ''' the caller.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         dtCodigo.Rows.Clear()
@@ -392,6 +392,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -409,6 +410,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -433,6 +435,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -457,6 +460,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -480,6 +484,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -502,6 +507,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -529,6 +535,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -551,6 +558,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -561,7 +569,7 @@ Public Class FormulaFabrica
 
     ''' <summary>
     ''' Reads the name, currency and the three cost figures of one product. The table is empty if
-    ''' the product is not found or the query fails.
+    ''' the product is not found; query errors are passed on to the caller.
     ''' </summary>
     Public Function ProductoDatos(ByVal codigoProducto As Long) As DataTable
         ser.Abrir(sqlc)
@@ -574,6 +582,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)

@@ -195,10 +195,11 @@ Public Class sentMantenimientoPrecio
             cmd.Connection = sqlc
             da = New SqlDataAdapter(cmd)
 
-            ' Errors are swallowed, so the caller gets the table as filled, empty when nothing was
-            ' read.
+            ' The caller gets the table as filled, empty when nothing was read. Errors are passed on
+            ' to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -523,7 +523,7 @@ Public Class ProduccionMatadero
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         ' The same DataTable instance is cleared and refilled on each call, so a table returned
-        ' earlier is emptied too. Errors are swallowed and give an empty table.
+        ' earlier is emptied too. Errors are passed on to the caller.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -534,6 +534,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -557,6 +558,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -630,6 +632,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtOrigenCosto)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -650,6 +653,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

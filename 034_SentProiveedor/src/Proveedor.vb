@@ -251,6 +251,7 @@ Public Class Proveedor
             da.Fill(dtCodigo)
 
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -305,9 +306,10 @@ Public Class Proveedor
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, and the caller gets an empty table.
+            ' Errors are passed on to the caller.
             da.Fill(dtZona)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
