@@ -29,11 +29,11 @@ Public Class FormulaFabrica
     ''' </summary>
     Dim dtCodigo As New DataTable("CODIGO")
     ''' <summary>
-    ''' dtDescripcion is filled by both the header and the ingredient queries. Columns added by one
-    ''' fill stay after Rows.Clear, so a later result can carry the other query's columns with no
-    ''' values.
+    ''' dtDescripcion is filled by the header queries and dtIngredientes by the ingredient queries,
+    ''' so loading a formula's lines keeps the header read before.
     ''' </summary>
     Dim dtDescripcion As New DataTable("DESCRIPCION")
+    Dim dtIngredientes As New DataTable("INGREDIENTES")
     Dim dtProducto As New DataTable("PRODUCTO")
     Dim dr As SqlDataReader
     Dim da As SqlDataAdapter
@@ -469,7 +469,7 @@ Public Class FormulaFabrica
     End Function
 
     Public Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtIngredientes.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
         sql = "SELECT PFD.CODLINEA, " & _
@@ -482,17 +482,17 @@ Public Class FormulaFabrica
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtIngredientes)
         Catch ex As Exception
             Throw
 
         Finally
             ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtIngredientes
     End Function
     Public Function DsRecorrerDetalleFabrica(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtIngredientes.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
         sql = "SELECT PFD.CODLINEA, " & _
@@ -505,14 +505,14 @@ Public Class FormulaFabrica
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtIngredientes)
         Catch ex As Exception
             Throw
 
         Finally
             ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtIngredientes
     End Function
 
     ''' <summary>
