@@ -425,7 +425,7 @@ Public Class GenerarDatosFujoCaja
         If TextBox2.Text <> "" Then
             ' Rewrites the entry as a plain integer, e.g. " 07" becomes "7", so later string
             ' comparisons and the date text use the same form.
-            TextBox2.Text = CInt(TextBox2.Text.Trim)
+            TextBox2.Text = CInt(Val(TextBox2.Text.Trim))
             MostrarMes()
         Else
             ' An empty month also clears the month name.
@@ -436,12 +436,12 @@ Public Class GenerarDatosFujoCaja
         If TextBox2.Text <> "" Then
             ' Accepted months are 1 to 12. Anything else clears the box, and Validaciones then
             ' reports it as empty.
-            If CInt(TextBox2.Text.Trim) > 12 Then
+            If CInt(Val(TextBox2.Text.Trim)) > 12 Then
                 Mensaje("Numero de mes incorrecto. Verifique!", Nothing)
                 TextBox2.Text = ""
                 Exit Sub
             Else
-                If CInt(TextBox2.Text.Trim) = 0 Then
+                If CInt(Val(TextBox2.Text.Trim)) = 0 Then
                     Mensaje("Numero de mes incorrecto. Verifique!", Nothing)
                     TextBox2.Text = ""
                     Exit Sub
@@ -455,17 +455,17 @@ Public Class GenerarDatosFujoCaja
         If TextBox3.Text <> "" Then
             ' Accepted years run from 1990 up to the current year, with 2011 refused. A rejected
             ' year is cleared, which blocks Procesar.
-            If CInt(TextBox3.Text.Trim) < 1990 Then
+            If CInt(Val(TextBox3.Text.Trim)) < 1990 Then
                 Mensaje("Año incorrecto. Verifique!", Nothing)
                 TextBox3.Text = ""
                 Exit Sub
             Else
-                If CInt(TextBox3.Text.Trim) > Now.Year Then
+                If CInt(Val(TextBox3.Text.Trim)) > Now.Year Then
                     Mensaje("Año No valido.", Nothing)
                     TextBox3.Text = ""
                     Exit Sub
                 Else
-                    If CInt(TextBox3.Text.Trim) = 2011 Then
+                    If CInt(Val(TextBox3.Text.Trim)) = 2011 Then
                         Mensaje("Año 2011 no puede ser procesado.Por favor verifique!", Nothing)
                         TextBox3.Text = ""
                         Exit Sub
@@ -489,7 +489,7 @@ Public Class GenerarDatosFujoCaja
             If KeyAscii = 13 Then
                 If TextBox2.Text <> "" Then
                     ' Enter normalizes the number and moves on to the year box.
-                    TextBox2.Text = CInt(TextBox2.Text)
+                    TextBox2.Text = CInt(Val(TextBox2.Text))
                 End If
                 TextBox3.Focus()
             End If
@@ -510,7 +510,7 @@ Public Class GenerarDatosFujoCaja
             If KeyAscii = 13 Then
                 If TextBox3.Text <> "" Then
                     ' Enter normalizes the year and moves focus to the process button.
-                    TextBox3.Text = CInt(TextBox3.Text)
+                    TextBox3.Text = CInt(Val(TextBox3.Text))
                 End If
                 cmdProcesar.Focus()
             End If
