@@ -245,7 +245,7 @@ Public Class InfFlujoAsignado
         Limpiar()
     End Sub
     Function Validaciones() As Boolean
-        If Me.TextBox3.Text.Length <> 0 And Me.TextBox4.Text.Length <> 0 Then
+        If Me.TextBox3.Text.Trim.Length <> 0 And Me.TextBox4.Text.Trim.Length <> 0 Then
             ' Codes are compared as text, not as numbers, so "10" sorts before "9". The check runs
             ' only when both ends are filled in.
             If Me.TextBox4.Text < Me.TextBox3.Text Then
