@@ -108,7 +108,7 @@ Public Class TipoFlujoCajaTests
 
         Assert.True(tipo.ActualizarEntradasExepcionales(Mes(5, 2043), Emp, 1, c(0), "5", "2043"))
 
-        Assert.Equal("1=180 2=1000 3=3000 4=10500", Totales(c, 2043, 5))
+        Assert.Equal("1=180 2=1000 3=3800 4=10500", Totales(c, 2043, 5))
     End Sub
 
     ' Cheques paid to suppliers go to the supplier's line (summed per line), other debits to their

@@ -13,7 +13,7 @@ Partial Public Class TipoFlujoCaja
         cmd = cnn.CreateCommand
         Dim dta As New DataTable("ENTRADAS")
         Dim CODTIPOFLUJODET As Integer
-        Dim IMPORTE As Long
+        Dim IMPORTE As Decimal
         Dim ANIO As Integer
         Dim MES As Integer
 
@@ -33,7 +33,7 @@ Partial Public Class TipoFlujoCaja
             cmd.Parameters.Clear()
 
             '----------------------------------TOMAR LAS COBRANZAS-------------------------------------------'
-            Dim dblImporteCobranza As Long
+            Dim dblImporteCobranza As Decimal
 
 
             '-------CAPIRAZ----'
@@ -100,7 +100,7 @@ Partial Public Class TipoFlujoCaja
                   "  INNER JOIN PLANCUENTAS PL ON PL.CODPLANCUENTA = P.CUENTAMERCADERIA   " & vbCrLf & _
                   " WHERE V.CODEMPRESA = " & empCodigo & condiciones.Replace("FECHA", "V.FECHAVENTA") & _
                   " AND V.MODALIDADPAGO = 0 And  V.ESTADO = 0 " & vbCrLf & _
-                  " AND STR(PL.NUMPLANCUENTAANT) LIKE '1220%' " & vbCrLf & _
+                  " AND LTRIM(STR(PL.NUMPLANCUENTAANT)) LIKE '1220%' " & vbCrLf & _
                   " GROUP BY YEAR(V.FECHAVENTA), MONTH(V.FECHAVENTA) " & vbCrLf & _
                   " ORDER BY YEAR(V.FECHAVENTA), MONTH(V.FECHAVENTA) "
 
@@ -113,7 +113,7 @@ Partial Public Class TipoFlujoCaja
             da.Fill(dta)
 
 
-            Dim dblTotalVenta As Long
+            Dim dblTotalVenta As Decimal
             dblTotalVenta = 0
 
             For i As Integer = 0 To dta.Rows.Count - 1

@@ -50,7 +50,7 @@ Partial Public Class TipoFlujoCaja
                   " LEFT OUTER JOIN PRODUCTOS Pr ON Pr.CODPRODUCTO = CD.CODPRODUCTO   " & vbCrLf & _
                   " LEFT OUTER JOIN PLANCUENTAS PL ON Pr.CUENTAMERCADERIA = PL.CODPLANCUENTA  " & vbCrLf & _
                   " WHERE ISNULL(D.ANULADO, 0) = 0  " & vbCrLf & _
-                  " AND isnull(STR(PL.NUMPLANCUENTAANT),'') NOT  LIKE '1220%' " & vbCrLf & _
+                  " AND isnull(LTRIM(STR(PL.NUMPLANCUENTAANT)),'') NOT  LIKE '1220%' " & vbCrLf & _
                   " AND D.CODEMPRESA =  " & empCodigo & condiciones.Replace("FECHA", "D.FECHA") & _
                   " AND FD.CODTIPOFLUJO =  " & CODFLUJO & _
                   "  GROUP BY D.CODDEBITO, FD.CODTIPOFLUJODET " & _
@@ -196,7 +196,7 @@ Partial Public Class TipoFlujoCaja
                   " LEFT OUTER JOIN PLANCUENTAS PL ON Pr.CUENTAMERCADERIA = PL.CODPLANCUENTA  " & vbCrLf & _
                   " INNER JOIN TIPOFLUJODET FD ON fd.CODTIPOFLUJODET = PL.SUBCUENTA  " & vbCrLf & _
                   " WHERE ISNULL(D.ANULADO, 0) = 0  " & vbCrLf & _
-                  " AND STR(PL.NUMPLANCUENTAANT) NOT  LIKE '1220%' " & vbCrLf & _
+                  " AND LTRIM(STR(PL.NUMPLANCUENTAANT)) NOT  LIKE '1220%' " & vbCrLf & _
                   " AND D.CODEMPRESA =  " & empCodigo & condiciones.Replace("FECHA", "D.FECHA") & _
                   "  AND FD.CODTIPOFLUJO =  " & CODFLUJO & " AND TC.CODTIPOFLUJODET IS NULL " & _
                   "  GROUP BY D.CODDEBITO, FD.CODTIPOFLUJODET, OP.NROORDEN " & _

@@ -12,7 +12,7 @@ Partial Public Class TipoFlujoCaja
         Dim cmdTmp As SqlCommand = cnn.CreateCommand
         Dim dt As New DataTable("SALIDAS")
         Dim codigoFlujo As Integer = 0
-        Dim monto As Long = 0
+        Dim monto As Decimal = 0
         Dim ANIO As Integer = 0
         Dim MES As Integer = 0
         myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "SalidasExepcionales")
@@ -40,7 +40,7 @@ Partial Public Class TipoFlujoCaja
             " LEFT OUTER JOIN PRODUCTOS Pr ON Pr.CODPRODUCTO = CD.CODPRODUCTO   " & vbCrLf & _
             " LEFT OUTER JOIN PLANCUENTAS PL ON Pr.CUENTAMERCADERIA = PL.CODPLANCUENTA  " & vbCrLf & _
             " WHERE ISNULL(D.ANULADO, 0) = 0  " & vbCrLf & _
-            " AND isnull(STR(PL.NUMPLANCUENTAANT),'') NOT  LIKE '1220%' " & vbCrLf & _
+            " AND isnull(LTRIM(STR(PL.NUMPLANCUENTAANT)),'') NOT  LIKE '1220%' " & vbCrLf & _
             " AND D.CODEMPRESA =  " & empCodigo & condiciones.Replace("FECHA", "D.FECHA") & _
             " AND FD.CODTIPOFLUJO =  " & CODFLUJO & _
             "  GROUP BY D.CODDEBITO, FD.CODTIPOFLUJODET " & _
@@ -164,7 +164,7 @@ Partial Public Class TipoFlujoCaja
             " LEFT OUTER JOIN PLANCUENTAS PL ON Pr.CUENTAMERCADERIA = PL.CODPLANCUENTA  " & vbCrLf & _
             " INNER JOIN TIPOFLUJODET FD ON FD.CODTIPOFLUJODET = PL.SUBCUENTA  " & vbCrLf & _
             " WHERE ISNULL(D.ANULADO, 0) = 0  " & vbCrLf & _
-            " AND STR(PL.NUMPLANCUENTAANT) NOT  LIKE '1220%' " & vbCrLf & _
+            " AND LTRIM(STR(PL.NUMPLANCUENTAANT)) NOT  LIKE '1220%' " & vbCrLf & _
             " AND D.CODEMPRESA =  " & empCodigo & condiciones.Replace("FECHA", "D.FECHA") & _
             "  AND FD.CODTIPOFLUJO =  " & CODFLUJO & _
             "  /*AND FD.CODTIPOFLUJODET IS NULL */ " & _
@@ -226,7 +226,7 @@ Partial Public Class TipoFlujoCaja
             " WHERE ISNULL(D.ANULADO, 0) = 0  " & vbCrLf & _
             " /*AND (SELECT COUNT(CODPLANCUENTA) FROM PLANCUENTAS WHERE SUBCUENTA > 0 AND CODPLANCUENTA = PR.CUENTAMERCADERIA) = 0 */" & vbCrLf & _
             " AND D.CODEMPRESA = " & empCodigo & condiciones.Replace("FECHA", "D.FECHA") & _
-            " AND STR(PL.NUMPLANCUENTAANT) LIKE '1220%'        " & vbCrLf & _
+            " AND LTRIM(STR(PL.NUMPLANCUENTAANT)) LIKE '1220%'        " & vbCrLf & _
             " AND TFD.CODTIPOFLUJO =  " & CODFLUJO & _
               "  GROUP BY D.CODDEBITO "
             cmdTmp.Connection = cnn
