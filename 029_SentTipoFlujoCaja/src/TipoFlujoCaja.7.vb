@@ -59,9 +59,9 @@ Partial Public Class TipoFlujoCaja
                 End If
                 ANIO = dt.Rows(i).Item("ANIO")
                 MES = dt.Rows(i).Item("MES")
-                Dim cturcadimx0 As String = monto
-                cturcadimx0 = cturcadimx0.Replace(".", "")
-                cturcadimx0 = cturcadimx0.Replace(",", ".")
+                Dim montoTexto As String = monto
+                montoTexto = montoTexto.Replace(".", "")
+                montoTexto = montoTexto.Replace(",", ".")
 
                 If ANIO > 0 And MES > 0 And monto > 0 Then
                     sql = ""
@@ -70,7 +70,7 @@ Partial Public Class TipoFlujoCaja
                    " ANIO = " & ANIO & " AND MES = " & MES & " AND COMPLEMENTO = 0) " & vbCrLf & _
                    " BEGIN " & vbCrLf & _
                    "   UPDATE FLUJODEDATOS SET " & vbCrLf & _
-                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & cturcadimx0 & ", " & vbCrLf & _
+                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & montoTexto & ", " & vbCrLf & _
                    "      CODUSUARIO = " & usucodigo & ", CODEMPRESA = " & empCodigo & " , FECGRA = GETDATE() " & vbCrLf & _
                    "   WHERE CODTIPOFLUJODET = " & codigoFlujo & " " & vbCrLf & _
                    "   AND ANIO = " & ANIO & " AND MES = " & MES & "  AND COMPLEMENTO = 0 " & vbCrLf & _
@@ -79,7 +79,7 @@ Partial Public Class TipoFlujoCaja
                    " BEGIN " & vbCrLf & _
                    "  INSERT INTO FLUJODEDATOS(CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, CODUSUARIO, CODEMPRESA, FECGRA, COMPLEMENTO)" & vbCrLf & _
                    "   VALUES(" & codigoFlujo & ", " & ANIO & ", " & vbCrLf & _
-                   "   " & MES & ", " & cturcadimx0 & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
+                   "   " & MES & ", " & montoTexto & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
                    " END "
                     cmdTmp.CommandText = sql
                     cmdTmp.ExecuteNonQuery()
@@ -123,9 +123,9 @@ Partial Public Class TipoFlujoCaja
                 End If
                 ANIO = dt.Rows(i).Item("ANIO")
                 MES = dt.Rows(i).Item("MES")
-                Dim cturcadimx0 As String = monto
-                cturcadimx0 = cturcadimx0.Replace(".", "")
-                cturcadimx0 = cturcadimx0.Replace(",", ".")
+                Dim montoTexto As String = monto
+                montoTexto = montoTexto.Replace(".", "")
+                montoTexto = montoTexto.Replace(",", ".")
 
                 If ANIO > 0 And MES > 0 And monto > 0 Then
                     sql = ""
@@ -134,7 +134,7 @@ Partial Public Class TipoFlujoCaja
                    " ANIO = " & ANIO & " AND MES = " & MES & " AND COMPLEMENTO = 0) " & vbCrLf & _
                    " BEGIN " & vbCrLf & _
                    "   UPDATE FLUJODEDATOS SET " & vbCrLf & _
-                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & cturcadimx0 & ", " & vbCrLf & _
+                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & montoTexto & ", " & vbCrLf & _
                    "      CODUSUARIO = " & usucodigo & ", CODEMPRESA = " & empCodigo & " , FECGRA = GETDATE() " & vbCrLf & _
                    "   WHERE CODTIPOFLUJODET = " & codigoFlujo & " " & vbCrLf & _
                    "   AND ANIO = " & ANIO & " AND MES = " & MES & "  AND COMPLEMENTO = 0  " & vbCrLf & _
@@ -143,7 +143,7 @@ Partial Public Class TipoFlujoCaja
                    " BEGIN " & vbCrLf & _
                    "  INSERT INTO FLUJODEDATOS(CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, CODUSUARIO, CODEMPRESA, FECGRA, COMPLEMENTO)" & vbCrLf & _
                    "   VALUES(" & codigoFlujo & ", " & ANIO & ", " & vbCrLf & _
-                   "   " & MES & ", " & cturcadimx0 & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
+                   "   " & MES & ", " & montoTexto & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
                    " END "
                     cmdTmp.CommandText = sql
                     cmdTmp.ExecuteNonQuery()
@@ -186,9 +186,9 @@ Partial Public Class TipoFlujoCaja
                 End If
                 ANIO = dt.Rows(i).Item("ANIO")
                 MES = dt.Rows(i).Item("MES")
-                Dim cturcadimx0 As String = monto
-                cturcadimx0 = cturcadimx0.Replace(".", "")
-                cturcadimx0 = cturcadimx0.Replace(",", ".")
+                Dim montoTexto As String = monto
+                montoTexto = montoTexto.Replace(".", "")
+                montoTexto = montoTexto.Replace(",", ".")
                 If ANIO > 0 And MES > 0 And monto > 0 Then
                     sql = ""
                     sql = " IF EXISTS (SELECT CODTIPOFLUJODET FROM FLUJODEDATOS " & vbCrLf & _
@@ -196,7 +196,7 @@ Partial Public Class TipoFlujoCaja
                    " ANIO = " & ANIO & " AND MES = " & MES & " AND COMPLEMENTO = 0) " & vbCrLf & _
                    " BEGIN " & vbCrLf & _
                    "   UPDATE FLUJODEDATOS SET " & vbCrLf & _
-                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & cturcadimx0 & ", " & vbCrLf & _
+                   "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & montoTexto & ", " & vbCrLf & _
                    "      CODUSUARIO = " & usucodigo & ", CODEMPRESA = " & empCodigo & " , FECGRA = GETDATE() " & vbCrLf & _
                    "   WHERE CODTIPOFLUJODET = " & codigoFlujo & " " & vbCrLf & _
                    "   AND ANIO = " & ANIO & " AND MES = " & MES & "  AND COMPLEMENTO = 0 " & vbCrLf & _
@@ -205,7 +205,7 @@ Partial Public Class TipoFlujoCaja
                    " BEGIN " & vbCrLf & _
                    "  INSERT INTO FLUJODEDATOS(CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, CODUSUARIO, CODEMPRESA, FECGRA, COMPLEMENTO)" & vbCrLf & _
                    "   VALUES(" & codigoFlujo & ", " & ANIO & ", " & vbCrLf & _
-                   "   " & MES & ", " & cturcadimx0 & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
+                   "   " & MES & ", " & montoTexto & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
                    " END "
                     cmdTmp.CommandText = sql
                     cmdTmp.ExecuteNonQuery()
@@ -241,9 +241,9 @@ Partial Public Class TipoFlujoCaja
                 ANIO = dt.Rows(i).Item("ANIO")
                 MES = dt.Rows(i).Item("MES")
             Next
-            Dim cturcadimx As String = montototaladquisicion
-            cturcadimx = cturcadimx.Replace(".", "")
-            cturcadimx = cturcadimx.Replace(",", ".")
+            Dim adquisicionTexto As String = montototaladquisicion
+            adquisicionTexto = adquisicionTexto.Replace(".", "")
+            adquisicionTexto = adquisicionTexto.Replace(",", ".")
             codigoFlujo = sentFuncion.Descripcion_Tabla("CODTIPOFLUJODET", "TIPOFLUJODET", "DESTIPOFLUJODET LIKE 'INVERSION EN ACTIVOS FIJOS%' AND 'COMPRA DE ACTIVO FIJO%'", "COMPRA DE ACTIVO FIJO%", empCodigo)
             If ANIO > 0 And MES > 0 And montototaladquisicion > 0 Then
                 sql = ""
@@ -252,7 +252,7 @@ Partial Public Class TipoFlujoCaja
                " ANIO = " & ANIO & " AND MES = " & MES & " AND COMPLEMENTO = 0) " & vbCrLf & _
                " BEGIN " & vbCrLf & _
                "   UPDATE FLUJODEDATOS SET " & vbCrLf & _
-               "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & cturcadimx & ", " & vbCrLf & _
+               "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO + " & adquisicionTexto & ", " & vbCrLf & _
                "      CODUSUARIO = " & usucodigo & ", CODEMPRESA = " & empCodigo & " , FECGRA = GETDATE() " & vbCrLf & _
                "   WHERE CODTIPOFLUJODET = " & codigoFlujo & " " & vbCrLf & _
                "   AND ANIO = " & ANIO & " AND MES = " & MES & "  AND COMPLEMENTO = 0  " & vbCrLf & _
@@ -261,7 +261,7 @@ Partial Public Class TipoFlujoCaja
                " BEGIN " & vbCrLf & _
                "  INSERT INTO FLUJODEDATOS(CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, CODUSUARIO, CODEMPRESA, FECGRA, COMPLEMENTO)" & vbCrLf & _
                "   VALUES(" & codigoFlujo & ", " & ANIO & ", " & vbCrLf & _
-               "   " & MES & ", " & cturcadimx & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
+               "   " & MES & ", " & adquisicionTexto & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
                " END "
                 cmdTmp.CommandText = sql
                 cmdTmp.ExecuteNonQuery()
@@ -301,9 +301,9 @@ Partial Public Class TipoFlujoCaja
                 ANIO = dt.Rows(fila).Item("ANIO")
                 MES = dt.Rows(fila).Item("MES")
             Next
-            Dim cturcadimx1 As String = totAnticipoCompras
-            cturcadimx1 = cturcadimx1.Replace(".", "")
-            cturcadimx1 = cturcadimx1.Replace(",", ".")
+            Dim anticipoTexto As String = totAnticipoCompras
+            anticipoTexto = anticipoTexto.Replace(".", "")
+            anticipoTexto = anticipoTexto.Replace(",", ".")
             codigoFlujo = sentFuncion.Descripcion_Tabla("CODTIPOFLUJODET", "TIPOFLUJODET", "DESTIPOFLUJODET", "ANTICIPO A PROVEEDORES", empCodigo)
             If ANIO > 0 And MES > 0 And totAnticipoCompras > 0 Then
                 sql = ""
@@ -312,7 +312,7 @@ Partial Public Class TipoFlujoCaja
                " ANIO = " & ANIO & " AND MES = " & MES & " AND COMPLEMENTO = 0) " & vbCrLf & _
                " BEGIN " & vbCrLf & _
                "   UPDATE FLUJODEDATOS SET " & vbCrLf & _
-               "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO +  " & cturcadimx1 & ", " & vbCrLf & _
+               "      ANIO =  " & ANIO & ", MES = " & MES & ", TOTALCALCULADO =  TOTALCALCULADO +  " & anticipoTexto & ", " & vbCrLf & _
                "      CODUSUARIO = " & usucodigo & ", CODEMPRESA = " & empCodigo & " , FECGRA = GETDATE() " & vbCrLf & _
                "   WHERE CODTIPOFLUJODET = " & codigoFlujo & " " & vbCrLf & _
                "   AND ANIO = " & ANIO & " AND MES = " & MES & "  AND COMPLEMENTO = 0 " & vbCrLf & _
@@ -321,7 +321,7 @@ Partial Public Class TipoFlujoCaja
                " BEGIN " & vbCrLf & _
                "  INSERT INTO FLUJODEDATOS(CODTIPOFLUJODET, ANIO, MES, TOTALCALCULADO, CODUSUARIO, CODEMPRESA, FECGRA, COMPLEMENTO)" & vbCrLf & _
                "   VALUES(" & codigoFlujo & ", " & ANIO & ", " & vbCrLf & _
-               "   " & MES & ", " & cturcadimx1 & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
+               "   " & MES & ", " & anticipoTexto & ", " & usucodigo & ", " & empCodigo & ", GETDATE(), 0) " & vbCrLf & _
                " END "
                 cmdTmp.CommandText = sql
                 cmdTmp.ExecuteNonQuery()
