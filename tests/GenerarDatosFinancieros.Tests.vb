@@ -88,6 +88,18 @@ Public Class GenerarDatosFinancierosTests
         Assert.Equal(" -OK", g.ComprasStock(e, 1, CStr(e), 0, Marzo))
         Assert.Equal("11 0 2200; 21 200 0; 51 2000 0; 21 200 0; 31 0 2200; 51 2000 0", Asiento(e))
         Assert.Equal($"{e * 10 + 1} {e * 10 + 2}", Movi(e, "CODCOMPRA"))
+
+        ' Credit purchases from two suppliers in one run: each is owed on its own account.
+        Const e2 = 2813
+        Base(e2)
+        Fila("PROVEEDOR", "CODPROVEEDOR, NUMPROVEEDOR, APELLIDO, NOMBRE, CODPLANCUENTA, CODEMPRESA", e2 * 10, "P2", "ROJAS", "EVA", 32, e2)
+        For Each p In {e2, e2 * 10}
+            Fila("COMPRAS", "CODCOMPRA, NUMCOMPRA, FECHACOMPRA, CODPROVEEDOR, MODALIDADPAGO, CODMONEDA, COTIZACION1, COTIZACION2, CODSUCURSAL, CODCOMPROBANTE, IMPORTACION, TOTALIVA, BASEIMPONIBLE, TOTALCOMPRA, CODEMPRESA",
+                 p + 1, CStr(p), Dia, p, 1, e2, 1, 1, e2, e2, 0, 200, 2000, 2200, e2)
+            Fila("COMPRASDETALLE", "CODCOMPRA, CODPRODUCTO, COSTOBRUTO, CANTIDADCOMPRA, IVA, FACTORPROMEDIO", p + 1, e2, 1100, 2, 10, 0)
+        Next
+        Assert.Equal(" -OK", g.ComprasStock(e2, 1, CStr(e2), 0, Marzo))
+        Assert.Equal("21 200 0; 31 0 2200; 51 2000 0; 21 200 0; 32 0 2200; 51 2000 0", Asiento(e2))
     End Sub
 
     <Fact>
@@ -106,6 +118,14 @@ Public Class GenerarDatosFinancierosTests
         Assert.Equal(" -OK.", g.DevolucionesDeVentas(e, 1, 0, e, Marzo))
         Assert.Equal("22 0 200; 31 2200 0; 51 0 2000; 13 0 2200; 21 200 0; 41 2000 0; 51 1400 0; 61 0 1400", Asiento(e))
         Assert.Equal($"{e} {e}", Movi(e, "CODDEVOLUCION"))
+
+        ' Returns on two days in one run: each is linked once to its sales posting and once to its cost posting.
+        For d = 1 To 2
+            Fila("DEVOLUCION", "CODDEVOLUCION, NUMDEVOLUCION, CODSUCURSAL, FECHADEVOLUCION, CODCLIENTE, CODCOMPROBANTE, CODEMPRESA, COTIZACION1", e * 10 + d, CStr(d + 1), e, Dia.AddDays(d), e, e, e, 1)
+            Fila("DEVOLUCIONDETALLE", "CODDEVOLUCION, CODPRODUCTO, PRECIOBRUTO, CANTIDADDEVUELTA, [DESC], IVA, COSTOPROMEDIO", e * 10 + d, e, 1100, 1, 0, 10, 700)
+        Next
+        Assert.Equal(" -OK.", g.DevolucionesDeVentas(e, 1, 0, e, Marzo))
+        Assert.Equal($"{e} {e} {e * 10 + 1} {e * 10 + 1} {e * 10 + 2} {e * 10 + 2}", Movi(e, "CODDEVOLUCION"))
     End Sub
 
     <Fact>
@@ -148,6 +168,14 @@ Public Class GenerarDatosFinancierosTests
         Assert.Equal("51 0 300; 51 200 0; 61 0 200; 71 300 0", Asiento(e))
         Assert.Equal("31/03", Fechas(e))
         Assert.Equal($"{e * 10 + 1} {e * 10 + 2}", Movi(e, "CODAJUSTE"))
+
+        ' A count of December 2023 in a run from December to March: posted on its own month and year.
+        Fila("AJUSTE", "CODAJUSTE, CODSUCURSAL, FECHAAJUSTE, CODCOMPROBANTE, CODCONCEPTO, TIPOAJUSTE, ESTADO, COTIZACION1, CODEMPRESA",
+             e * 10 + 3, e, New Date(2023, 12, 15), e, e, 1, 1, 1, e)
+        Fila("AJUSTEDETALLE", "CODAJUSTE, CODPRODUCTO, CANTIDADAJUSTE, COSTOPROMEDIO", e * 10 + 3, e, 1, 100)
+        Assert.Equal(" -OK.", g.Ajustes(e, 1, 0, e, " AND FECHA BETWEEN '01/12/2023' AND '31/03/2024'", Hasta))
+        Assert.Equal("51 0 300; 51 200 0; 61 0 200; 71 300 0; 51 100 0; 61 0 100", Asiento(e))
+        Assert.Equal($"{e * 10 + 1} {e * 10 + 2} {e * 10 + 3}", Movi(e, "CODAJUSTE"))
     End Sub
 
     <Fact>

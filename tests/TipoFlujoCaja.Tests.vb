@@ -108,7 +108,7 @@ Public Class TipoFlujoCajaTests
 
         Assert.True(tipo.ActualizarEntradasExepcionales(Mes(5, 2043), Emp, 1, c(0), "5", "2043"))
 
-        Assert.Equal("1=180 2=1000 3=3000 4=10500", Totales(c, 2043, 5))
+        Assert.Equal("1=180 2=1000 3=3800 4=10500", Totales(c, 2043, 5))
     End Sub
 
     ' Cheques paid to suppliers go to the supplier's line (summed per line), other debits to their
@@ -133,6 +133,17 @@ Public Class TipoFlujoCajaTests
         Assert.True(tipo.ActualizarSalidasNormalesUltimo(Mes(7, 2044), Emp, 1, c(0), "7", "2044"))
 
         Assert.Equal("1=1500 2=500 3=400", Totales(c, 2044, 7))
+
+        ' A payment with cents keeps them; one for goods of a short fixed-asset account (1220001) stays out.
+        Sql("INSERT INTO ORDENPAGO (NROORDEN, CODEMPRESA, CODPROVEEDOR, CODCOMPRA) VALUES (29405, @P0, 29401, 29404)", Emp)
+        Sql("INSERT INTO COMPRASDETALLE (CODCOMPRA, CODPRODUCTO) VALUES (29404, 29404)")
+        Sql("INSERT INTO PRODUCTOS (CODPRODUCTO, CUENTAMERCADERIA) VALUES (29404, 29404)")
+        Sql("INSERT INTO PLANCUENTAS (CODPLANCUENTA, NUMPLANCUENTAANT, SUBCUENTA) VALUES (29404, 1220001, NULL)")
+        Sql("INSERT INTO DEBITOS (CODDEBITO, NUMBOLETA, CODEMPRESA, CODTIPODEBITO, FECHA, IMPORTE, COTIZACION1, ANULADO) VALUES " &
+            "(29408, 29408, @P0, 29402, '20440803', 100.25, 1, 0), (29409, 29409, @P0, 29402, '20440804', 700, 1, 0)", Emp)
+        Sql("INSERT INTO ORDENPAGOCHEQUE (CODDEBITO, NROORDEN, CODEMPRESA) VALUES (29408, 29402, @P0), (29409, 29405, @P0)", Emp)
+        Assert.True(tipo.ActualizarSalidasNormalesUltimo(Mes(8, 2044), Emp, 1, c(0), "8", "2044"))
+        Assert.Equal("1=100.25", Totales(c, 2044, 8))
     End Sub
 
     ' As the normal outflows, plus payments of goods whose debit type has no line (by the cheque's
@@ -163,6 +174,15 @@ Public Class TipoFlujoCajaTests
         Assert.True(tipo.ActualizarGastosOperativos(Mes(8, 2045), Emp, 1, c(0), "8", "2045"))
 
         Assert.Equal("1=800 2=150 3=140 4=105", Totales(c, 2045, 8))
+
+        ' A supplier's cheque and another debit on the same line and month add up.
+        Sql("INSERT INTO PROVEEDOR (CODPROVEEDOR, CODTIPOFLUJODET) VALUES (29503, @P0)", c(2))
+        Sql("INSERT INTO ORDENPAGO (NROORDEN, CODEMPRESA, CODPROVEEDOR, CODCOMPRA) VALUES (29503, @P0, 29503, NULL)", Emp)
+        Sql("INSERT INTO DEBITOS (CODDEBITO, NUMBOLETA, CODEMPRESA, CODTIPODEBITO, FECHA, IMPORTE, COTIZACION1, ANULADO) VALUES " &
+            "(29505, 29505, @P0, 29502, '20450901', 30, 1, 0), (29506, 29506, @P0, 29501, '20450902', 100, 1, 0)", Emp)
+        Sql("INSERT INTO ORDENPAGOCHEQUE (CODDEBITO, NROORDEN, CODEMPRESA, IMPORTE, COTIZACION1) VALUES (29505, 29503, @P0, 30, 1)", Emp)
+        Assert.True(tipo.ActualizarGastosOperativos(Mes(9, 2045), Emp, 1, c(0), "9", "2045"))
+        Assert.Equal("2=130", Totales(c, 2045, 9))
     End Sub
 
     ' Supplier cheques (added up), other debits by type, debits by the goods' account, purchases of

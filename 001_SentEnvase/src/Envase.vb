@@ -32,7 +32,7 @@ Public Class Envase
             sql = ""
             ' The new CODENVASE is one more than the highest in the whole table, not per company:
             ' with 41 as the highest it is 42, and an empty table gives 1.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODENVASE), 0) + 1 FROM ENVASE) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODENVASE), 0) + 1 FROM ENVASE WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO ENVASE(CODENVASE, NUMENVASE, DESENVASE, CODUSUARIO, CODEMPRESA, FECGRA, PESO, CONTROLARPESO, CONTROLARSTOCK) VALUES(@CODIGO, @NUMENVASE, " & _
                   "@DESENVASE, " & codUsuario & ", " & codEmpresa & ", GETDATE(), @PESO, " & controlarPeso & ", " & controlarStock & ")"
 
@@ -141,7 +141,7 @@ Public Class Envase
     End Function
     Public Function DsRecorrerCodigo(ByVal codigo As Int64) As DataTable
         ' The same DataTable instance is cleared and returned on every call, so earlier references
-        ' see the new rows. On an error it comes back empty.
+        ' see the new rows. Errors are passed on to the caller.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -154,6 +154,7 @@ Public Class Envase
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -172,6 +173,7 @@ Public Class Envase
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

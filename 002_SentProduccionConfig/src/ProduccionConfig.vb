@@ -11,7 +11,6 @@ Public Class ProduccionConfig
 
     Dim ser As New BD.ABD
 
-    Dim sentFuncion As New Funcion.Funcion
     Dim sentAuditoria As New SentAuditoria.Auditoria
 
     Dim cmd As New SqlCommand
@@ -32,9 +31,10 @@ Public Class ProduccionConfig
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarProduccionConfig")
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
-        ' The new key is one more than what Maximo returns: 41 gives 42.
-        Dim codConfig As Long = sentFuncion.Maximo("CODCONFIGURACION", "PRODUCCIONCONFIG") + 1
         Try
+            ' The new key is one more than the highest, read with an update lock: 41 gives 42.
+            cmd.CommandText = "SELECT ISNULL(MAX(CODCONFIGURACION),0) FROM PRODUCCIONCONFIG WITH (UPDLOCK, HOLDLOCK)"
+            Dim codConfig As Long = CLng(cmd.ExecuteScalar()) + 1
             sql = ""
             sql = "INSERT INTO PRODUCCIONCONFIG(CODCONFIGURACION, CODUSUARIO, CODEMPRESA, CODPOLLITO, CODPOLLO, CODSUBPRODUCTO, FECGRA) " & _
                    "VALUES (" & codConfig & ", " & codUsuario & ", " & codEmpresa & ", " & codPollito & ", " & codPollo & ",  " & codSubProducto & ",  GETDATE())"
@@ -138,10 +138,11 @@ Public Class ProduccionConfig
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed here, so the caller gets whatever rows were loaded, possibly
-            ' none.
+            ' Errors are shown in a message box, and the caller gets whatever rows were loaded,
+            ' possibly none.
             da.Fill(dtCodigo)
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -106,7 +106,7 @@ Public Class Producto
 
         Try
             Me.sql = ""
-            Me.sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCTO), 0) + 1 FROM PRODUCTOS) " & _
+            Me.sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCTO), 0) + 1 FROM PRODUCTOS WITH (UPDLOCK, HOLDLOCK)) " & _
                                 "INSERT INTO PRODUCTOS(CODPRODUCTO, CODRUBRO, CODFAMILIA, CODLINEA, NUMCOLOR, COL_CODEMPRESA, NUMTALLE, TAL_CODEMPRESA, " & _
                                                    "CODIVA, CODMEDIDA, CODMONEDA, CODESTADOPRODUCTO, CUENTAMERCADERIA, CUENTAVENTA, CUENTACOSTO, " & _
                                                    "CODDESCUENTO, CODUSUARIO, CODEMPRESA, DESPRODUCTO, CODIGOBARRA, COSTOANTERIOR, STOCKMINIMO, " & _
@@ -449,6 +449,7 @@ Public Class Producto
             Me.da = New SqlDataAdapter(cmd)
             da.Fill(Me.dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             Me.ser.Cerrar(Me.sqlc)
@@ -940,6 +941,7 @@ Public Class Producto
             Me.da = New SqlDataAdapter(cmd)
             Me.da.Fill(Me.dt)
         Catch ex As Exception
+            Throw
 
         Finally
             Me.ser.Cerrar(Me.sqlc)

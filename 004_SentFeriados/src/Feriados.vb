@@ -35,7 +35,7 @@ Public Class Feriados
             sql = ""
             ' The new code is the table-wide MAX(CODFERIADO) plus one (1 when the table is empty),
             ' worked out in the same batch as the insert.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFERIADO), 0) + 1 FROM FERIADOSCUENTACORRIENTE) INSERT INTO FERIADOSCUENTACORRIENTE(CODFERIADO, FECHA, FECGRA,CODUSUARIO,CODEMPRESA,DESFERIADO) VALUES(@CODIGO, @FECHA, GETDATE(), " & CStr(codUsuario) & ", " & CStr(codEmpresa) & ", @MOTIVO)"
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFERIADO), 0) + 1 FROM FERIADOSCUENTACORRIENTE WITH (UPDLOCK, HOLDLOCK)) INSERT INTO FERIADOSCUENTACORRIENTE(CODFERIADO, FECHA, FECGRA,CODUSUARIO,CODEMPRESA,DESFERIADO) VALUES(@CODIGO, @FECHA, GETDATE(), " & CStr(codUsuario) & ", " & CStr(codEmpresa) & ", @MOTIVO)"
             cmd.CommandText = sql
             ' The shared command may still hold parameters from an earlier call.
             cmd.Parameters.Clear()
@@ -135,8 +135,8 @@ Public Class Feriados
     End Function
 
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
-        ' The same table instance comes back on every call, so earlier results are overwritten,
-        ' and on a failed query it comes back empty.
+        ' The same table instance comes back on every call, so earlier results are overwritten.
+        ' Errors are passed on to the caller.
         dtCodigo.Rows.Clear()
 
         ser.Abrir(sqlc)
@@ -150,6 +150,7 @@ Public Class Feriados
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -169,6 +170,7 @@ Public Class Feriados
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

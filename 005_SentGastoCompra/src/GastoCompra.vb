@@ -29,7 +29,7 @@ Public Class GastoCompra
             ' The new CODGASTO is MAX+1 over the whole table, not per company, and is computed in
             ' the same batch as the insert. An empty table gives 1; a highest key of 41 gives 42.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODGASTO), 0) + 1 FROM GASTOCOMPRA) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODGASTO), 0) + 1 FROM GASTOCOMPRA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO GASTOCOMPRA(" & _
                                                     "CODGASTO, " & _
                                                     "NUMGASTO, " & _
@@ -153,9 +153,10 @@ Public Class GastoCompra
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, so a failed query returns an empty table.
+            ' Errors are passed on to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -176,6 +177,7 @@ Public Class GastoCompra
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

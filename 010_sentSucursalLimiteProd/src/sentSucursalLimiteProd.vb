@@ -112,7 +112,7 @@ Public Class sentSucursalLimiteProd
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
-            auditoria.InsertarTabla("Limite de Producto por Surcursal", "Sucursal =  " & dessucursal & " Producto = " & desproducto & " ", "Cantidad Maxima = " & cantidadmaxima & " ", 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Limite de Producto por Sucursal", "Sucursal =  " & dessucursal & " Producto = " & desproducto & " ", "Cantidad Maxima = " & cantidadmaxima & " ", 0, 0, 1, codUsuario, codEmpresa, cmd)
 
             myTrans.Commit()
             Return True
@@ -141,10 +141,11 @@ Public Class sentSucursalLimiteProd
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlClient.SqlDataAdapter(cmd)
-            ' A failed query is not reported. The caller gets whatever rows were filled, usually
-            ' none.
+            ' A failed query is shown in a message box. The caller gets whatever rows were filled,
+            ' usually none.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -172,6 +173,7 @@ Public Class sentSucursalLimiteProd
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)

@@ -42,7 +42,8 @@ Public Class Paganzas
         cmd.Connection = cnn
         cmd.Transaction = myTrans
 
-        Dim CodPaganzas As Long = sentfuncion.Maximo("CODPAGANZAS", "PAGANZAS") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODPAGANZAS),0) FROM PAGANZAS WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodPaganzas As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodPaganzas = 0 Then
             CodPaganzas = 1
         End If
@@ -210,7 +211,7 @@ Public Class Paganzas
 
                                     Dim afectada As Long
                                     sql = ""
-                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA "
+                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK) "
                                     cmd.CommandText = sql
                                     dr = cmd.ExecuteReader
                                     Try
@@ -386,7 +387,8 @@ Public Class Paganzas
         myTrans = cnn.BeginTransaction(System.Data.IsolationLevel.ReadUncommitted, "GeneraCobro")
         cmd.Connection = cnn
         cmd.Transaction = myTrans
-        Dim CodAplicacion As Long = sentfuncion.Maximo("CODAPLICACION", "APLICACIONRECIBOPAGO") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODAPLICACION),0) FROM APLICACIONRECIBOPAGO WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodAplicacion As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodAplicacion = 0 Then
             CodAplicacion = 1
         End If
@@ -509,7 +511,7 @@ Public Class Paganzas
 
                                     sql = ""
                                     Dim afectada As Long
-                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA"
+                                    sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK)"
                                     cmd.CommandText = sql
                                     dr = cmd.ExecuteReader
                                     Try
@@ -804,7 +806,7 @@ Public Class Paganzas
             " FROM PAGANZAS CO  " & _
             " WHERE CO.CODPAGANZAS =  " & CODPAGANZAS & "  AND CO.CODEMPRESA = @EMPRE  "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
 
     End Function
@@ -834,7 +836,7 @@ Public Class Paganzas
             " WHERE FA.CODPAGANZAS  = @CODPAGANZAS    " & _
             " GROUP BY CODPAGANZAS, CODCOMPRA, NUMEROCUOTA "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
     End Function
 
@@ -952,7 +954,7 @@ Public Class Paganzas
             " AND C.CODMONEDA = " & MonedaRecibo & " " & _
             " AND C.CODPROVEEDOR = @CODPROVEEDOR AND C.CODEMPRESA = @EMPRE  ORDER BY FECHA "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
     End Function
 
@@ -985,7 +987,7 @@ Public Class Paganzas
              " AND FA.CODEMPRESA = @EMPRE" & _
              " GROUP BY AP.CODAPLICACION, FA.CODCOMPRA, FA.NUMEROCUOTA "
         cmd = New SqlClient.SqlCommand(sql, cnn)
-        dr = cmd.ExecuteReader
+        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return dr
     End Function
 
@@ -999,7 +1001,8 @@ Public Class Paganzas
         cmd.Connection = cnn
         cmd.Transaction = myTrans
 
-        Dim CodPaganzas As Long = sentfuncion.Maximo("CODPAGANZAS", "PAGANZAS") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODPAGANZAS),0) FROM PAGANZAS WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodPaganzas As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodPaganzas = 0 Then
             CodPaganzas = 1
         End If
@@ -1150,7 +1153,7 @@ Public Class Paganzas
 
                                 Dim afectada As Long
                                 sql = ""
-                                sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA "
+                                sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK) "
                                 cmd.CommandText = sql
                                 dr = cmd.ExecuteReader
                                 Try
@@ -1257,7 +1260,8 @@ Public Class Paganzas
         myTrans = cnn.BeginTransaction(System.Data.IsolationLevel.ReadUncommitted, "GeneraCobro")
         cmd.Connection = cnn
         cmd.Transaction = myTrans
-        Dim CodAplicacion As Long = sentfuncion.Maximo("CODAPLICACION", "APLICACIONRECIBOPAGO") + 1
+        cmd.CommandText = "SELECT ISNULL(MAX(CODAPLICACION),0) FROM APLICACIONRECIBOPAGO WITH (UPDLOCK, HOLDLOCK)"
+        Dim CodAplicacion As Long = CLng(cmd.ExecuteScalar()) + 1
         If CodAplicacion = 0 Then
             CodAplicacion = 1
         End If
@@ -1445,7 +1449,7 @@ Public Class Paganzas
 
                             sql = ""
                             Dim afectada As Long
-                            sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA"
+                            sql = "SELECT MAX(CODPAGOAFECTADA)AS MAXAFECTADA FROM FACTURAPAGOAFECTADA WITH (UPDLOCK, HOLDLOCK)"
                             cmd.CommandText = sql
                             dr = cmd.ExecuteReader
                             Try
@@ -1582,6 +1586,7 @@ Public Class Paganzas
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtFacAfectadas)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(cnn)
         End Try
@@ -1609,6 +1614,7 @@ Public Class Paganzas
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtCuotas)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(cnn)
         End Try
@@ -1647,6 +1653,7 @@ Public Class Paganzas
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDatosFacturas)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(cnn)
         End Try
@@ -1673,9 +1680,10 @@ Public Class Paganzas
              "AND FP.SALDOCUOTA <> 0 AND FP.CODCOMPRA = @CODCOMPRA AND C.CODEMPRESA = @EMPRE ORDER BY FECHA"
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            dr = Nothing
         End Try
         Return dr
     End Function

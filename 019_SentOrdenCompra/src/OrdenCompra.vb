@@ -70,10 +70,10 @@ Public Class OrdenCompra
             ' comprobante type and IP.
             sql = "DECLARE @EXISTE INTEGER, @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, " & _
                   "@CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODORDENCOMPRA), 0) + 1 FROM ORDENCOMPRA) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODORDENCOMPRA), 0) + 1 FROM ORDENCOMPRA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "SET  @CONDICION = 10 " & _
-                  "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO " & _
-                  "FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & ") " & _
+                  "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO " & _
+                  "FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & _
                   "WHILE @CONDICION = 10 " & _
                   "	BEGIN " & _
                   "		SELECT @EXISTE=ISNULL(MAX(CODORDENCOMPRA),0) FROM ORDENCOMPRA " & _
@@ -361,6 +361,7 @@ Public Class OrdenCompra
             da.Fill(dtCodigo)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -394,10 +395,11 @@ Public Class OrdenCompra
             cmd.CommandText = sql
             cmd.Connection = sqlc
             da = New SqlClient.SqlDataAdapter(cmd)
-            ' Errors are not raised to the caller. The table was cleared first, so a failed query
-            ' leaves it empty.
+            ' Errors are shown in a message box, not raised to the caller. The table was cleared
+            ' first, so a failed query leaves it empty.
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -424,6 +426,7 @@ Public Class OrdenCompra
             da.Fill(dtDetalle)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -449,6 +452,7 @@ Public Class OrdenCompra
             da.Fill(dtProducto)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)

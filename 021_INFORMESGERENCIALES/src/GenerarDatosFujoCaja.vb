@@ -136,6 +136,7 @@ Public Class GenerarDatosFujoCaja
                 While sqlDatareader.Read
                     TextBox1.Text = TextBox1.Text & sqlDatareader.Item("Descripcion") & vbNewLine
                 End While
+                sqlDatareader.Close()
                 If funcionFlujo.ActualizarEntradasExepcionales(condiciones, EmpCodigo, UsuCodigo, iTipoEntradaExepcional, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
                     Me.Enabled = True
@@ -175,6 +176,7 @@ Public Class GenerarDatosFujoCaja
                 While SqlDatareader2.Read
                     TextBox1.Text = TextBox1.Text & SqlDatareader2.Item("Descripcion") & vbNewLine
                 End While
+                SqlDatareader2.Close()
                 If funcionFlujo.ActualizarSalidasNormalesUltimo(condiciones, EmpCodigo, UsuCodigo, iTipoSalidaNormal, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
                     Me.Enabled = True
@@ -212,6 +214,7 @@ Public Class GenerarDatosFujoCaja
                 While SqlDatareader4.Read
                     TextBox1.Text = TextBox1.Text & SqlDatareader4.Item("Descripcion") & vbNewLine
                 End While
+                SqlDatareader4.Close()
 
                 If funcionFlujo.ActualizarGastosOperativos(condiciones, EmpCodigo, UsuCodigo, iTipoGastoOperativo, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
@@ -250,6 +253,7 @@ Public Class GenerarDatosFujoCaja
                 While SqlDatareader3.Read
                     TextBox1.Text = TextBox1.Text & SqlDatareader3.Item("Descripcion") & vbNewLine
                 End While
+                SqlDatareader3.Close()
 
                 If funcionFlujo.ActualizarSalidasExepcionales(condiciones, EmpCodigo, UsuCodigo, iTipoSalidaExepcional, Val(Me.TextBox2.Text), Val(Me.TextBox3.Text)) = False Then
                     MsgBox("El Proceso no puede continuar", vbInformation, "ElriVo")
@@ -295,7 +299,11 @@ Public Class GenerarDatosFujoCaja
         End If
     End Sub
     Private Sub cmdProcesar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdProcesar.Click
-        Procesar()
+        Try
+            Procesar()
+        Finally
+            Me.Enabled = True
+        End Try
     End Sub
     Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
         'Auto scroll
@@ -417,7 +425,7 @@ Public Class GenerarDatosFujoCaja
         If TextBox2.Text <> "" Then
             ' Rewrites the entry as a plain integer, e.g. " 07" becomes "7", so later string
             ' comparisons and the date text use the same form.
-            TextBox2.Text = CInt(TextBox2.Text.Trim)
+            TextBox2.Text = CInt(Val(TextBox2.Text.Trim))
             MostrarMes()
         Else
             ' An empty month also clears the month name.
@@ -428,12 +436,12 @@ Public Class GenerarDatosFujoCaja
         If TextBox2.Text <> "" Then
             ' Accepted months are 1 to 12. Anything else clears the box, and Validaciones then
             ' reports it as empty.
-            If CInt(TextBox2.Text.Trim) > 12 Then
+            If CInt(Val(TextBox2.Text.Trim)) > 12 Then
                 Mensaje("Numero de mes incorrecto. Verifique!", Nothing)
                 TextBox2.Text = ""
                 Exit Sub
             Else
-                If CInt(TextBox2.Text.Trim) = 0 Then
+                If CInt(Val(TextBox2.Text.Trim)) = 0 Then
                     Mensaje("Numero de mes incorrecto. Verifique!", Nothing)
                     TextBox2.Text = ""
                     Exit Sub
@@ -447,17 +455,17 @@ Public Class GenerarDatosFujoCaja
         If TextBox3.Text <> "" Then
             ' Accepted years run from 1990 up to the current year, with 2011 refused. A rejected
             ' year is cleared, which blocks Procesar.
-            If CInt(TextBox3.Text.Trim) < 1990 Then
+            If CInt(Val(TextBox3.Text.Trim)) < 1990 Then
                 Mensaje("Año incorrecto. Verifique!", Nothing)
                 TextBox3.Text = ""
                 Exit Sub
             Else
-                If CInt(TextBox3.Text.Trim) > Now.Year Then
+                If CInt(Val(TextBox3.Text.Trim)) > Now.Year Then
                     Mensaje("Año No valido.", Nothing)
                     TextBox3.Text = ""
                     Exit Sub
                 Else
-                    If CInt(TextBox3.Text.Trim) = 2011 Then
+                    If CInt(Val(TextBox3.Text.Trim)) = 2011 Then
                         Mensaje("Año 2011 no puede ser procesado.Por favor verifique!", Nothing)
                         TextBox3.Text = ""
                         Exit Sub
@@ -481,7 +489,7 @@ Public Class GenerarDatosFujoCaja
             If KeyAscii = 13 Then
                 If TextBox2.Text <> "" Then
                     ' Enter normalizes the number and moves on to the year box.
-                    TextBox2.Text = CInt(TextBox2.Text)
+                    TextBox2.Text = CInt(Val(TextBox2.Text))
                 End If
                 TextBox3.Focus()
             End If
@@ -502,7 +510,7 @@ Public Class GenerarDatosFujoCaja
             If KeyAscii = 13 Then
                 If TextBox3.Text <> "" Then
                     ' Enter normalizes the year and moves focus to the process button.
-                    TextBox3.Text = CInt(TextBox3.Text)
+                    TextBox3.Text = CInt(Val(TextBox3.Text))
                 End If
                 cmdProcesar.Focus()
             End If

@@ -40,7 +40,7 @@ Public Class InfFlujoAsignado
         Refresh()
 
         ' These names are what _Closing writes to the settings file, and Configuraciones reads
-        ' them back with Color.FromName.
+        ' them back with ColorDesdeNombre.
         Color1 = TopLeftColor.Color.Name.ToString()
         Color2 = BottomRightColor.Color.Name.ToString()
     End Sub
@@ -108,10 +108,10 @@ Public Class InfFlujoAsignado
 
                 End If
                 If xNode.Attributes.GetNamedItem("key").Value = Name.ToString & "Color1" Then
-                    Me.TopLeftColor.Color = Color.FromName(xNode.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(xNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If xNode.Attributes.GetNamedItem("key").Value = Name.ToString & "Color2" Then
-                    Me.BottomRightColor.Color = Color.FromName(xNode.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(xNode.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next
@@ -245,7 +245,7 @@ Public Class InfFlujoAsignado
         Limpiar()
     End Sub
     Function Validaciones() As Boolean
-        If Me.TextBox3.Text.Length <> 0 And Me.TextBox4.Text.Length <> 0 Then
+        If Me.TextBox3.Text.Trim.Length <> 0 And Me.TextBox4.Text.Trim.Length <> 0 Then
             ' Codes are compared as text, not as numbers, so "10" sorts before "9". The check runs
             ' only when both ends are filled in.
             If Me.TextBox4.Text < Me.TextBox3.Text Then

@@ -26,7 +26,7 @@ Partial Public Class InfFlujoProyectado
         Me.Refresh()
 
         ' Colour names are kept as text so they can be written to the settings file when the form
-        ' closes and rebuilt with Color.FromName.
+        ' closes and rebuilt with ColorDesdeNombre.
         Color1 = Me.TopLeftColor.Color.Name.ToString
         Color2 = Me.BottomRightColor.Color.Name.ToString
     End Sub
@@ -84,10 +84,10 @@ Partial Public Class InfFlujoProyectado
                     End If
                 End If
                 If (N.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1") Then
-                    TopLeftColor.Color = System.Drawing.Color.FromName(N.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(N.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If (N.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2") Then
-                    BottomRightColor.Color = System.Drawing.Color.FromName(N.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(N.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next N
@@ -322,6 +322,7 @@ Partial Public Class InfFlujoProyectado
         ' Starts a new Excel instance through late binding, so Excel must be installed on the
         ' machine.
         aplicacion = CreateObject("Excel.Application")
+        Try
         hoja = aplicacion.Workbooks.Add()
         hoja_trabajo = hoja.Worksheets.Item(1)
 
@@ -481,20 +482,25 @@ Partial Public Class InfFlujoProyectado
                 hoja_trabajo.Cells(NroFila, 1) = "SALDO DEL MES"
                 hoja_trabajo.Cells(NroFila, 2) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50")
                 hoja_trabajo.Cells(NroFila, 3) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51")
-                hoja_trabajo.Cells(NroFila, 4) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51")
-                hoja_trabajo.Cells(NroFila, 5) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52")
-                hoja_trabajo.Cells(NroFila, 6) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53")
-                hoja_trabajo.Cells(NroFila, 7) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54")
-                hoja_trabajo.Cells(NroFila, 8) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55")
-                hoja_trabajo.Cells(NroFila, 9) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56")
-                hoja_trabajo.Cells(NroFila, 10) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57")
-                hoja_trabajo.Cells(NroFila, 11) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero58")
-                hoja_trabajo.Cells(NroFila, 12) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero58") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero59")
-                hoja_trabajo.Cells(NroFila, 13) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero58") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero59") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero60")
+                hoja_trabajo.Cells(NroFila, 4) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52")
+                hoja_trabajo.Cells(NroFila, 5) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53")
+                hoja_trabajo.Cells(NroFila, 6) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54")
+                hoja_trabajo.Cells(NroFila, 7) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55")
+                hoja_trabajo.Cells(NroFila, 8) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56")
+                hoja_trabajo.Cells(NroFila, 9) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57")
+                hoja_trabajo.Cells(NroFila, 10) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero58")
+                hoja_trabajo.Cells(NroFila, 11) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero58") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero59")
+                hoja_trabajo.Cells(NroFila, 12) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero58") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero59") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero60")
+                hoja_trabajo.Cells(NroFila, 13) = dsEx.Tables("detalle").DefaultView(rIndex)("Numero49") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero50") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero51") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero52") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero53") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero54") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero55") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero56") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero57") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero58") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero59") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero60") + dsEx.Tables("detalle").DefaultView(rIndex)("Numero61")
 
             End If
 
         Next
+        Catch
+            aplicacion.DisplayAlerts = False
+            aplicacion.Quit()
+            Throw
+        End Try
 
         ' Excel is made visible before saving, so the user sees the workbook even if the save that
         ' follows fails.

@@ -18,7 +18,7 @@ Public Class RangoProduccionMatadero
 #Region "Configuraciones de la pantalla"
     ''' <summary>
     ''' The colour names are stored rather than the Color values because Configuraciones restores
-    ''' them with Color.FromName. Refresh repaints the gradient with the new colour.
+    ''' them with ColorDesdeNombre. Refresh repaints the gradient with the new colour.
     ''' </summary>
     Private Sub ColorChanged(ByVal sender As Object, ByVal e As EventArgs) Handles BottomRightColor.ColorChanged, TopLeftColor.ColorChanged
         Refresh()
@@ -93,11 +93,11 @@ Public Class RangoProduccionMatadero
                 End If
 
                 If lee.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor1" Then
-                    TopLeftColor.Color = Color.FromName(lee.Attributes.GetNamedItem("value").Value.ToString)
+                    TopLeftColor.Color = ColorDesdeNombre(lee.Attributes.GetNamedItem("value").Value.ToString)
                 End If
 
                 If lee.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor2" Then
-                    BottomRightColor.Color = Color.FromName(lee.Attributes.GetNamedItem("value").Value.ToString)
+                    BottomRightColor.Color = ColorDesdeNombre(lee.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next
@@ -289,8 +289,8 @@ Public Class RangoProduccionMatadero
 
     Private Sub TextBox4_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox4.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        ' Only digits, Enter and Backspace pass; any other key is swallowed.
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        ' Only digits, '*', Enter and Backspace pass; any other key is swallowed.
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         Else
             If KeyAscii = 13 Then TextBox5.Focus()
@@ -310,7 +310,7 @@ Public Class RangoProduccionMatadero
 
     Private Sub TextBox5_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox5.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         Else
             If KeyAscii = 13 Then TextBox3.Focus()

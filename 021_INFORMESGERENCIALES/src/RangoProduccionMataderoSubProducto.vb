@@ -87,10 +87,10 @@ Public Class RangoProduccionMataderoSubProducto
                     End If
                 End If
                 If reader.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor1" Then
-                    Me.TopLeftColor.Color = Color.FromName(reader.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.TopLeftColor.Color = ColorDesdeNombre(reader.Attributes.GetNamedItem("value").Value.ToString)
                 End If
                 If reader.Attributes.GetNamedItem("key").Value = "ControlCargaOrdenProduccionColor2" Then
-                    Me.BottomRightColor.Color = Color.FromName(reader.Attributes.GetNamedItem("value").Value.ToString)
+                    Me.BottomRightColor.Color = ColorDesdeNombre(reader.Attributes.GetNamedItem("value").Value.ToString)
                 End If
             End If
         Next
@@ -274,8 +274,8 @@ Public Class RangoProduccionMataderoSubProducto
 
     Private Sub TextBox4_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox4.KeyPress
         Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
-        ' Only digits, Enter and Backspace get through for batch numbers.
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        ' Only digits, '*', Enter and Backspace get through for batch numbers.
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         ElseIf KeyAscii = System.Windows.Forms.Keys.Enter Then
             TextBox5.Focus()
@@ -294,7 +294,7 @@ Public Class RangoProduccionMataderoSubProducto
 
     Private Sub TextBox5_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox5.KeyPress
         Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
-        If InStr("0123456789" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
+        If InStr("0123456789*" & vbCr & vbBack, Chr(KeyAscii)) = 0 Then
             KeyAscii = 0
         ElseIf KeyAscii = System.Windows.Forms.Keys.Enter Then
             TextBox3.Focus()

@@ -50,6 +50,7 @@ Public Class Contratos
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -81,7 +82,7 @@ Public Class Contratos
             ' number of any company and moves up until no contract of codEmpresa holds it; @EXISTE
             ' is 0 only when no row matches.
             sql = " DECLARE @CODIGO AS NUMERIC(25), @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, @EXISTE NUMERIC(18) " & _
-                  " SET @CODIGO = (SELECT ISNULL(MAX(CODCONTRATO), 0) + 1 FROM CONTRATOS)" & _
+                  " SET @CODIGO = (SELECT ISNULL(MAX(CODCONTRATO), 0) + 1 FROM CONTRATOS WITH (UPDLOCK, HOLDLOCK))" & _
                   " SET @CONDICION = 10 " & _
                   " SET @NUMORDEN = (SELECT ISNULL(MAX(NUMCONTRATO) + 1,1) AS ULTIMO FROM CONTRATOS) " & _
                   " WHILE @CONDICION = 10 " & _
@@ -279,6 +280,7 @@ Public Class Contratos
             da.Fill(dtDetalle)
 
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -390,6 +392,7 @@ Public Class Contratos
             da.Fill(dtDetalle)
 
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

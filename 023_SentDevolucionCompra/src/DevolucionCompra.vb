@@ -67,7 +67,7 @@ Public Class DevolucionCompra
             ' DETPC row for this terminal IP, company, branch and voucher type gets its ULTIMO set
             ' to the return number.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " &
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODDEVOLUCION), 0) + 1 FROM DEVOLUCIONCOMPRA) " &
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODDEVOLUCION), 0) + 1 FROM DEVOLUCIONCOMPRA WITH (UPDLOCK, HOLDLOCK)) " &
                   "INSERT INTO DEVOLUCIONCOMPRA(" &
                   "CODDEVOLUCION, CODMONEDA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODPROVEEDOR, " &
                   "CODCOMPROBANTE, NUMDEVOLUCION, FECHADEVOLUCION, CODCOMPRA, COTIZACION1, COTIZACION2, " &
@@ -364,6 +364,7 @@ Public Class DevolucionCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -452,6 +453,7 @@ Public Class DevolucionCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -480,7 +482,7 @@ Public Class DevolucionCompra
 
         Catch
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0
@@ -507,7 +509,7 @@ Public Class DevolucionCompra
         Catch ex As Exception
             Return (0)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0

@@ -23,6 +23,7 @@ Public Class FormulaDerivado
     ''' </summary>
     Private dtCodigo As New DataTable("CODIGO")
     Private dtDescripcion As New DataTable("DESCRIPCION")
+    Private dtDetalle As New DataTable("DETALLE")
     Private dtProducto As New DataTable("PRODUCTO")
     Private dr As SqlDataReader
     Private da As SqlDataAdapter
@@ -45,7 +46,7 @@ Public Class FormulaDerivado
             sql = ""
             ' The new key is MAX + 1 inside this transaction, or 1 when the table is empty.
             ' The trailing SELECT hands it back so the detail lines can use it.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONDERIVADOFORMULA) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONDERIVADOFORMULA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO PRODUCCIONDERIVADOFORMULA(CODFORMULA, CODUSUARIO, CODEMPRESA, CODPRODUCTO, FECHAFORMULA, RENDIMIENTO, ESTADO, FECGRA, CODMONEDA, COTIZACION1, COTIZACION2) " & _
                   "VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", " & codProducto & ", @FECHAFORMULA, @RENDIMIENTO, " & estado & ", GETDATE(), " & codMoneda & ", @COTIZACION1, @COTIZACION2)" & _
                   "SELECT @CODIGO AS CODFORMULA"
@@ -206,7 +207,7 @@ Public Class FormulaDerivado
 
     ''' <summary>
     ''' codigo is matched against CODEMPRESA here and not against a formula key. Errors are
-    ''' swallowed, so a failed query returns an empty table.
+    ''' passed on to the caller.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         dtCodigo.Rows.Clear()
@@ -220,6 +221,7 @@ Public Class FormulaDerivado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -249,6 +251,7 @@ Public Class FormulaDerivado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -257,7 +260,7 @@ Public Class FormulaDerivado
     End Function
 
     Public Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDetalle.Rows.Clear()
 
         ser.Abrir(sqlc)
 
@@ -274,13 +277,14 @@ Public Class FormulaDerivado
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
 
-        Return dtDescripcion
+        Return dtDetalle
     End Function
 
     Public Function ProductoDatos(ByVal codigoProducto As Long) As DataTable
@@ -295,6 +299,7 @@ Public Class FormulaDerivado
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)

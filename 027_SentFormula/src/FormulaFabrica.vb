@@ -29,11 +29,11 @@ Public Class FormulaFabrica
     ''' </summary>
     Dim dtCodigo As New DataTable("CODIGO")
     ''' <summary>
-    ''' dtDescripcion is filled by both the header and the ingredient queries. Columns added by one
-    ''' fill stay after Rows.Clear, so a later result can carry the other query's columns with no
-    ''' values.
+    ''' dtDescripcion is filled by the header queries and dtIngredientes by the ingredient queries,
+    ''' so loading a formula's lines keeps the header read before.
     ''' </summary>
     Dim dtDescripcion As New DataTable("DESCRIPCION")
+    Dim dtIngredientes As New DataTable("INGREDIENTES")
     Dim dtProducto As New DataTable("PRODUCTO")
     Dim dr As SqlDataReader
     Dim da As SqlDataAdapter
@@ -60,7 +60,7 @@ Public Class FormulaFabrica
             ' The new code is the highest existing CODFORMULA plus one, or 1 on an empty table.
             ' The batch ends with a SELECT so the code can be read back and used for the lines
             ' below.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULAFABRICA) " & _
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULAFABRICA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO PRODUCCIONFORMULAFABRICA(CODFORMULA, CODUSUARIO, CODEMPRESA, DESFORMULA, FECHAFORMULA, RENDIMIENTO, ESTADO, FECGRA, CODMONEDA, COTIZACION1, COTIZACION2) " & _
                   "VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", @DESFORMULA, @FECHAFORMULA, @RENDIMIENTO, " & estado & ", GETDATE(), " & codMoneda & ", @COTIZACION1, @COTIZACION2)" & _
                   "SELECT @CODIGO AS CODFORMULA"
@@ -319,7 +319,7 @@ Public Class FormulaFabrica
             sql = "DELETE FROM PRODUCCIONFORMULA WHERE CODFORMULA = " & codFormula & " "
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
-            auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Fórmula de Balanceados", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
             myTrans.Commit()
             Return True
         Catch ex As Exception
@@ -359,7 +359,7 @@ Public Class FormulaFabrica
             sql = "DELETE FROM PRODUCCIONFORMULAFABRICA WHERE CODFORMULA = " & codFormula & " "
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
-            auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Fórmula de Balanceados", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
             myTrans.Commit()
             Return True
         Catch ex As Exception
@@ -378,8 +378,8 @@ Public Class FormulaFabrica
     End Function
 
     ''' <summary>
-    ''' Lists the formula codes of one company in ascending order. Errors are swallowed, so on
-    ''' failure the returned table is empty.
+    ''' Lists the formula codes of one company in ascending order. Errors are passed on to
+    ''' the caller.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         dtCodigo.Rows.Clear()
@@ -392,6 +392,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -409,6 +410,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -433,6 +435,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -457,6 +460,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -465,7 +469,7 @@ Public Class FormulaFabrica
     End Function
 
     Public Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtIngredientes.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
         sql = "SELECT PFD.CODLINEA, " & _
@@ -478,16 +482,17 @@ Public Class FormulaFabrica
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtIngredientes)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtIngredientes
     End Function
     Public Function DsRecorrerDetalleFabrica(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtIngredientes.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
         sql = "SELECT PFD.CODLINEA, " & _
@@ -500,13 +505,14 @@ Public Class FormulaFabrica
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtIngredientes)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtIngredientes
     End Function
 
     ''' <summary>
@@ -529,6 +535,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -551,6 +558,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -561,7 +569,7 @@ Public Class FormulaFabrica
 
     ''' <summary>
     ''' Reads the name, currency and the three cost figures of one product. The table is empty if
-    ''' the product is not found or the query fails.
+    ''' the product is not found; query errors are passed on to the caller.
     ''' </summary>
     Public Function ProductoDatos(ByVal codigoProducto As Long) As DataTable
         ser.Abrir(sqlc)
@@ -574,6 +582,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)

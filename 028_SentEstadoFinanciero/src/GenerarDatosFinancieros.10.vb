@@ -57,7 +57,7 @@ Partial Public Class GenerarDatosFinancieros
               " ON MI.CODPRODUCTO = P.CODPRODUCTO WHERE P.CUENTAMERCADERIA IS NULL AND MI.CODPRODUCCION = M.CODPRODUCCION) = 0 " & vbCrLf & _
               " GROUP BY MONTH(M.FECHAPRODUCCION), M.CODSUCURSAL " & vbCrLf & _
               " ORDER BY FECHAPRODUCCION, NUMSUCURSAL " & vbCrLf & _
-              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbCrLf & _
+              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
               " SET @CUENTAPOLLOFAENADO = (SELECT MAX(CUENTAPOLLOFAENADO) FROM CONFIGURACION WHERE CODEMPRESA = @EMPRESA) " & vbCrLf & _
               " SET @CUENTAVENTAPOLLOFAENADO = (SELECT MAX(CUENTAVENTAPOLLOFAENADO) FROM CONFIGURACION WHERE CODEMPRESA = @EMPRESA) " & vbCrLf & _
               " OPEN CURSORPRODUCCION " & vbCrLf & _
@@ -241,6 +241,7 @@ Partial Public Class GenerarDatosFinancieros
               " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -255,7 +256,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 cantidad = dr("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -269,7 +270,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionProduccionMatadero")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionProduccionMatadero")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"

@@ -60,7 +60,7 @@ Partial Public Class GenerarDatosFinancieros
               " ON MI.CODPRODUCTO = P.CODPRODUCTO WHERE P.CUENTAMERCADERIA IS NULL AND MI.CODPRODUCCIONSUB = M.CODPRODUCCIONSUB) = 0" &
               " GROUP BY MONTH(M.FECHAPRODSUB), M.CODSUCURSAL" &
               " ORDER BY FECHAPRODUCCION, NUMSUCURSAL" &
-              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO)" &
+              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK))" &
               " SET @CUENTAGRASERIA = (SELECT MAX(CUENTAMERCADERIA) FROM PRODUCTOS PRO WHERE (SELECT NUMFAMILIA FROM FAMILIA WHERE CODFAMILIA = PRO.CODFAMILIA )= '9' AND  CODEMPRESA = @EMPRESA)" &
               " SET @CUENTAVENTAGRASERIA = (SELECT MAX(CUENTAVENTA) FROM PRODUCTOS PRO WHERE (SELECT NUMFAMILIA FROM FAMILIA WHERE CODFAMILIA = PRO.CODFAMILIA )= '9' AND  CODEMPRESA = @EMPRESA)" &
               " OPEN CURSORPRODUCCION" &
@@ -191,6 +191,7 @@ Partial Public Class GenerarDatosFinancieros
               " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -210,7 +211,7 @@ Partial Public Class GenerarDatosFinancieros
                 contador = dr("CONTADOR")
 
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -226,7 +227,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionProduccionGraseria")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionProduccionGraseria")
             Catch ex2 As SqlException
                 If myTrans.Connection IsNot Nothing Then
                     Return "Ha ocurrido un error!"

@@ -59,14 +59,15 @@ Partial Public Class GenerarDatosFinancieros
               " AND ISNULL((SELECT (M.CODORDENPRODUCCION) FROM MOVIFINANCIEROMOVI M WHERE M.CODORDENPRODUCCION = (OP.CODORDENPRODUCCION)),0) = 0 " & vbCrLf & _
               " AND (SELECT COUNT(MP.CODPRODUCTO) FROM ORDENPRODUCCIONMATERIAPRIMA MP INNER JOIN PRODUCTOS PP ON MP.CODPRODUCTOMATERIAPRIMA = PP.CODPRODUCTO " & vbCrLf & _
               " WHERE PP.CUENTAMERCADERIA IS NULL AND MP.CODORDENPRODUCCION = OP.CODORDENPRODUCCION) = 0 " & vbCrLf & _
-              " GROUP BY MONTH(OP.FECHAOP), OP.CODSUCURSAL " & vbCrLf & _
+              " GROUP BY YEAR(OP.FECHAOP), MONTH(OP.FECHAOP), OP.CODSUCURSAL " & vbCrLf & _
               " ORDER BY ORDENFECHA, NUMSUCURSALOP " & vbCrLf & _
-              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbCrLf & _
+              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
               " OPEN CURSORORDENPRODUCCION " & vbCrLf & _
               " FETCH NEXT FROM CURSORORDENPRODUCCION INTO @CODSUCURSALOP, @MES, @FECHAOP, @NUMSUCURSALOP " & vbCrLf & _
               " WHILE @@FETCH_STATUS = 0 " & vbCrLf & _
               " BEGIN " & vbCrLf & _
               " SET @CONTADOR = @CONTADOR + 1 " & vbCrLf & _
+              " SET @ANO = YEAR(@FECHAOP) " & vbCrLf & _
               " SET @ULTIMODIA = DBO.FNULTIMODIAMES(MONTH(@FECHAOP),YEAR(@FECHAOP)) " & vbCrLf & _
               " SET @FECHAMOVI = CONVERT(VARCHAR, @ULTIMODIA) + '/' + CONVERT(VARCHAR, MONTH(@FECHAOP)) + '/' + CONVERT(VARCHAR, YEAR(@FECHAOP)) " & vbCrLf & _
               " /*MOVIFINANCIERO*/ " & vbCrLf & _
@@ -188,6 +189,7 @@ Partial Public Class GenerarDatosFinancieros
 
 
         Try
+            myTrans = Nothing
             Dim TieneDatos As Boolean
             ser = New BD.ABD
             cnn = New SqlConnection
@@ -206,7 +208,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 ordenProduccion = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -222,7 +224,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionOrdenProd.")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionOrdenProd.")
             Catch exRoll As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"

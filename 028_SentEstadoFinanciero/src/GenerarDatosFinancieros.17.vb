@@ -35,7 +35,7 @@ Partial Public Class GenerarDatosFinancieros
         " SET @CODCLIENTEMOSTRADOR = (SELECT CLIENTE FROM VENTASCONFIG WHERE CODEMPRESA = @EMPRESA) " + vbCrLf + _
         " SET @CANDECIMALESIMPORTE =  " & candecimalesimporte & " " + vbCrLf + _
         " SET @CONLINEA = 0 " + vbCrLf + _
-        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0)FROM MOVIFINANCIERO) " + vbCrLf + _
+        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0)FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " + vbCrLf + _
         " SET @CODAUXFINANCIERO = (SELECT ISNULL(MAX(CODAUXFINANCIERO),0)FROM @MOVIFINANCIEROAUX) " + vbCrLf + _
         " DECLARE CURSORVENTA CURSOR STATIC FOR " + vbCrLf + _
         " SELECT V.CODVENTA AS CODVENTA,V.NUMVENTA AS NUMCOMPROBANTE, " + vbCrLf + _
@@ -278,6 +278,7 @@ Partial Public Class GenerarDatosFinancieros
         " DEALLOCATE CURSORTABLAMOVI " + vbCrLf + _
         " SELECT @CONTADOR AS CONTADOR "
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir()
@@ -292,6 +293,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 RegistrosAfectados = dr.Item("CONTADOR")
             Catch ex As Exception
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -305,7 +307,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch e As Exception
             MsgBox(e.ToString)
             Try
-                myTrans.Rollback("IntegracionContableVentas")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionContableVentas")
             Catch ex As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     RetornaValor = "Ha ocurrido un error!"

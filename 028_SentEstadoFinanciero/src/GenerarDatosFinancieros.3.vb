@@ -243,7 +243,7 @@ Partial Public Class GenerarDatosFinancieros
               " CLOSE HABERDETALLE " & vbCrLf & _
               " DEALLOCATE HABERDETALLE " & vbCrLf & _
               " /*MOVIFINANCIERO*/ " & vbCrLf & _
-              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO) " & vbCrLf & _
+              " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
               " DECLARE CURSORMOVIFINANCIERO CURSOR STATIC FOR " & vbCrLf & _
               " SELECT MAX(ORDEN) AS ORDEN, SUM(ROUND(IMPORTECOBRO,0)) AS IMPORTEREAL, " & vbCrLf & _
               " MAX(CODCOBRANZA) AS CODCOBRANZA, MAX(NUMCOMPROBANTE) AS NUMCOMPROBANTE, " & vbCrLf & _
@@ -316,6 +316,7 @@ Partial Public Class GenerarDatosFinancieros
               " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlClient.SqlConnection
             cnn = ser.Abrir
@@ -331,7 +332,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 nRegistros = CLng(dr("CONTADOR"))
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -348,7 +349,7 @@ Partial Public Class GenerarDatosFinancieros
 
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionCobros")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionCobros")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return "Ha ocurrido un error!"

@@ -69,7 +69,7 @@ Partial Public Class GenerarDatosFinancieros
                          " " & condiciones.Replace("FECHA", "D.FECHADEVOLUCION") & _
                          " GROUP BY D.FECHADEVOLUCION " & vbNewLine & _
                          " ORDER BY FECHADEVOLUCION, NUMDEVOLUCION " & vbNewLine & _
-                         " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbNewLine & _
+                         " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbNewLine & _
                          " OPEN CURSORDEVOLUCION " & vbNewLine & _
                          " FETCH NEXT FROM CURSORDEVOLUCION INTO @CODDEVOLUCION,@NUMDEVOLUCION,@CODSUCURSAL, @FECHADEVOLUCION, " & vbNewLine & _
                          " @CUENTAHABERVENTA, @CUENTADEBEVENTA,@CUENTAVENTA,@IMPORTEEXENTA,@IMPORTEGRAVADA,@IMPORTEIVA " & vbNewLine & _
@@ -147,6 +147,7 @@ Partial Public Class GenerarDatosFinancieros
                          " SET @IMPORTEDEBE = @IMPORTEEXENTA + @IMPORTEGRAVADA " & vbNewLine & _
                          " SET @COMENTARIOD = 'Devoluciones del ' + CONVERT(VARCHAR(10),@FECHADEVOLUCION,103) " & vbNewLine & _
                          " SET @CODDETFINANCIERO = @CODDETFINANCIERO + 1 " & vbNewLine & _
+                         " SET @ULTDEBE = @CODDETFINANCIERO " & vbNewLine & _
                          " SET @SUMADEBE = @SUMADEBE + @IMPORTEDEBE " & vbNewLine & _
                          " /*MOVIFINANCIERODET*/ " & vbNewLine & _
                          " INSERT INTO MOVIFINANCIERODET(CODDETFINANCIERO, CODFINANCIERO, CODPLANCUENTA, COMENTARIO, IMPORTEDEBE, IMPORTEHABER, TIPOMOV) " & vbNewLine & _
@@ -266,6 +267,7 @@ Partial Public Class GenerarDatosFinancieros
                          " WHERE CODDETFINANCIERO = @ULTDEBE AND CODFINANCIERO = @CODFINANCIERO " & vbNewLine & _
                          " END " & vbNewLine & _
                          " DECLARE @MOVI TABLE(CODDEVOLUCION NUMERIC(18), CODFINANCIERO NUMERIC(18)) " & vbNewLine & _
+                         " DELETE FROM @MOVI " & vbNewLine & _
                          " /* TABLA PARA MOVIFINANCIEROMOVI*/ " & vbNewLine & _
                          " INSERT INTO @MOVI " & vbNewLine & _
                          " SELECT D.CODDEVOLUCION, @CODFINANCIERO " & vbNewLine & _
@@ -479,6 +481,7 @@ Partial Public Class GenerarDatosFinancieros
                          " SELECT @CONTADOR AS CONTADOR "
 
             Try
+                myTrans = Nothing
                 ser = New BD.ABD
                 cnn = New SqlConnection
                 cnn = ser.Abrir()
@@ -495,7 +498,7 @@ Partial Public Class GenerarDatosFinancieros
                     dr.Read()
                     Cont = dr("CONTADOR")
                 Catch ex As Exception
-                    MsgBox(ex.ToString)
+                    Throw
                 Finally
                     dr.Close()
                 End Try
@@ -509,7 +512,7 @@ Partial Public Class GenerarDatosFinancieros
             Catch ex As Exception
                 MsgBox(ex.ToString)
                 Try
-                    myTrans.Rollback("IntegracionDevolucion")
+                    If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionDevolucion")
                 Catch ex2 As SqlClient.SqlException
                     If Not myTrans.Connection Is Nothing Then
                         Return "Ha ocurrido un error!"

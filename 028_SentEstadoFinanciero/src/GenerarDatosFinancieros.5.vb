@@ -97,11 +97,11 @@ Partial Public Class GenerarDatosFinancieros
         sql = sql & " AND (SELECT COUNT(D.CODPRODUCTO) FROM AJUSTEDETALLE D INNER JOIN PRODUCTOS PP ON D.CODPRODUCTO = PP.CODPRODUCTO " & vbCrLf
         sql = sql & " WHERE (PP.CUENTAMERCADERIA IS NULL OR PP.CUENTACOSTO IS NULL) AND D.CODAJUSTE = AJ.CODAJUSTE) = 0 " & vbCrLf
         '/*group by para que traiga agrupado*/
-        sql = sql & " GROUP BY MONTH(AJ.FECHAAJUSTE), S.CODSUCURSALPERTENECE " & vbCrLf
+        sql = sql & " GROUP BY YEAR(AJ.FECHAAJUSTE), MONTH(AJ.FECHAAJUSTE), S.CODSUCURSALPERTENECE " & vbCrLf
         sql = sql & " ORDER BY FECHAAJUSTE, NUMSUCURSAL " & vbCrLf
         sql = sql & "  " & vbCrLf
 
-        sql = sql & " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " & vbCrLf
+        sql = sql & " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf
         sql = sql & "  " & vbCrLf
         sql = sql & " OPEN CURSORAJUSTES " & vbCrLf
         sql = sql & " FETCH NEXT FROM CURSORAJUSTES INTO @CODSUCURSAL, @FECHAAJUSTE, @MES, @NUMSUCURSAL, @DESSUCURSALPERTENECE " & vbCrLf
@@ -177,7 +177,7 @@ Partial Public Class GenerarDatosFinancieros
         '/*No se toman en cuenta los registros con productos sin cuenta*/
         sql = sql & " AND (SELECT COUNT(D.CODPRODUCTO) FROM AJUSTEDETALLE D INNER JOIN PRODUCTOS PP ON D.CODPRODUCTO = PP.CODPRODUCTO " & vbCrLf
         sql = sql & " WHERE (PP.CUENTAMERCADERIA IS NULL OR PP.CUENTACOSTO IS NULL) AND D.CODAJUSTE = AJ.CODAJUSTE) = 0 " & vbCrLf
-        sql = sql & " AND MONTH(AJ.FECHAAJUSTE) = @MES " & " AND YEAR(AJ.FECHAAJUSTE) = @ANO AND S.CODSUCURSALPERTENECE = @CODSUCURSAL " & vbCrLf
+        sql = sql & " AND MONTH(AJ.FECHAAJUSTE) = @MES " & " AND YEAR(AJ.FECHAAJUSTE) = YEAR(@FECHAAJUSTE) AND S.CODSUCURSALPERTENECE = @CODSUCURSAL " & vbCrLf
         sql = sql & "  " & vbCrLf
         sql = sql & " OPEN CURSORMOVIFINANCIEROMOVI " & vbCrLf
         sql = sql & " FETCH NEXT FROM CURSORMOVIFINANCIEROMOVI INTO @CODAJUSTE " & vbCrLf
@@ -667,6 +667,7 @@ Partial Public Class GenerarDatosFinancieros
 
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -684,7 +685,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 contador = dr("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -701,7 +702,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception 'Para la transaccion, si hubo problemas 
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("AJUSTES")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionAjustes")
                 Ajustes = "Ha ocurrido un error"
                 Exit Function
             Catch ex2 As SqlException

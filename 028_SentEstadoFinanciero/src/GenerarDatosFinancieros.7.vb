@@ -150,7 +150,7 @@ Partial Public Class GenerarDatosFinancieros
         " CLOSE CURSORPAGODEBE " & vbCrLf & _
         " DEALLOCATE CURSORPAGODEBE " & vbCrLf & _
         " /*MOVIFINANCIERO*/ " & vbCrLf & _
-        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO) " & vbCrLf & _
+        " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
         " DECLARE CURSORMOVIFINANCIERO CURSOR STATIC FOR " & vbCrLf & _
         " SELECT MAX(ORDEN) AS ORDEN, 1 AS COLUMNA,  SUM(IMPORTE) AS IMPORTE, " & vbCrLf & _
         " MAX(CUENTADEBE) AS CUENTADEBE, MAX(CODPAGANZA) AS CODPAGANZAS, " & vbCrLf & _
@@ -383,7 +383,7 @@ Partial Public Class GenerarDatosFinancieros
         " END " & vbCrLf & _
         " FETCH NEXT FROM CURSORMOVIFINANCIERO INTO @ORDEN, @COLUMNA, @IMPORTE, @CUENTACONTABLE, @CODPAGANZA, " & vbCrLf & _
         " @NUMCOMPROBANTE, @FECHA, @CODSUCURSAL, @PROV, @COMENTAINFORME, @RETNRO " & vbCrLf & _
-        " IF  @CODANTERIOR <> @CODPAGANZA " & vbCrLf & _
+        " IF  @@FETCH_STATUS <> 0 OR @CODANTERIOR <> @CODPAGANZA " & vbCrLf & _
         " BEGIN " & vbCrLf & _
         " SET @DIFERENCIA = ABS(@SUMADEBE - @SUMAHABER) " & vbCrLf & _
         " IF @SUMADEBE > @SUMAHABER " & vbCrLf & _
@@ -407,6 +407,7 @@ Partial Public Class GenerarDatosFinancieros
         Dim mensaje As String
 
         Try
+            myTrans = Nothing
             ser = New ABD
             cnn = New SqlClient.SqlConnection
 
@@ -424,7 +425,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 contador = dr.Item("CONTADOR")
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -440,7 +441,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch ex As Exception
             MsgBox(ex.ToString)
             Try
-                myTrans.Rollback("IntegracionPagos")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionPagos")
             Catch ex2 As SqlClient.SqlException
                 If Not myTrans.Connection Is Nothing Then
                     resultado = "Ha ocurrido un error!"

@@ -61,7 +61,7 @@ Partial Public Class GenerarDatosFinancieros
             + " GROUP BY MONTH(PR.FECHAEMISION), S.CODSUCURSAL " + vbCrLf _
             + " ORDER BY FECHARETEN, NUMSUCURSAL " + vbCrLf _
             + "  " + vbCrLf _
-            + " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO) " + vbCrLf _
+            + " SET @CODFINANCIERO = (SELECT ISNULL(MAX(CODFINANCIERO),0) + 1 FROM MOVIFINANCIERO WITH (UPDLOCK, HOLDLOCK)) " + vbCrLf _
             + " OPEN CURSORRETENCION " + vbCrLf _
             + " FETCH NEXT FROM CURSORRETENCION INTO @CODSUCURSAL, @FECHARETEN, @MES, @NUMSUCURSAL, @DESSUCURSAL " + vbCrLf _
             + " WHILE @@FETCH_STATUS = 0 " + vbCrLf _
@@ -94,7 +94,7 @@ Partial Public Class GenerarDatosFinancieros
             + " " & condiciones.Replace("FECHA", "PR.FECHAEMISION") _
             & " AND ISNULL((SELECT (M.CODRETENCION) FROM MOVIFINANCIEROMOVI M WHERE M.CODRETENCION = (PR.CODRETEN)),0) = 0 " + vbCrLf _
             + " AND MONTH(PR.FECHAEMISION) = @MES " _
-            + " AND YEAR(PR.FECHAEMISION) = @ANO AND S.CODSUCURSAL = @CODSUCURSAL " + vbCrLf _
+            + " AND YEAR(PR.FECHAEMISION) = YEAR(@FECHARETEN) AND S.CODSUCURSAL = @CODSUCURSAL " + vbCrLf _
             + "  " + vbCrLf _
             + " OPEN CURSORMOVIFINANCIEROMOVI " + vbCrLf _
             + " FETCH NEXT FROM CURSORMOVIFINANCIEROMOVI INTO @CODRETENCION " + vbCrLf _
@@ -196,6 +196,7 @@ Partial Public Class GenerarDatosFinancieros
             + " SELECT @CONTADOR AS CONTADOR "
 
         Try
+            myTrans = Nothing
             ser = New BD.ABD
             cnn = New SqlConnection
             cnn = ser.Abrir
@@ -212,7 +213,7 @@ Partial Public Class GenerarDatosFinancieros
                 dr.Read()
                 codFinanciero = dr("CONTADOR")
             Catch s As Exception
-                MsgBox(s.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -229,7 +230,7 @@ Partial Public Class GenerarDatosFinancieros
         Catch t As Exception
             MsgBox(t.ToString)
             Try
-                myTrans.Rollback("IntegracionRetencion")
+                If Not myTrans Is Nothing Then myTrans.Rollback("IntegracionRetencion")
             Catch ex As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return ("Ha ocurrido un error!")

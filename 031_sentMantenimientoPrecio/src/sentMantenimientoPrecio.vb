@@ -195,10 +195,11 @@ Public Class sentMantenimientoPrecio
             cmd.Connection = sqlc
             da = New SqlDataAdapter(cmd)
 
-            ' Errors are swallowed, so the caller gets the table as filled, empty when nothing was
-            ' read.
+            ' The caller gets the table as filled, empty when nothing was read. Errors are passed on
+            ' to the caller.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -219,6 +220,7 @@ Public Class sentMantenimientoPrecio
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch e As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -262,11 +264,10 @@ Public Class sentMantenimientoPrecio
                 ' comparison throws. In that case the function ends without Return and yields
                 ' False.
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
 
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
 
@@ -303,11 +304,10 @@ Public Class sentMantenimientoPrecio
             Catch
             Finally
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
 
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
 

@@ -51,8 +51,8 @@ Public Class ProduccionMatadero
             sql = ""
             sql = " DECLARE @CODIGO AS NUMERIC(18), " & vbCrLf & _
             "               @NUMERO AS NUMERIC(18) " & vbCrLf & _
-            "       SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO) " & vbCrLf & _
-            "       SET @NUMERO = (SELECT ISNULL(MAX(NUMPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO) " & vbCrLf & _
+            "       SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
+            "       SET @NUMERO = (SELECT ISNULL(MAX(NUMPRODUCCION), 0) + 1 FROM PRODUCCIONMATADERO WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
             " INSERT INTO PRODUCCIONMATADERO(CODPRODUCCION, CODUSUARIO, CODEMPRESA, " & vbCrLf & _
             " CODSUCURSAL, CODMONEDA, NUMPRODUCCION, FECHAPRODUCCION, COTIZACION1, COTIZACION2, FECGRA) " & vbCrLf & _
             " VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", " & codSucursal & ", " & vbCrLf & _
@@ -523,7 +523,7 @@ Public Class ProduccionMatadero
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         ' The same DataTable instance is cleared and refilled on each call, so a table returned
-        ' earlier is emptied too. Errors are swallowed and give an empty table.
+        ' earlier is emptied too. Errors are passed on to the caller.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -534,6 +534,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -557,6 +558,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -630,6 +632,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtOrigenCosto)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -650,6 +653,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            Throw
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -50,7 +50,7 @@ Public Class Proveedor
             sql = ""
             ' The new CODPROVEEDOR is MAX + 1 within this batch, e.g. highest 41 gives 42, and an
             ' empty table gives 1. VALIDEZ is first written as NULL.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPROVEEDOR), 0) + 1 FROM PROVEEDOR) INSERT INTO PROVEEDOR(CODPROVEEDOR, NUMPROVEEDOR, NOMBRE, APELLIDO, NUMCEDULA, RUC, DIRECCION, CODZONA, TELEFONO, CELULAR, FAX, EMAIL, WEB, CODPLANCUENTA, OBSERVACION, CODUSUARIO, CODEMPRESA, FECGRA, NROTIMBRADO, VALIDEZ, EXENTO) VALUES(@CODIGO, @NUMPROVEEDOR, @NOMBRE, @APELLIDO, @NUMCEDULA, @RUC, @DIRECCION, " & codzona & ", @TELEFONO, @CELULAR, @FAX, @EMAIL, @WEB, @CODPLANCUENTA, @OBSERVACION, " & codUsuario & ", " & codEmpresa & ", GETDATE(), @NROTIMBRADO, NULL, " & exento & " )"
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPROVEEDOR), 0) + 1 FROM PROVEEDOR WITH (UPDLOCK, HOLDLOCK)) INSERT INTO PROVEEDOR(CODPROVEEDOR, NUMPROVEEDOR, NOMBRE, APELLIDO, NUMCEDULA, RUC, DIRECCION, CODZONA, TELEFONO, CELULAR, FAX, EMAIL, WEB, CODPLANCUENTA, OBSERVACION, CODUSUARIO, CODEMPRESA, FECGRA, NROTIMBRADO, VALIDEZ, EXENTO) VALUES(@CODIGO, @NUMPROVEEDOR, @NOMBRE, @APELLIDO, @NUMCEDULA, @RUC, @DIRECCION, " & codzona & ", @TELEFONO, @CELULAR, @FAX, @EMAIL, @WEB, @CODPLANCUENTA, @OBSERVACION, " & codUsuario & ", " & codEmpresa & ", GETDATE(), @NROTIMBRADO, NULL, " & exento & " )"
 
             cmd.Parameters.AddWithValue("@NUMPROVEEDOR", If(numproveedor, ""))
             cmd.Parameters.AddWithValue("@NOMBRE", If(nombre, ""))
@@ -251,6 +251,7 @@ Public Class Proveedor
             da.Fill(dtCodigo)
 
         Catch ex As Exception
+            Throw
 
         Finally
             ser.Cerrar(sqlc)
@@ -305,9 +306,12 @@ Public Class Proveedor
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, and the caller gets an empty table.
+            ' Errors are passed on to the caller.
             da.Fill(dtZona)
         Catch ex As Exception
+            Throw
+        Finally
+            ser.Cerrar(sqlc)
         End Try
 
         Return dtZona
@@ -336,7 +340,7 @@ Public Class Proveedor
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
 
