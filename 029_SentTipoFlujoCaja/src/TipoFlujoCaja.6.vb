@@ -131,12 +131,7 @@ Partial Public Class TipoFlujoCaja
             For i As Integer = 0 To dtMovimientos.Rows.Count - 1
 
                 id_Flujo = dtMovimientos.Rows.Item(i)("CODIGOFLUJO")
-                If total2 = id_Flujo Then
-                    totalImporte = dtMovimientos.Rows.Item(i)("IMPORTE")
-                Else
-                    totalImporte = dtMovimientos.Rows.Item(i)("IMPORTE")
-                    total2 = id_Flujo
-                End If
+                totalImporte = dtMovimientos.Rows.Item(i)("IMPORTE")
 
                 If id_Flujo = 17 Then
                     id_Flujo = 17
