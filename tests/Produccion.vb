@@ -37,14 +37,15 @@ Public MustInherit Class Produccion
         Sql("INSERT INTO " & prefijo & "FORMULADETALLE (CODFORMULA, CODLINEA, CODPRODUCTO, CANTIDAD) VALUES (@P0, 1, @P0 * 10 + 1, 0.4), (@P0, 2, @P0 * 10 + 2, 0.1)", b)
     End Sub
 
-    ' An order for 1.000 of b*10 from 400,5 of b*10+1 and 100 of b*10+2 takes the number after the
-    ' workstation's last (7) and takes the raw material out of stock where the product keeps stock;
+    ' An order for 1.000 and 500 of b*10 (two lines) from 400,5 of b*10+1 and 100 of b*10+2 takes the
+    ' number after the workstation's last (7) and takes the raw material out of stock, once, where
+    ' the product keeps stock;
     ' browsed, then cancelled with the browsed raw material, it puts that stock back.
     Protected Shared Sub CicloOrden(orden As Object, e As Long, b As Long)
         Maestros(e, b)
         Sql("INSERT INTO PRODUCTOSUCURSAL (CODPRODUCTO, CODSUCURSAL, CANTIDAD) VALUES (@P0 * 10 + 1, @P0, 1000), (@P0 * 10 + 2, @P0, 50)", b)
         Sql("INSERT INTO DETPC (CODCOMPROBANTE, CODEMPRESA, CODSUCURSAL, IP, ULTIMO) VALUES (@P0, @P1, @P0, @P2, 7)", b, e, Ip)
-        Dim productos = Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", {b * 10, 1, "1.000", "2.500,5", b})
+        Dim productos = Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", {b * 10, 1, "1.000", "2.500,5", b}, {b * 10, 2, "500", "2.500,5", b})
         Dim materia = Tabla("CODPRODUCTO,CODSUCURSAL,LIN,CANTIDAD,COSTO", {b * 10 + 1, b, 1, "400,5", "10"}, {b * 10 + 2, b, 2, "100", "5"})
 
         Dim codigo As Long = orden.Insertar(b, b, b, b, Dia, "LOTE", b, "1", "1", productos, materia, Ip, 1, e)

@@ -133,9 +133,10 @@ Public Class OrdenProduccionDerivado
                 cmd.Parameters.AddWithValue("@CODFORMULA", dtProductos.Rows(i).Item("CODFORMULA"))
                 cmd.ExecuteNonQuery()
 
-                ' Each raw-material row is written with the code of the product row currently
-                ' being processed.
+                ' The raw materials belong to the whole order: they are written, with the first
+                ' product's code, and taken off stock once.
                 For ii = 0 To dtMateriaPrima.Rows.Count - 1
+                    If i > 0 Then Exit For
 
                     cantidad = dtMateriaPrima.Rows(ii).Item("CANTIDAD")
                     cantidad = cantidad.Replace(".", "")

@@ -123,7 +123,10 @@ Public Class OrdenProduccion
                 cmd.Parameters.Add("@COSTO", SqlDbType.VarChar).Value = costo
                 cmd.ExecuteNonQuery()
 
+                ' The raw materials belong to the whole order: they are written, with the first
+                ' product's code, and taken off stock once.
                 For ii = 0 To dtMateriaPrima.Rows.Count - 1
+                    If i > 0 Then Exit For
 
                     cantidad = dtMateriaPrima.Rows(ii).Item("CANTIDAD")
                     cantidad = cantidad.Replace(".", "")
