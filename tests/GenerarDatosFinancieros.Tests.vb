@@ -56,6 +56,31 @@ Public Class GenerarDatosFinancierosTests
         ' The posted sales are linked: a second run posts nothing.
         Assert.Equal(" -Sin Datos.", g.VentasStock(e, 1, 0, Marzo))
         Assert.Equal(esperado, Asiento(e))
+
+        ' A credit sale of 10,50 with IVA in a currency with 2 decimals, at a rate of 7,25: the cents stay.
+        Const e2 = 2815
+        Base(e2)
+        Fila("MONEDA", "CODEMPRESA, CODMONEDA, DECIMALES, PRIORIDAD", e2, e2 * 10, 2, 2)
+        Fila("VENTAS", "CODVENTA, NUMVENTA, CODMONEDA, CODSUCURSAL, CODCLIENTE, CODCOMPROBANTE, FECHAVENTA, ESTADO, COTIZACION1, COTIZACION2, MODALIDADPAGO, CODEMPRESA",
+             e2, "001", e2 * 10, e2, e2, e2, Dia, 0, 1, 7.25, 1, e2)
+        Fila("VENTASDETALLE", "CODVENTA, CODPRODUCTO, CANTIDADVENTA, PRECIOVENTABRUTO, [DESC], IVA, CANTIDADMINIMA, CANTIDADENVASE", e2, e2, 1, 10.5, 0, 10, 0, 1)
+        Assert.Equal(" -Datos:  1", g.VentasStock(e2, 1, 2, Marzo))
+        Assert.Equal("13 10,5 0; 22 0 0,95; 41 0 9,55", Asiento(e2))
+        Assert.Equal(7.25D, CDec(Sql("SELECT MAX(COTIZACION2) FROM MOVIFINANCIERO WHERE CODEMPRESA = @P0", e2).Rows(0)(0)))
+
+        ' Sales in March 2023 and March 2024 in one run: each year's month is posted and linked on its own.
+        Const e3 = 2816
+        Base(e3)
+        For a = 0 To 1
+            Fila("VENTAS", "CODVENTA, NUMVENTA, CODMONEDA, CODSUCURSAL, CODCLIENTE, CODCOMPROBANTE, FECHAVENTA, ESTADO, COTIZACION1, COTIZACION2, MODALIDADPAGO, CODEMPRESA",
+                 e3 * 10 + a, "00" & a, e3, e3, e3, e3, Dia.AddYears(a - 1), 0, 1, 1, 1, e3)
+            Fila("VENTASDETALLE", "CODVENTA, CODPRODUCTO, CANTIDADVENTA, PRECIOVENTABRUTO, [DESC], IVA, CANTIDADMINIMA, CANTIDADENVASE", e3 * 10 + a, e3, 1, 1100 * (a + 1), 0, 10, 0, 1)
+        Next
+        Assert.Equal(" -Datos:  2", g.VentasStock(e3, 1, 0, " AND FECHA BETWEEN '01/03/2023' AND '31/03/2024'"))
+        Assert.Equal({"2023 13 1100 0 " & e3 * 10, "2023 22 0 100 ", "2023 41 0 1000 ", "2024 13 2200 0 " & e3 * 10 + 1, "2024 22 0 200 ", "2024 41 0 2000 "},
+                     Filas(Sql("SELECT YEAR(M.FECHAMOVI), D.CODPLANCUENTA, CAST(D.IMPORTEDEBE AS INT), CAST(D.IMPORTEHABER AS INT), MM.CODVENTA FROM MOVIFINANCIERO M " &
+                               "INNER JOIN MOVIFINANCIERODET D ON D.CODFINANCIERO = M.CODFINANCIERO LEFT JOIN MOVIFINANCIEROMOVI MM ON MM.CODFINANCIERO = M.CODFINANCIERO " &
+                               "WHERE M.CODEMPRESA = @P0 ORDER BY 1, 2", e3)))
     End Sub
 
     <Fact>
@@ -113,6 +138,15 @@ Public Class GenerarDatosFinancierosTests
         Assert.Equal(" -OK.", g.DevolucionesDeCompras(e, 1, 0, e, Marzo))
         Assert.Equal("22 0 200; 31 2200 0; 51 0 2000", Asiento(e))
         Assert.Equal(CStr(e), Movi(e, "CODDEVOLUCIONCOMPRA"))
+        ' 10,50 with IVA back in a currency with 2 decimals: the IVA keeps its cents and the entry balances.
+        Const e2 = 2814
+        Base(e2)
+        Fila("MONEDA", "CODEMPRESA, CODMONEDA, DECIMALES, PRIORIDAD", e2, e2 * 10, 2, 2)
+        Fila("DEVOLUCIONCOMPRA", "CODDEVOLUCION, NUMDEVOLUCION, CODMONEDA, CODSUCURSAL, CODEMPRESA, CODPROVEEDOR, CODCOMPROBANTE, FECHADEVOLUCION, COTIZACION1, COTIZACION2",
+             e2, "1", e2 * 10, e2, e2, e2, e2, Dia, 1, 1)
+        Fila("DEVOLUCIONCOMPRADETALLE", "CODDEVOLUCION, CODPRODUCTO, COSTOBRUTO, CANTIDADDEVUELTA, IVA", e2, e2, 10.5, 1, 10)
+        Assert.Equal(" -OK.", g.DevolucionesDeCompras(e2, 1, 2, e2, Marzo))
+        Assert.Equal("22 0 0,95; 31 10,5 0; 51 0 9,55", Asiento(e2))
         Fila("DEVOLUCION", "CODDEVOLUCION, NUMDEVOLUCION, CODSUCURSAL, FECHADEVOLUCION, CODCLIENTE, CODCOMPROBANTE, CODEMPRESA, COTIZACION1", e, "1", e, Dia, e, e, e, 1)
         Fila("DEVOLUCIONDETALLE", "CODDEVOLUCION, CODPRODUCTO, PRECIOBRUTO, CANTIDADDEVUELTA, [DESC], IVA, COSTOPROMEDIO", e, e, 1100, 2, 0, 10, 700)
         Assert.Equal(" -OK.", g.DevolucionesDeVentas(e, 1, 0, e, Marzo))
