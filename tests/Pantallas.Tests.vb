@@ -167,6 +167,10 @@ Public Class PantallasTests
         f.cmdmodificarCuotas.PerformClick()
         ClicEnCuota(f, 2)
         Assert.Equal("31/05/2013", f.Fecha3.Text)
+        ' The schedule regenerated with a row picked edits that row.
+        Validar(f.TxtMoneda3)
+        Assert.Equal("3 Cuotas generadas...", Mensaje())
+        ClicEnCuota(f, 2)
         f.Fecha3.Text = "15/06/2013" : Tecla(f.Fecha3, ChrW(13))
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro Modificado correctamente", Mensaje())

@@ -208,8 +208,8 @@ Partial Public Class ContratoAlquileresOtros
         Try
 
             ' The rows are cleared before regeneration so that index i - 1 in the loop is always
-            ' the row just added.
-            dtDetalle.Rows.Clear()
+            ' the row just added. A single-row edit (estadoDetalle 2) keeps them.
+            If estadoDetalle <> 2 Then dtDetalle.Rows.Clear()
             MakeDatasetDetalle()
 
             MakeStyleDetalle()
