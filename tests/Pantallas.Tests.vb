@@ -100,6 +100,8 @@ Public Class PantallasTests
         f.TxtMoneda1.Text = "1.500,5" : Validar(f.TxtMoneda1)
         f.cmdGrabar.PerformClick()
         Assert.Equal("Ingrese un mes", Mensaje())
+        f.TextBox2.Text = "  " : Validar(f.TextBox2)
+        Assert.Equal("Numero de mes incorrecto. Verifique!", Mensaje())
         f.TextBox2.Text = "5"
         f.cmdGrabar.PerformClick()
         Assert.Equal("Registro guardado correctamente", Mensaje())
@@ -108,6 +110,7 @@ Public Class PantallasTests
         f.cmdPrimero.PerformClick()
         Assert.Equal({"2014", "5", "C48", "COMPLEMENTO 48", "1.500,50"}, {f.TextBox1.Text, f.TextBox2.Text, f.TextBox3.Text, f.Label6.Text, f.TxtMoneda1.Text})
         f.cmdModificar.PerformClick()
+        Assert.False(f.numericUp.Enabled)
         f.TxtMoneda1.Text = "2.000" : Validar(f.TxtMoneda1)
         f.cmdGrabar.PerformClick()
         Assert.Equal(2000D, CDec(fila().Rows.Cast(Of DataRow).Single()(0)))

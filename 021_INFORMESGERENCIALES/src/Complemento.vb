@@ -278,6 +278,7 @@ Public Class Complemento
         TextBox1.ReadOnly = True
         TextBox2.ReadOnly = True
         TextBox3.ReadOnly = True
+        numericUp.Enabled = False
         DeshabilitarBotones()
         cmdGrabar.Text = "&Grabar Mod."
         TxtMoneda1.Focus()
@@ -337,6 +338,7 @@ Public Class Complemento
         TextBox1.ReadOnly = False
         TextBox2.ReadOnly = False
         TextBox3.ReadOnly = False
+        numericUp.Enabled = True
 
         HabilitarBotones()
         cmdNuevo.Focus()
@@ -358,6 +360,7 @@ Public Class Complemento
         TextBox1.ReadOnly = False
         TextBox2.ReadOnly = False
         TextBox3.ReadOnly = False
+        numericUp.Enabled = True
 
         HabilitarBotones()
         cmdNuevo.Focus()
@@ -593,7 +596,7 @@ Public Class Complemento
         ElseIf intKeyAscii = 13 Then
             If TextBox2.Text <> "" Then
                 ' CInt drops leading zeros, so "07" becomes "7" before focus moves on.
-                TextBox2.Text = CInt(TextBox2.Text)
+                TextBox2.Text = CInt(Val(TextBox2.Text))
             End If
             TextBox3.Focus()
         End If
@@ -604,7 +607,7 @@ Public Class Complemento
 
     Private Sub TextBox2_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox2.LostFocus
         If TextBox2.Text <> "" Then
-            TextBox2.Text = CInt(TextBox2.Text.Trim)
+            TextBox2.Text = CInt(Val(TextBox2.Text.Trim))
             ' Label3 also carries the "Fecha de Grabación: " caption, and the month name replaces
             ' it.
             MostrarMes()
@@ -620,12 +623,12 @@ Public Class Complemento
         If TextBox2.Text <> "" Then
             ' The valid month range is 1–12, and anything outside it is cleared here. MostrarMes
             ' only blanks its label for such values.
-            If CInt(TextBox2.Text.Trim) > 12 Then
+            If CInt(Val(TextBox2.Text.Trim)) > 12 Then
                 Mensaje("Numero de mes incorrecto. Verifique!")
                 TextBox2.Text = ""
                 Exit Sub
             End If
-            If CInt(TextBox2.Text.Trim) = 0 Then
+            If CInt(Val(TextBox2.Text.Trim)) = 0 Then
                 Mensaje("Numero de mes incorrecto. Verifique!")
                 TextBox2.Text = ""
             End If
