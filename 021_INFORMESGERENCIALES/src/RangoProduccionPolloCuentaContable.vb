@@ -201,6 +201,8 @@ Public Class RangoProduccionPolloCuentaContable
         Fecha2.ResetText()
         Fecha3.ResetText()
         Fecha4.ResetText()
+        Fecha5.ResetText()
+        Fecha6.ResetText()
 
         ' Clears the last lookup result so a later check of Campo_clave_tablas cannot pick up a
         ' stale key.
