@@ -543,6 +543,7 @@ Public Class DevolucionCompra
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return 0
